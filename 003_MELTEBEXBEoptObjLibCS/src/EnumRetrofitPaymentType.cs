@@ -1,0 +1,12 @@
+namespace MELTEBEX.BEopt.ObjLibCS
+{
+    /// <summary>
+    /// Ways a retrofit can be paid for.
+    /// </summary>
+    public enum EnumRetrofitPaymentType
+    {
+        Loan,
+        TaxDeductibleLoan,
+        Cash
+    }
+}

@@ -1,0 +1,11 @@
+namespace MELTEBEX.BEopt.ObjLibCS
+{
+    /// <summary>
+    /// How PV production is credited.
+    /// </summary>
+    public enum PVProductionTypes
+    {
+        NetMetering,
+        FeedInTariff
+    }
+}

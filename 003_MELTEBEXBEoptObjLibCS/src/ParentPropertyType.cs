@@ -1,0 +1,12 @@
+namespace MELTEBEX.BEopt.ObjLibCS
+{
+    /// <summary>
+    /// Kinds of parent a property can belong to.
+    /// </summary>
+    public enum ParentPropertyType
+    {
+        Action,
+        Option,
+        Measure
+    }
+}

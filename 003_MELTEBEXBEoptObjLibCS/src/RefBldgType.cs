@@ -1,0 +1,13 @@
+namespace MELTEBEX.BEopt.ObjLibCS
+{
+    /// <summary>
+    /// Ways the reference building can be chosen.
+    /// </summary>
+    public enum RefBldgType
+    {
+        FirstSelectedOption,
+        UserDefined,
+        Existing,
+        UserDesign
+    }
+}

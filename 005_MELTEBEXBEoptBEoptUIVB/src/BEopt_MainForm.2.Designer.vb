@@ -1,0 +1,54 @@
+Partial Class BEopt_MainForm
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents dwgToolTip As System.Windows.Forms.ToolTip
+    Friend WithEvents tmr_Refresh As System.Windows.Forms.Timer
+    Friend WithEvents panTimer As System.Windows.Forms.Timer
+    Friend WithEvents MenuStrip1 As System.Windows.Forms.MenuStrip
+    Friend WithEvents FileToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents MainToolStrip As System.Windows.Forms.ToolStrip
+    Friend WithEvents ToolStripButton1 As System.Windows.Forms.ToolStripButton
+    Friend WithEvents StatusStrip1 As System.Windows.Forms.StatusStrip
+    Friend WithEvents ToolStripStatusLabel1 As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents sbr_message As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents ToolStripSeparator3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents tsbGeometry As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsbOptions As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsbSite As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tsbOutput As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tslInput As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents tslOutput As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents tsbRun As System.Windows.Forms.ToolStripButton
+    Friend WithEvents tslRun As System.Windows.Forms.ToolStripLabel
+    Friend WithEvents caseTabCntxtMenuStrip As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents NewCaseToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RenameToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ClearToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DeleteToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents DesignModeToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ParametricModeToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OptimizationModeToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents HelpToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator6 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents SettingsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents HelpToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ScreenToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents GeometryToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OptionsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents SiteToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator7 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents OutputToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CaseToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents NewCaseToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents RenameToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ClearToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DeleteToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator8 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents DesignModeToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ParametricModeToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents OptimizationModeToolStripMenuItem1 As System.Windows.Forms.ToolStripMenuItem
+End Class

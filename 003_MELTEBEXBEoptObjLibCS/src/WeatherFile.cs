@@ -313,7 +313,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
 
             // Both paths are quoted so that spaces in them survive as single arguments.
             ScriptArgs = "\"" + ScriptFilename + "\"" + " " + "\"" + EPWfilename + "\"";
-            WeatherInfo = SR.runSingleOutputScript(System.IO.Path.GetDirectoryName(EPWfilename), PythonPath, ScriptArgs, true, false);
+            WeatherInfo = SR.RunSingleOutputScript(System.IO.Path.GetDirectoryName(EPWfilename), PythonPath, ScriptArgs, true, false);
 
             ParseWeatherInfo(WeatherInfo);
         }

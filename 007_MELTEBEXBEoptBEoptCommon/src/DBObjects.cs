@@ -378,6 +378,25 @@ namespace MELTEBEX.BEopt.BEoptCommon
         }
         #endregion
     }
+    #region Shared Object
+    /// <summary>
+    /// A library row kept in both the library and the project database, so every project sees
+    /// the same row.
+    /// </summary>
+    public abstract class DBLibrarySharedObject : DBLibraryObject
+    {
+        public DBLibrarySharedObject(Guid id, string tableName) : base(id, tableName) { }
+        protected void Save(IList<Tuple<string, string>> saveParams)
+        {
+            bool isNew = IsNew, isDirty = IsDirty, isDeleted = IsDeleted;
+            base.Save(DBManagement.LocalLibraryDBCommand, saveParams, Guid.Empty);
+            // The library pass clears the flags: the project pass starts from the same state.
+            IsNew = isNew; IsDirty = isDirty; IsDeleted = isDeleted;
+            base.Save(DBManagement.ProjectDBCommand, saveParams, Guid.Empty);
+            ResetState();
+        }
+    }
+    #endregion
     #region Isolated Object
     /// <summary>
     /// The row can be stored in the library database, the project database, or both. The SaveTo

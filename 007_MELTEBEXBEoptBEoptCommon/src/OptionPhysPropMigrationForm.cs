@@ -620,7 +620,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
 
                     dgvProperties.Rows[currentIndex].Cells[NAME_COL_ORD].ToolTipText = string.Empty;
                     dgvProperties.Rows[currentIndex].Cells[UNIT_COL_ORD].ToolTipText = string.Empty;
-                    dgvProperties.Rows[currentIndex].Cells[HELP_COL_ORD].ToolTipText = prop.Definition.Replace("<NL>", Environment.NewLine).setToolTipTextWidth(100);
+                    dgvProperties.Rows[currentIndex].Cells[HELP_COL_ORD].ToolTipText = prop.Definition.Replace("<NL>", Environment.NewLine).SetToolTipTextWidth(100);
                     dgvProperties.Rows[currentIndex].Cells[VALUE_COL_ORD].ToolTipText = string.Empty;
                     currentIndex++;
                 }

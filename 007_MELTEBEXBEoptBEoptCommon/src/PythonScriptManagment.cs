@@ -44,14 +44,14 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 string workingDirectory = Path.Combine(ApplicationInfo.StartupPath, Settings.Default.ModelingDirectory);
 
                 //run the process
-                _sr.stdOutHandlers.Clear();
-                _sr.stdOutHandlers.Add(multiStdOutEvent);
+                _sr.StdOutHandlers.Clear();
+                _sr.StdOutHandlers.Add(multiStdOutEvent);
                 // The buffers are cleared before the run because they are static and reused.
                 _srOutput.Clear();
-                _sr.errOutHandlers.Clear();
-                _sr.errOutHandlers.Add(multiErrorOutEvent);
+                _sr.ErrOutHandlers.Clear();
+                _sr.ErrOutHandlers.Add(multiErrorOutEvent);
                 _srError.Clear();
-                scriptCompleted = _sr.runMultiOutputScript(workingDirectory, Settings.Default.PythonFile, PythonArgs, envvars:envvars);
+                scriptCompleted = _sr.RunMultiOutputScript(workingDirectory, Settings.Default.PythonFile, PythonArgs, envvars:envvars);
 
                 // Passes the static lists themselves, not copies, so the next run clears the
                 // result the caller holds.

@@ -52,7 +52,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
 
         // Public Methods
 
-        public void MapValues(ScheduleUnitsType sut, TabType tt, string value, bool isCompareValue)
+        public void MapValues(ScheduleUnitsType sut, TabType tt, string value, bool isCompareValue = false)
         {
             _scheduleUnitsType = sut;
             _tabType = tt;

@@ -81,13 +81,15 @@ namespace MELTEBEX.BEopt.BEoptCommon
         /// Runs to completion and returns true only for exit code 0. Fill StdOutHandlers and
         /// ErrOutHandlers before calling, because they are attached only before Start.
         /// </summary>
-        public Boolean RunMultiOutputScript(string workingDir, string procName, string procArgs, bool showWindow)
+        public Boolean RunMultiOutputScript(string workingDir, string procName, string procArgs, bool showWindow = false, IDictionary<string, string> envvars = null)
         {
             Boolean bReturnValue=false;
             try
             {
                 stdOutString = "";
                 this._theProcess = new RunProc(workingDir, procName, procArgs, showWindow);
+                if (envvars != null)
+                    foreach (var v in envvars) _theProcess.StartInfo.EnvironmentVariables[v.Key] = v.Value;
                 IsRunning = true;
                 foreach (DataReceivedEventHandler dataReceivedEventMethod in this._stdOutHandlers)
                 {

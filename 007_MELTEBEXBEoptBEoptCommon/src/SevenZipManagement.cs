@@ -31,10 +31,10 @@ namespace MELTEBEX.BEopt.BEoptCommon
         {
             try
             {
-                _sr.errOutHandlers.Clear();
-                _sr.errOutHandlers.Add(multiStdErrEvent);
+                _sr.ErrOutHandlers.Clear();
+                _sr.ErrOutHandlers.Add(multiStdErrEvent);
                 //run the process
-                _sr.stdOutHandlers.Clear(); 
+                _sr.StdOutHandlers.Clear(); 
                 // Command "e" extracts without folder paths, and -aoa overwrites existing files
                 // without prompting.
                 string sCmdArgs = "e " + '"' + filename + '"' + " -o" + '"' + outdir + '"' + " -aoa";  //remember the "-" infront of the "o" specifies the directory, but no space seperates the "-" from the absolute path
@@ -44,7 +44,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
                     // contains spaces.
                     sCmdArgs += " " + filter;
                 }
-                _sr.runMultiOutputScript(ApplicationInfo.StartupPath, Settings.Default.SevenZipExe, sCmdArgs);
+                _sr.RunMultiOutputScript(ApplicationInfo.StartupPath, Settings.Default.SevenZipExe, sCmdArgs);
 
             }
             catch (Exception e)
@@ -65,13 +65,13 @@ namespace MELTEBEX.BEopt.BEoptCommon
         {
             try
             {
-                _sr.errOutHandlers.Clear();
-                _sr.errOutHandlers.Add(multiStdErrEvent);
+                _sr.ErrOutHandlers.Clear();
+                _sr.ErrOutHandlers.Add(multiStdErrEvent);
                 //run the process
-                _sr.stdOutHandlers.Clear(); 
+                _sr.StdOutHandlers.Clear(); 
                 // Command "a" adds to the archive, or creates it; -mx=3 sets compression level 3.
                 string sCmdArgs = "a -mx=3 " + '"' + filename + '"' + " " + '"' + filetoadd + '"';
-                _sr.runMultiOutputScript(ApplicationInfo.StartupPath, Settings.Default.SevenZipExe, sCmdArgs);
+                _sr.RunMultiOutputScript(ApplicationInfo.StartupPath, Settings.Default.SevenZipExe, sCmdArgs);
             }
             catch (Exception e)
             {
@@ -89,19 +89,19 @@ namespace MELTEBEX.BEopt.BEoptCommon
         {
             try
             {
-                _sr.errOutHandlers.Clear();
-                _sr.errOutHandlers.Add(multiStdErrEvent);
+                _sr.ErrOutHandlers.Clear();
+                _sr.ErrOutHandlers.Add(multiStdErrEvent);
                 //run the process
-                _sr.stdOutHandlers.Clear(); 
+                _sr.StdOutHandlers.Clear(); 
                 // Only the list command reads stdout; the other commands clear the stdout handlers
                 // and never add one.
-                _sr.stdOutHandlers.Add(multiStdOutEvent);
+                _sr.StdOutHandlers.Add(multiStdOutEvent);
                 // The list and the header flag are reset before each run because they are static
                 // and shared across calls.
                 _filelist.Clear();
                 _startList = false;
                 string sCmdArgs = "l " + '"' + FileToList + '"';
-                _sr.runMultiOutputScript(ApplicationInfo.StartupPath, Settings.Default.SevenZipExe, sCmdArgs);
+                _sr.RunMultiOutputScript(ApplicationInfo.StartupPath, Settings.Default.SevenZipExe, sCmdArgs);
                 // Returns the shared static list itself, so a later ListFiles call clears the
                 // contents the caller is holding.
                 return _filelist;

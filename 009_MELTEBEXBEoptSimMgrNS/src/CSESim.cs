@@ -337,7 +337,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                     #endregion
 
                     // Set the delegate sim error handler
-                    sr.exitDelegate = onProcessExit;
+                    sr.ExitDelegate = onProcessExit;
 
                     #region Clean up
                     if (!Cleanup())
@@ -398,12 +398,12 @@ namespace MELTEBEX.BEopt.SimMgrNS
                         continue;
 
                     #region Alter the engine runner for the compute nodes...
-                    simRunner.stdOutHandlers.Clear();
+                    simRunner.StdOutHandlers.Clear();
 
-                    simRunner.errOutHandlers.Clear();
-                    simRunner.errOutHandlers.Add(multiErrOutEvent);
+                    simRunner.ErrOutHandlers.Clear();
+                    simRunner.ErrOutHandlers.Add(multiErrOutEvent);
 
-                    simRunner.exitDelegate = onSimProcessExit;
+                    simRunner.ExitDelegate = onSimProcessExit;
                     #endregion
 
                     // The run goes through cmd /C from the Projects directory, passing the
@@ -426,7 +426,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                     #region Make sure that the simulation executes fine.
                     // An engine failure is logged but not skipped. Post-processing still runs, and
                     // the missing output file then leads to the error-file check below.
-                    if (Sim.dying || !simRunner.runMultiOutputScript(
+                    if (Sim.dying || !simRunner.RunMultiOutputScript(
                         Path.Combine(_binDir, ProjectsSubDir), @"cmd", args, false))
                     {
                         if (Sim.dying)

@@ -280,7 +280,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                     {
                         stateEventHandler(this, args);
                     }
-                    sr.exitDelegate = new processExitDelegate(onProcessExit);
+                    sr.ExitDelegate = new processExitDelegate(onProcessExit);
 
                     // Cleanup runs before PreProcess so outputs left from an earlier building in
                     // Outputs cannot be mistaken for this one's. It needs bldgdescName, which was
@@ -349,10 +349,10 @@ namespace MELTEBEX.BEopt.SimMgrNS
 					string wthr = Path.GetFileNameWithoutExtension(weatherFileName);
 
 
-                    simRunner.stdOutHandlers.Clear();
-                    simRunner.errOutHandlers.Clear();
-                    simRunner.errOutHandlers.Add(new DataReceivedEventHandler(this.multiErrOutEvent));
-                    simRunner.exitDelegate = new processExitDelegate(onSimProcessExit);
+                    simRunner.StdOutHandlers.Clear();
+                    simRunner.ErrOutHandlers.Clear();
+                    simRunner.ErrOutHandlers.Add(new DataReceivedEventHandler(this.multiErrOutEvent));
+                    simRunner.ExitDelegate = new processExitDelegate(onSimProcessExit);
 
                     args = new SimStatusEventArgs(Path.GetFileName(bldgdescName), CommonEnums.SimulationStatus.running, simType.ToString(), simJobDirectory, null);
                     if (stateEventHandler != null)
@@ -377,7 +377,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                     
                     // A failed run is only logged. Processing continues so that renaming and the
                     // error-file check can still report what the engine wrote.
-                    if (dying || !simRunner.runMultiOutputScript(_binDir, cmd, args_run, false, envvars))
+                    if (dying || !simRunner.RunMultiOutputScript(_binDir, cmd, args_run, false, envvars))
                     {
                         if (dying) return;
 
@@ -837,7 +837,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
 
                     // This is the ScriptRunner field, not the local reader above. Its exit
                     // delegate was set in RunSim.
-                    ret = sr.runMultiOutputScript(Path.Combine(_binDir, exent_dir), cmd, args, false, envvars);
+                    ret = sr.RunMultiOutputScript(Path.Combine(_binDir, exent_dir), cmd, args, false, envvars);
                     if (!ret)
                     {
                         _logmsg = "Error creating NEWTH.TMP file.";

@@ -68,11 +68,11 @@ namespace MELTEBEX.BEopt.SimMgrNS
                 _jobGuid = _debugJobGuid;
 
                 _sr = new ScriptRunner();
-                _sr.stdOutHandlers.Clear();
-                _sr.stdOutHandlers.Add(new DataReceivedEventHandler(multiStdOutEvent));
+                _sr.StdOutHandlers.Clear();
+                _sr.StdOutHandlers.Add(new DataReceivedEventHandler(multiStdOutEvent));
 
-                _sr.errOutHandlers.Clear();
-                _sr.errOutHandlers.Add(new DataReceivedEventHandler(multiErrorOutEvent));
+                _sr.ErrOutHandlers.Clear();
+                _sr.ErrOutHandlers.Add(new DataReceivedEventHandler(multiErrorOutEvent));
             }
             catch (Exception ex)
             {
@@ -343,7 +343,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
 
                 envVars[_evkey] = _evval;
 
-                bool success = _sr.runMultiOutputScript(exeDir, BEoptCommon.Properties.Settings.Default.PythonFile, args, false, envVars);
+                bool success = _sr.RunMultiOutputScript(exeDir, BEoptCommon.Properties.Settings.Default.PythonFile, args, false, envVars);
 
                 if (!success)
                 {

@@ -178,7 +178,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                     if (stateEventHandler != null)
                         stateEventHandler(this, e);
 
-                    sr.exitDelegate = new processExitDelegate(onProcessExit);
+                    sr.ExitDelegate = new processExitDelegate(onProcessExit);
                     // Clears the previous building's leftovers before preprocessing; a false
                     // result is treated as fatal to this thread.
                     if (Cleanup() == false)
@@ -251,10 +251,10 @@ namespace MELTEBEX.BEopt.SimMgrNS
 
                     // Handlers are cleared on each pass because simRunner is reused across
                     // buildings; without this they would pile up and fire more than once.
-                    simRunner.stdOutHandlers.Clear();
-                    simRunner.errOutHandlers.Clear();
-                    simRunner.errOutHandlers.Add(new DataReceivedEventHandler(multiErrOutEvent));
-                    simRunner.exitDelegate = new processExitDelegate(onSimProcessExit);
+                    simRunner.StdOutHandlers.Clear();
+                    simRunner.ErrOutHandlers.Clear();
+                    simRunner.ErrOutHandlers.Add(new DataReceivedEventHandler(multiErrOutEvent));
+                    simRunner.ExitDelegate = new processExitDelegate(onSimProcessExit);
 
                     // Replaces every "inputs" in the full path, so a bin folder path containing
                     // that word would change as well.
@@ -267,7 +267,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                         stateEventHandler(this, e);
 
                     log("SimMgrLogger", LogLevel.Trace, "Start Simulation.");
-                    if (dying || !(simRunner.runMultiOutputScript(_binDir, "cmd", cmdLineArgsToBatFile, false)))
+                    if (dying || !(simRunner.RunMultiOutputScript(_binDir, "cmd", cmdLineArgsToBatFile, false)))
                     {
                         // A failed run is only logged; post-processing still runs and decides
                         // whether the building fails.

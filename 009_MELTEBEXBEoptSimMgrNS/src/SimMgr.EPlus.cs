@@ -381,7 +381,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                     ssea = new SimStatusEventArgs(Path.GetFileName(bldgdescName), CommonEnums.SimulationStatus.Waiting, simType.ToString(), this.simJobDirectory);
                     if (stateEventHandler != null) stateEventHandler.Invoke(this, ssea);
 
-                    sr.exitDelegate = new processExitDelegate(onProcessExit);
+                    sr.ExitDelegate = new processExitDelegate(onProcessExit);
 
                     // cleanup files from last run (if this run had crashed)
                     if (!Cleanup())
@@ -442,10 +442,10 @@ namespace MELTEBEX.BEopt.SimMgrNS
 
                     // Handlers are cleared each time because the runner object is reused across
                     // buildings; otherwise they would pile up.
-                    simRunner.stdOutHandlers.Clear();
-                    simRunner.errOutHandlers.Clear();
-                    simRunner.errOutHandlers.Add(new DataReceivedEventHandler(multiErrOutEvent));
-                    simRunner.exitDelegate = new processExitDelegate(onSimProcessExit);
+                    simRunner.StdOutHandlers.Clear();
+                    simRunner.ErrOutHandlers.Clear();
+                    simRunner.ErrOutHandlers.Add(new DataReceivedEventHandler(multiErrOutEvent));
+                    simRunner.ExitDelegate = new processExitDelegate(onSimProcessExit);
 
                     ssea = new SimStatusEventArgs(Path.GetFileName(this.bldgdescName), CommonEnums.SimulationStatus.RunningTranslation, simType.ToString(), this.simJobDirectory);
                     if (stateEventHandler != null) stateEventHandler.Invoke(this, ssea);
@@ -480,7 +480,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
 
                     // A failed launch is only logged. Post-processing and the error-file check
                     // still run, so the engine's error messages can be reported.
-                    if (dying || !simRunner.runMultiOutputScript(_binDir, strCMD, strARG, false, outvars))
+                    if (dying || !simRunner.RunMultiOutputScript(_binDir, strCMD, strARG, false, outvars))
                     {
                         if (dying) return;
                         _logmsg = "Failure running E+ simulation. " + this.simEngineInputFile;

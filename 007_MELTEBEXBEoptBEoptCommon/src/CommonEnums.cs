@@ -1,0 +1,53 @@
+namespace MELTEBEX.BEopt.BEoptCommon
+{
+    /// <summary>
+    /// The enumerations shared by the parts. Where the parts use two names for one value, the
+    /// second name is an alias of the first.
+    /// </summary>
+    public class CommonEnums
+    {
+        public enum EnumCostEnergyMetric
+        {
+            SourceEnergyUseAbs, SourceEnergySavingsAbs, SourceEnergySavingsPercent,
+            SiteEnergyUseAbs, SiteEnergySavingsAbs, SiteEnergySavingsPercent,
+            CO2UseAbs, CO2SavingsAbs, CO2SavingsPercent,
+            AnnualizedCosts, NetPresentValue, LifeCycleCost, SimplePayback, ModifiedPayback,
+            InternalRateOfReturn, ModifiedInternalRateOfReturn, LevelizedCostOfEnergySource, TEDI,
+            Energy, Cost, Loads,
+            NPV = NetPresentValue
+        }
+
+        public enum SimulationStatus
+        {
+            idle, Waiting, INIT, Starting, SUBMITTING_JOB, STARTING_INSTANCES, RunningTranslation,
+            Running, SIMULATING, RETRIEVING_RESULTS, SHUTTING_DOWN, POST_PROCESSED, Complete, FINISHED,
+            Success, Successful, failed
+        }
+
+        public enum RunMgrState { Idle, Running, Paused, UserStopping, Cancelling, Aborting, Stopped, analysis_done_post_processing, Done }
+
+        public enum EnumIncentiveType { Fixed, Percent, Capacity, Performance, Recurring, PerKWh, Percentage = Percent }
+
+        public enum EnumIncentiveEntity { Federal, State, Utility, Local }
+
+        public enum EnumIncentiveTierMinType { kW, MinPVCapacity, MinPVEfficiency }
+
+        public enum EnumToNextTier { Resume, Scale, Subtract }
+
+        public enum EnumOptionsMetric { InitialCost, PresentValue, IncrCapCost, TEDI, NPV = PresentValue }
+
+        public enum DemandResponseSignalType { AvgDailyTemp, MaxDailyTemp, AvgDailyTDV, MaxDailyTDV }
+
+        public enum DemandResponseDayType { Any, Weekday, Weekend }
+
+        public enum ClickTypeEnum { Single, Double, DoubleClick = Double }
+    }
+
+    public enum VersionComparisonEnum { Match, Upgradable, Incompatible, InvalidFile }
+
+    public enum SQLiteDataType { TEXT, INTEGER, REAL, BLOB }
+
+    public enum ScheduleUnitsType { Generic, Temperature, OnOff, Battery, VSHPPowerRatio }
+
+    public delegate void processExitDelegate();
+}

@@ -6,7 +6,7 @@ namespace AxwxDViewActiveXLib
   /// </summary>
   [System.Windows.Forms.AxHost.ClsidAttribute("{0a3636e1-0967-4423-931e-c03ac0ec8694}")]
   [System.ComponentModel.DesignTimeVisible(true)]
-  public class AxwxDViewActiveX : System.Windows.Forms.AxHost
+  public class AxwxDViewActiveX : wxDViewActiveXLib.OcxHost
   {
     
     /// <summary>
@@ -23,7 +23,7 @@ namespace AxwxDViewActiveXLib
     {
             // AxHost's about-box verb routes here, so it throws too when the control is not
             // attached.
-            this.SetAboutBoxDelegate(new System.Windows.Forms.AxHost.AboutBoxDelegate(this.AboutBox));
+            this.SetAboutBoxDelegate(this.AboutBox);
     }
 
     public virtual void AboutBox()

@@ -30,7 +30,7 @@ internal sealed partial class _DwxDViewActiveXEvents_EventProvider : wxDViewActi
     {
                 // Runs the cleanup directly; SuppressFinalize then keeps the runtime from
                 // finalizing this object a second time.
-                this.Finalize();
+                this.Release();
                 System.GC.SuppressFinalize(this);
     }
 

@@ -43,7 +43,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
         public enum ClickTypeEnum { Single, Double, DoubleClick = Double }
     }
 
-    public enum VersionComparisonEnum { Match, Upgradable, Incompatible, InvalidFile }
+    public enum VersionComparisonEnum { Match, Upgradable, Incompatible, InvalidFile, isEqual = Match, isLess = Upgradable, NotCompatible = Incompatible }
 
     public enum SQLiteDataType { TEXT, INTEGER, REAL, BLOB }
 

@@ -326,7 +326,7 @@ namespace MELTEBEX.BEopt.BEoptCommon.Properties {
         }
 
         [global::System.Configuration.UserScopedSettingAttribute()]
-        [global::System.Configuration.DefaultSettingValueAttribute("Data Source={0};Version=3;")]
+        [global::System.Configuration.DefaultSettingValueAttribute("Data Source={0};Version=3;BinaryGUID=False;")]
         public string LibraryDBConnection {
             get {
                 return ((string)(this["LibraryDBConnection"]));
@@ -458,7 +458,7 @@ namespace MELTEBEX.BEopt.BEoptCommon.Properties {
         }
 
         [global::System.Configuration.UserScopedSettingAttribute()]
-        [global::System.Configuration.DefaultSettingValueAttribute("Data Source={0};Version=3;")]
+        [global::System.Configuration.DefaultSettingValueAttribute("Data Source={0};Version=3;BinaryGUID=False;")]
         public string ProjectDBConnection {
             get {
                 return ((string)(this["ProjectDBConnection"]));

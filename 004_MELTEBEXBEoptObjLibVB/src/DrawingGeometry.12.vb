@@ -278,7 +278,7 @@ Private Sub RenderObject_GetSurfacesRoofs()
                 End If
 
                 'Separate out adjacent surfaces at sloped ceiling/roof
-                If .stories(.Surfaces(i).SurfaceLevel).RoofType = Story.RoofTypeEnum.Gable Then 'Need to split this surface up into two separate surfaces
+                If .stories(.Surfaces(i).SurfaceLevel).RoofType = Story.RoofTypeNum.Gable Then 'Need to split this surface up into two separate surfaces
                     RenderObject_RoofApplyGableLogic(CurrNumSrf, PolyOuterPointRoof)
                 End If
 
@@ -396,7 +396,7 @@ Private Sub RenderObject_GableSplitSurfacesByInteriorSpaces()
     Do
         FoundIntersect1 = False
         For i = 0 To NumSurfaces - 1
-            If Surfaces(i).SurfaceType = Surface.SurfaceTypeEnum.RoofGable AndAlso
+            If Surfaces(i).SurfaceType = Surface.SurfaceTypeEnum.Wall AndAlso
                Surfaces(i).IsGable Then 'Get gable surface
                 ' Vertices 0 and 1 are taken as the gable's bottom edge.
                 GableEdge(0) = VertexToRoofPoint(Surfaces(i).Vertices(0))

@@ -15,12 +15,11 @@ Partial Public Class DrawingGeometry
         iX = GetXgridCellNumFromPosFeet(TestPoint.x)
         iY = GetYgridCellNumFromPosFeet(TestPoint.y)
 
-        ' Cells with no FloorSpace surface on this level report NoSpace rather than a space
-        ' number.
+        ' Cells with no FloorSpace surface on this level are outside.
         If SurfaceNumForFloorWithCell(Surface.SurfaceTypeEnum.FloorSpace, LevelNum, iX, iY) <> -1 Then
             Return GetMultiSpaceBelow(LevelNum, iX, iY)
         Else
-            Return Space.SpaceTypeEnum.NoSpace
+            Return Space.SpaceTypeEnum.Outside
         End If
     End Function
 
@@ -253,7 +252,7 @@ Partial Public Class DrawingGeometry
                     If j > Me.NumSurfaces - 1 Then
                         Exit For
                     End If
-                    If Surfaces(j).SurfaceLevel = RoofSurface.SurfaceLevel AndAlso Surfaces(j).SurfaceType = Surface.SurfaceTypeEnum.WallPartition Then
+                    If Surfaces(j).SurfaceLevel = RoofSurface.SurfaceLevel AndAlso Surfaces(j).SurfaceType = Surface.SurfaceTypeEnum.Wall Then
                         If spaces(Surfaces(j).SpaceInterior).IsUnderRoof OrElse Surfaces(j).TempWallCathedralInterior OrElse Surfaces(j).TempWallCathedralExterior Then
                             'The surface shares the space, so it's within the roof and needs to be processed
                             If spaces(Surfaces(j).SpaceExterior).SpaceType = Space.SpaceTypeEnum.Outside AndAlso Not Surfaces(j).IsGable Then

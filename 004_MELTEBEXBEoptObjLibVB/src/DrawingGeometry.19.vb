@@ -236,7 +236,7 @@ Partial Public Class DrawingGeometry
 
         For i = StartingRoofNum To NumSurfaces() - 1
             With Surfaces(i)
-                For j = 0 To .NumVertices() - 1
+                For j = 0 To .NumVertices - 1
                     'Check if a point is already added
                     PointFoundInVertices = False
                     For ii = 1 To UBound(UniqueVertices)

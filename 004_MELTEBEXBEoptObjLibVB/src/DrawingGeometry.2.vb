@@ -139,13 +139,13 @@ Partial Public Class DrawingGeometry
     ''' starts empty.
     ''' </summary>
     Private Sub InitializeStories()
-        stories.Add(New Story(False, Story.StoryTypeEnum.Attic, Nothing, Story.RoofTypeNum.Gable, Nothing, Story.RoofStructureType.TrussCantilever))
-        stories.Add(New Story(True, Story.StoryTypeEnum.MainOrFirst, Nothing, Story.RoofTypeNum.Gable, Nothing, Story.RoofStructureType.TrussCantilever))
-        stories.Add(New Story(True, Story.StoryTypeEnum.Basement, 8, Story.RoofTypeNum.Gable, Nothing, Story.RoofStructureType.TrussCantilever))
-        stories.Add(New Story(False, Story.StoryTypeEnum.Second, 8, Story.RoofTypeNum.Gable, 0.5, Story.RoofStructureType.TrussCantilever))
-        stories.Add(New Story(False, Story.StoryTypeEnum.Third, 8, Story.RoofTypeNum.Gable, 0.5, Story.RoofStructureType.TrussCantilever))
-        stories.Add(New Story(False, Story.StoryTypeEnum.Fourth, 8, Story.RoofTypeNum.Gable, 0.5, Story.RoofStructureType.TrussCantilever))
-        stories.Add(New Story(False, Story.StoryTypeEnum.Fifth, Nothing, Story.RoofTypeNum.Gable, Nothing, Story.RoofStructureType.TrussCantilever))
+        stories.Add(New Story(False, Nothing, Nothing, Story.RoofTypeNum.Gable, Nothing, Story.RoofStructureType.TrussCantilever))
+        stories.Add(New Story(True, Story.StoryTypeEnum.Foundation, Nothing, Story.RoofTypeNum.Gable, Nothing, Story.RoofStructureType.TrussCantilever))
+        stories.Add(New Story(True, Story.StoryTypeEnum.First, 8, Story.RoofTypeNum.Gable, Nothing, Story.RoofStructureType.TrussCantilever))
+        stories.Add(New Story(False, Story.StoryTypeEnum.Second, 8, Story.RoofTypeNum.Gable, 0.5F, Story.RoofStructureType.TrussCantilever))
+        stories.Add(New Story(False, Story.StoryTypeEnum.Third, 8, Story.RoofTypeNum.Gable, 0.5F, Story.RoofStructureType.TrussCantilever))
+        stories.Add(New Story(False, Story.StoryTypeEnum.Fourth, 8, Story.RoofTypeNum.Gable, 0.5F, Story.RoofStructureType.TrussCantilever))
+        stories.Add(New Story(False, Story.StoryTypeEnum.Roof, Nothing, Story.RoofTypeNum.Gable, Nothing, Story.RoofStructureType.TrussCantilever))
 
     End Sub
 

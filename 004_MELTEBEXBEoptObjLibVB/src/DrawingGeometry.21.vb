@@ -18,11 +18,11 @@ Partial Public Class DrawingGeometry
                     For VertexNum = 0 To .NumVertices - 1
                         'get the dimension of the roof or gable (side) that needs a vertex
                         XYdist = 0
-                        ' Front and slab-interior roofs slope along y, others along x. z is the z
+                        ' Front and back roofs slope along y, others along x. z is the z
                         ' of vertex 0 plus distance × pitch, rounded to 3 decimals; a vertex 12
                         ' from vertex 0 at pitch 0.5 sits 6 higher.
                         If .SurfaceType = Surface.SurfaceTypeEnum.Roof Then
-                            If .SurfaceAzimuth = Surface.WallAz.azSlabInterior OrElse .SurfaceAzimuth = Surface.WallAz.AzFront Then
+                            If .SurfaceAzimuth = Surface.WallAz.AzBack OrElse .SurfaceAzimuth = Surface.WallAz.AzFront Then
                                 XYdist = Abs(.Vertices(VertexNum).y - .Vertices(0).y)
                             Else
                                 XYdist = Abs(.Vertices(VertexNum).x - .Vertices(0).x)
@@ -31,7 +31,7 @@ Partial Public Class DrawingGeometry
                             ' On a gable only vertex 2 is lifted. Every other gable vertex gets
                             ' distance 0 and so takes the z of vertex 0. The distance runs across
                             ' the wall: along x for front-facing walls, along y otherwise.
-                            If .SurfaceAzimuth = Surface.WallAz.azSlabInterior OrElse .SurfaceAzimuth = Surface.WallAz.AzFront Then
+                            If .SurfaceAzimuth = Surface.WallAz.AzBack OrElse .SurfaceAzimuth = Surface.WallAz.AzFront Then
                                 'is length
                                 XYdist = Abs(.Vertices(VertexNum).x - .Vertices(0).x)
                             Else 'is width
@@ -143,7 +143,7 @@ Partial Public Class DrawingGeometry
             For SurfaceNum = 0 To NumSurfaces - 1
                 With Surfaces(SurfaceNum)
                     If stories(.SurfaceLevel).RoofPitch.HasValue Then
-                        If stories(.SurfaceLevel).RoofStructure = Story.RoofStructureTypeEnum.Cantilevered Then
+                        If stories(.SurfaceLevel).RoofStructure = Story.RoofStructureType.TrussCantilever Then
                             ' The roof rises by the slope over the eave depth. Depth 2 at pitch
                             ' 0.5 raises it by 1, so the plane extended 2 outward comes back down
                             ' to the original height.

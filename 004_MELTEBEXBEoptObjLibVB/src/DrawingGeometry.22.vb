@@ -196,7 +196,7 @@ Partial Public Class DrawingGeometry
 
                 ' Only level-1 simulation walls are measured, and their base is taken from
                 ' vertices 0 and 1 alone.
-                If (Surfaces(WallNumSurface).SurfaceLevel <> 1) OrElse (Surfaces(WallNumSurface).SurfaceType <> Surface.SurfaceTypeEnum.WallSim) Then Continue For
+                If (Surfaces(WallNumSurface).SurfaceLevel <> 1) OrElse (Surfaces(WallNumSurface).SurfaceType <> Surface.SurfaceTypeEnum.Wall) Then Continue For
 
                 TestLine(0).X = CSng(Surfaces(WallNumSurface).Vertices(0).x)
                 TestLine(0).Y = CSng(Surfaces(WallNumSurface).Vertices(0).y)

@@ -18,8 +18,8 @@ Partial Public Class DrawingGeometry
             For LevelNum As Short = 1 To 6
                 For X As Integer = 0 To NumGridCells.X
                     For Y As Integer = 0 To NumGridCells.Y
-                        ' Cells holding a Temp space are left out of the undo set.
-                        If spaces(GridSpaceNumStored(LevelNum, X, Y)).SpaceType <> SpaceType.Temp Then 'Include changed spaces only
+                        ' Empty cells are left out of the undo set.
+                        If spaces(GridSpaceNumStored(LevelNum, X, Y)).SpaceType <> Space.SpaceTypeEnum.EraseSpace Then 'Include changed spaces only
                             Cells.Add(New UndoRedoCell(New Point(X, Y), LevelNum, GridSpaceNumStored(LevelNum, X, Y)))
                         End If
                     Next

@@ -135,7 +135,7 @@ Partial Public Class DrawingGeometry
             'walls
             ReDim bldgObj.geometry(0).walls(NumSurfaces)
             For i = 0 To NumSurfaces - 1
-                If rSurfacesTmp(i).SurfaceType = Surface.SurfaceTypeEnum.WallExt Then
+                If rSurfacesTmp(i).SurfaceType = Surface.SurfaceTypeEnum.Wall Then
                     'space_ext_id, space_int_id
                     bldgObj.geometry(0).walls(i) = New bldgdescGeometryWall With {
                         .space_ext_id = CurrentSpaceTypeDict.Item(spaces(rSurfacesTmp(i).SpaceExterior).SpaceType),
@@ -258,7 +258,7 @@ Partial Public Class DrawingGeometry
                         bldgObj.geometry(0).roofs(i).structure = bldgdescGeometryRoofStructure.trusscantilever
                     End If
                     bldgObj.geometry(0).roofs(i).structureSpecified = True
-                    If stories(rSurfacesTmp(i).SurfaceLevel).RoofType = Story.RoofTypeEnum.Gable Then
+                    If stories(rSurfacesTmp(i).SurfaceLevel).RoofType = Story.RoofTypeNum.Gable Then
                         bldgObj.geometry(0).roofs(i).roof_type = bldgdescGeometryRoofRoof_type.gable
                     Else
                         bldgObj.geometry(0).roofs(i).roof_type = bldgdescGeometryRoofRoof_type.hip

@@ -318,13 +318,6 @@ Partial Public Class DrawingGeometry
         Next
     End Sub
 
-    Private Enum WalkDir
-        WalkingLeft
-        WalkingRight
-        WalkingUp
-        WalkingDown
-    End Enum
-
     ''' <summary>
     ''' Steps one cell from (WalkCellX, WalkCellY) in WalkDirection only if the neighbour passes
     ''' every enabled continuity check. The cell is updated through ByRef only on success. LevelNum

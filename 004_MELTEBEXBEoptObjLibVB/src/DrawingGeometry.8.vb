@@ -166,9 +166,9 @@ Partial Public Class DrawingGeometry
         End If
         IsNextToFloorOnlyExt = spaces(ReturnExteriorSpace).IsFloorOnly
         If spaces(ReturnExteriorSpace).IsMultiSpace Then ReturnExteriorSpace = GetMultiSpaceBelow(LevelNum, CellX, CellY)
-        ' This test runs on the replaced number. ExtInd neighbours become a fixed space number: 19
+        ' This test runs on the replaced number. Empty neighbours become a fixed space number: 19
         ' on level 1 and 20 above it.
-        If spaces(ReturnExteriorSpace).SpaceType = DBSpaceType.ExtInd Then
+        If spaces(ReturnExteriorSpace).SpaceType = Space.SpaceTypeEnum.EraseSpace Then
             If LevelNum = 1 Then ReturnExteriorSpace = 19 Else ReturnExteriorSpace = 20
         End If
 
@@ -223,7 +223,7 @@ Partial Public Class DrawingGeometry
                 End If
                 'Correct eave for roof elevation
                 Dim DistToSpace As Double
-                If stories(Surfaces(SurfaceNum).SurfaceLevel).RoofStructure <> DefsVB.DBRoofStructure.Cantilever Then
+                If stories(Surfaces(SurfaceNum).SurfaceLevel).RoofStructure <> Story.RoofStructureType.TrussCantilever Then
                     Dim RoofPitchAngle As Double = Math.Atan(stories(Surfaces(SurfaceNum).SurfaceLevel).RoofPitch)
                     Dim zDist As Double = GetRoofOffsetForNonCantileverRoof(Surfaces(SurfaceNum).SurfaceLevel)
                     Dim Hyp As Double = EavesDepth 'hypoteneuse
@@ -397,7 +397,7 @@ Partial Public Class DrawingGeometry
         ' The soffit must come directly after the eave, because its vertex count is read from
         ' Surfaces(NumSurfaces - 1). Its corners are written in reverse EaveVertices order, all at
         ' corner 1's lowered z, so the surface is flat.
-        If stories(LevelNum).RoofStructure = DefsVB.DBRoofStructure.Cantilever Then
+        If stories(LevelNum).RoofStructure = Story.RoofStructureType.TrussCantilever Then
             'Add a straight soffit
             Surfaces.Resize(NumSurfaces + 1, True)
             If Not PointOfIntersectionExists Then
@@ -475,7 +475,7 @@ Partial Public Class DrawingGeometry
         Array.Copy(Vertices, Surfaces(NumSurfaces).Vertices, Vertices.Length)
         Surfaces(NumSurfaces).SurfaceLevel = LevelNum
         Surfaces(NumSurfaces).SpaceBelow = BelowSpace
-        ' This is the same fixed space number that GetExteriorSpace gives to ExtInd neighbours
+        ' This is the same fixed space number that GetExteriorSpace gives to empty neighbours
         ' above level 1.
         Surfaces(NumSurfaces).SpaceAbove = 20
         Surfaces(NumSurfaces).SurfaceAzimuth = Azimuth

@@ -230,9 +230,9 @@ Partial Public Class DrawingGeometry
            ' 2.
            Dim DoorWidth As Single = Me.DoorAreaSqft / DoorHeight
            Dim StartLevel As Story.StoryTypeEnum
-           ' Stories are searched from First through CrawlTwoFoot in enum order, each with the
+           ' Stories are searched from First through Fourth in enum order, each with the
            ' same orientation order; the first match wins.
-           For StartLevel = Story.StoryTypeEnum.First To Story.StoryTypeEnum.CrawlTwoFoot
+           For StartLevel = Story.StoryTypeEnum.First To Story.StoryTypeEnum.Fourth
                For Each Orientation As Integer In orientations
                    If SecondWall = -1 Then
                        SecondWall = GetWallForDoor(Space.SpaceTypeEnum.Living, DoorWidth + 2, StartLevel, , Orientation)

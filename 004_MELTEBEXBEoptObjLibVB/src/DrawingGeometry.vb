@@ -125,7 +125,7 @@ Public Partial Class DrawingGeometry
                    ByVal pierbeamHeight As Single, ByVal spacesDrawn As String, ByVal zoomScale As Int32, ByVal scrollHoriz As Int32, ByVal scrollVert As Int32,
                    ByVal renderRotateVertical As Single, ByVal renderRotateZ As Single, ByVal renderZoomFactor As Single,
                    ByVal numBeds As Int32, ByVal numBaths As Int32, ByVal numOccupants As Int32?,
-                   ByVal _isNew As Boolean)
+                   Optional ByVal _isNew As Boolean = False)
         ' This runs first because it creates the spaces list that SetSpaceStrings looks up
         ' characters in, and the stories list its early exit checks.
         Me.New(newID, _isNew)

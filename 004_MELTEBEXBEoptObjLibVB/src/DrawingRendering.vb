@@ -568,7 +568,7 @@ Public Class DrawingRendering
         ' geometry already in the colour and depth buffers. The pier-beam walls' alpha of 0.4 and
         ' the glass alpha of 0.7 only take effect from here on.
         GL.Enable(EnableCap.Blend)
-        GL.BlendFunc(BlendingFactor.SrcAlpha, BlendingFactor.OneMinusSrcAlpha)
+        GL.BlendFunc(BlendingFactorSrc.SrcAlpha, BlendingFactorDest.OneMinusSrcAlpha)
 
         'Glass
         GL.CallList(BuildingGlass)

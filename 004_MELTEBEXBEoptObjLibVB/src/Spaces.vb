@@ -122,6 +122,9 @@ Public Class Space
         Outside = 20
         Roof = 21
         MultipleSpaces = 22
+        None = 0
+        NA = 0
+        Undefined = 0
     End Enum
 
 #End Region
@@ -444,8 +447,8 @@ End Class
 #Region "5K"
 
 ''' <summary>
-''' EdgeType is a roof edge between two points, Pt(0) and Pt(1). Any other index throws
-''' IndexOutOfRangeException.
+''' EdgeType is a roof edge between two points, Item(0) and Item(1), also read as Vertex(0) and
+''' Vertex(1). Any other index throws IndexOutOfRangeException.
 ''' </summary>
 Public Class EdgeType
     Public Sub New()
@@ -460,7 +463,15 @@ Public Class EdgeType
     ''' The setter stores the given RoofPoint itself, so later changes to that point show in the
     ''' edge. SetPt works the same way.
     ''' </summary>
-    Default Public Property Pt(ByVal index As Integer) As RoofPoint
+    Default Public Property Item(ByVal index As Integer) As RoofPoint
+        Get
+            Return _Pt(index)
+        End Get
+        Set(ByVal value As RoofPoint)
+            _Pt(index) = value
+        End Set
+    End Property
+    Public Property Vertex(ByVal index As Integer) As RoofPoint
         Get
             Return _Pt(index)
         End Get
@@ -474,10 +485,10 @@ Public Class EdgeType
     End Sub
 
     ''' <summary>
-    ''' Pt(1) is printed before Pt(0).
+    ''' Point 1 is printed before point 0.
     ''' </summary>
     Public Overrides Function ToString() As String
-        Return Pt(1).ToString & " " & Pt(0).ToString
+        Return Item(1).ToString & " " & Item(0).ToString
     End Function
 
     ''' <summary>

@@ -16,15 +16,15 @@ Public Class Story
     ''' Fields are assigned directly here, so building a story does not set IsDirty the way the
     ''' property setters do.
     ''' </summary>
-    Public Sub New(ByVal StoryID As Integer, ByVal Height As Double?, _
-                   ByVal RfType As RoofTypeNum, ByVal RfStruct As RoofStructureType, ByVal RfPitch As Double?, ByVal Type As StoryTypeEnum)
+    Public Sub New(ByVal geometryStoryId As Integer, ByVal storyHeight As Double?, _
+                   ByVal roofTypeID As RoofTypeNum, ByVal roofStructureTypeID As RoofStructureType, ByVal roofPitch As Double?, ByVal storyType As StoryTypeEnum)
 
-        MyBase.New(StoryID, "BEoptGeometryStory", False)
-        Me._StoryHeight = Height
-        Me._RoofType = RfType
-        Me._RoofStructure = RfStruct
-        Me._RoofPitch = RfPitch
-        Me._StoryType = Type
+        MyBase.New(geometryStoryId, "BEoptGeometryStory", False)
+        Me._StoryHeight = storyHeight
+        Me._RoofType = roofTypeID
+        Me._RoofStructure = roofStructureTypeID
+        Me._RoofPitch = roofPitch
+        Me._StoryType = storyType
 
     End Sub
 

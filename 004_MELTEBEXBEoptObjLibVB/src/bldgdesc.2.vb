@@ -337,19 +337,3 @@ Public Enum RoofStructureItemType
 	<System.Xml.Serialization.XmlEnumAttribute("")> _
 	Item
 End Enum
-
-''' <summary>
-''' X, y and z keep their differing case; any code that reads them uses these exact names.
-''' </summary>
-Public Structure Vertex
-    Public X As Double
-    Public y As Double
-    Public z As Double
-End Structure
-
-Public Structure PolygonType
-    ''' <summary>
-    ''' Vertices is Nothing until assigned, so a new PolygonType has no array to index or count.
-    ''' </summary>
-    Public Vertices() As Vertex
-End Structure

@@ -42,8 +42,8 @@ namespace MELTEBEX.BEopt.SimMgrConsole
 
             // Event handlers
             SimMgr mgr = SimMgr.Instance(stdOutEvent, stdErrEvent, runStateChange);
-            mgr.simStateChangeEvent += new simEventHandler(mgr_simStateChangeEvent);
-            mgr.simMgrStateChangeEvent += new simMgrEventHandler(mgr_simMgrStateChangeEvent);
+            mgr.SimStateChangeEvent += new simEventHandler(mgr_simStateChangeEvent);
+            mgr.SimMgrStateChangeEvent += new simMgrEventHandler(mgr_simMgrStateChangeEvent);
 
             // get simulation engine type
             SimEngine.SimEngineType? simEngineType = SimMgr.simEngineDirectoryToType(options.simEngineDirectory);
@@ -76,18 +76,16 @@ namespace MELTEBEX.BEopt.SimMgrConsole
 
             try
             {
-                // The three empty strings, the zero and the two flags are passed as fixed values;
-                // only the remaining arguments come from the command line.
-                mgr.Start(options.inputData, options.simEngineDirectory, options.simProjsDirectory, options.outputDataDirectory, options.PreProcessScript, options.PostProcessScript, options.numProcessors, string.Empty, string.Empty, string.Empty, 0, false, true, options.PythonPath, options.winePath, options.summaryOutput);
+                mgr.Start(options.inputData, options.simEngineDirectory, options.simProjsDirectory, options.outputDataDirectory, options.PreProcessScript, options.PostProcessScript, options.numProcessors, options.PythonPath, options.winePath, options.summaryOutput);
             }
             catch (NonFatalBEoptException e1)
             {
-                Console.WriteLine(e1.errorMessage);
+                Console.WriteLine(e1.ErrorMessage);
                 return;
             }
             catch (FatalBEoptException e1)
             {
-                Console.WriteLine(e1.errorMessage);
+                Console.WriteLine(e1.ErrorMessage);
                 return;
             }
             catch (Exception e1)
@@ -108,12 +106,12 @@ namespace MELTEBEX.BEopt.SimMgrConsole
         }
         /// <summary>
         /// Runs on every run state change; instances are shut down only when the run reaches
-        /// Complete.
+        /// FINISHED.
         /// </summary>
         static void runStateChange(RunState state)
         {
             // if sim is complete, shutdown all instances
-            if (state == RunState.Complete)
+            if (state == RunState.FINISHED)
             {
                 HPCAmazon.ShutDownInstances();
             }
@@ -125,7 +123,7 @@ namespace MELTEBEX.BEopt.SimMgrConsole
         /// </summary>
         static private void mgr_simMgrStateChangeEvent(object sender, SimMgrStatusEventArgs e)
         {
-            string d = e.simStatus.ToString();
+            string d = e.SimStatus.ToString();
             LogEventInfo lei = new LogEventInfo(LogLevel.Info, "SimMgrLogger", d);
             lei.Properties["ProcName"] = "SimMgrConsole";
             // Frame 1 is the caller of this handler, the code that raised the event, so the logged
@@ -142,9 +140,9 @@ namespace MELTEBEX.BEopt.SimMgrConsole
         /// </summary>
         static private void mgr_simStateChangeEvent(object sender, SimStatusEventArgs e)
         {
-            string d = e.fileName + " - " + e.simStatus.ToString();
+            string d = e.FileName + " - " + e.SimStatus.ToString();
             LogEventInfo lei = new LogEventInfo(LogLevel.Info, "SimMgrLogger", d);
-            lei.Properties["ProcName"] = e.processor;
+            lei.Properties["ProcName"] = e.Processor;
             string executingFuncName = new System.Diagnostics.StackTrace().GetFrame(1).GetMethod().Name;
             executingFuncName = new System.Diagnostics.StackTrace().GetFrame(1).GetMethod().ReflectedType + "." + executingFuncName;
             lei.Properties["Caller"] = executingFuncName;
@@ -197,7 +195,7 @@ namespace MELTEBEX.BEopt.SimMgrConsole
             "             --simEngineDirectory=<simulation engine dir>");
             help.AddPostOptionsLine(" * simProjsDirectory default:");
             // The help text shows the actual default project directory.
-            help.AddPostOptionsLine(" " + SimMgr.getDefaultBaseDirectory());
+            help.AddPostOptionsLine(" " + SimMgr.GetDefaultBaseDirectory());
             help.AddPostOptionsLine("");
             help.AddPostOptionsLine("");
             help.AddOptions(this);

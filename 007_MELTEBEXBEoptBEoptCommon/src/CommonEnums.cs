@@ -20,8 +20,8 @@ namespace MELTEBEX.BEopt.BEoptCommon
         public enum SimulationStatus
         {
             idle, Waiting, INIT, Starting, SUBMITTING_JOB, STARTING_INSTANCES, RunningTranslation,
-            Running, SIMULATING, RETRIEVING_RESULTS, SHUTTING_DOWN, POST_PROCESSED, Complete, FINISHED,
-            Success, Successful, failed
+            Running, SIMULATING, RETRIEVING_RESULTS, SHUTTING_DOWN, POST_PROCESSED,
+            Successful, failed, Success = Successful, Complete = Successful, FINISHED = Successful
         }
 
         public enum RunMgrState { Idle, Running, Paused, UserStopping, Cancelling, Aborting, Stopped, analysis_done_post_processing, Done }

@@ -114,6 +114,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 _theProcess.BeginOutputReadLine();
                 _theProcess.BeginErrorReadLine();
                 _theProcess.WaitForExit();
+                IsRunning = false;
             }
             catch (Exception e)
             {

@@ -79,11 +79,11 @@ namespace MELTEBEX.BEopt.SimMgrNS
             {
                 // Only a runner that has started and whose process has not yet exited is killed.
                 // Both the preprocessing runner and the engine runner are checked.
-                if (sr != null && sr.isRunning && !sr.theProcessHasExited)
-                    Sim.killProcess(sr.theProcessID);
+                if (sr != null && sr.IsRunning && !sr.TheProcessHasExited)
+                    Sim.killProcess(sr.TheProcessID);
 
-                if (simRunner != null && simRunner.isRunning && !simRunner.theProcessHasExited)
-                    Sim.killProcess(simRunner.theProcessID);
+                if (simRunner != null && simRunner.IsRunning && !simRunner.TheProcessHasExited)
+                    Sim.killProcess(simRunner.TheProcessID);
 
                 return true;
             }
@@ -173,7 +173,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                 theList.Add(
                     Path.Combine(_binDir, ProjectsSubDir,
                     CSEoutputDirName,
-                    bldgdescName_abbrev + CSEoutputFilePrefix + sim.FileExts[(int)SimEngine.SimEngineFileExtensions.Output]));
+                    bldgdescName_abbrev + CSEoutputFilePrefix + sim.FileExts[(int)FileExt.FileExtOutput]));
 
                 return theList;
             }
@@ -348,7 +348,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                     simEngineInputFile = Path.GetFileName(bldgdescName);
 
                     // so that name changes for each sim.
-                    simEngineInputFile = simEngineInputFile.Remove(simEngineInputFile.Length - 4) + sim.FileExts[(int)SimEngine.SimEngineFileExtensions.Input];
+                    simEngineInputFile = simEngineInputFile.Remove(simEngineInputFile.Length - 4) + sim.FileExts[(int)FileExt.FileExtInput];
                     simEngineInputFile = Path.Combine(_binDir, ProjectsSubDir, simEngineInputFile);
 
                     if (Sim.dying || !PreProcess(bldgdescName, simEngineInputFile) || !File.Exists(simEngineInputFile))
@@ -384,8 +384,8 @@ namespace MELTEBEX.BEopt.SimMgrNS
                             false, null, 5, 1000, cseSimLogger);
 
                         string ex_in_idf = simEngineInputFile.Replace(
-                            sim.FileExts[(int)SimEngine.SimEngineFileExtensions.Input],
-                            sim.FileExts[(int)SimEngine.SimEngineFileExtensions.LCD]);
+                            sim.FileExts[(int)FileExt.FileExtInput],
+                            sim.FileExts[(int)FileExt.FileExtInput2]);
 
                         CommonMethods.FileCopy(ex_in_idf,
                             outputDataDirectory + "\\" + Path.GetFileName(ex_in_idf),
@@ -505,7 +505,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                     try
                     {
                         // Hack to allow all processing to be consistent
-                        Sim.killProcess(simRunner.theProcessID);
+                        Sim.killProcess(simRunner.TheProcessID);
                     }
                     catch (InvalidOperationException) { /* do nothing */ }
 
@@ -546,7 +546,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                 // Keeps the directory and replaces the extension with the engine's error
                 // extension, for example Projects\house1.ribd becomes Projects\house1.log.
                 string savedError = Path.Combine(Path.GetDirectoryName(name), Path.GetFileNameWithoutExtension(name));
-                savedError += sim.FileExts[(int)SimEngine.SimEngineFileExtensions.Error];
+                savedError += sim.FileExts[(int)FileExt.FileExtError];
                 return savedError;
             }
             catch(Exception ex)
@@ -579,7 +579,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
 
                 //### Maybe this should be done with another sim.FileExts[] value
                 // by currently this substring is dependednt upon the formatting of CSV files
-                bldgINFileName = bldgINFileName.Remove(bldgINFileName.Length - 4) + sim.FileExts[(int)SimEngine.SimEngineFileExtensions.Save];
+                bldgINFileName = bldgINFileName.Remove(bldgINFileName.Length - 4) + sim.FileExts[(int)FileExt.FileExtHourly];
                 curFile = Path.Combine(savedLocation, Path.GetFileNameWithoutExtension(bldgdescName) + CSEoutputFilePrefix + ".csv");
                 curLoc = Path.Combine(newLocation, bldgINFileName);
                 if (File.Exists(curFile))
@@ -593,7 +593,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                 // getting overwritten this could very easily be the cause.
                 // current directory = Projects (\ seems to work better that / - no clue why??)
                 string bldgERRFileName = Path.GetFileName(bldgdescName);
-                bldgERRFileName = bldgERRFileName.Remove(bldgERRFileName.Length - 4) + sim.FileExts[(int)SimEngine.SimEngineFileExtensions.Error];
+                bldgERRFileName = bldgERRFileName.Remove(bldgERRFileName.Length - 4) + sim.FileExts[(int)FileExt.FileExtError];
                 curFile = Path.Combine(savedLocation, Path.GetFileNameWithoutExtension(bldgdescName) + CSEoutputFilePrefix + ".err");
                 curLoc = Path.Combine(newLocation, bldgERRFileName);
                 if (File.Exists(curFile))
@@ -615,10 +615,10 @@ namespace MELTEBEX.BEopt.SimMgrNS
             {
                 string[] exts = new string[] 
                 { 
-                    sim.FileExts[(int)SimEngine.SimEngineFileExtensions.Input]
-                    , sim.FileExts[(int)SimEngine.SimEngineFileExtensions.Save]
-                    , sim.FileExts[(int)SimEngine.SimEngineFileExtensions.Error]
-                    , sim.FileExts[(int)SimEngine.SimEngineFileExtensions.LCD]
+                    sim.FileExts[(int)FileExt.FileExtInput]
+                    , sim.FileExts[(int)FileExt.FileExtHourly]
+                    , sim.FileExts[(int)FileExt.FileExtError]
+                    , sim.FileExts[(int)FileExt.FileExtInput2]
                 };
 
                 // Earlier output of this case is deleted from the output tree for every extension
@@ -681,19 +681,19 @@ namespace MELTEBEX.BEopt.SimMgrNS
 
             //### This may seem pointless, but if settings are implemented for customizing
             // the fileext it may be useful.
-            sim.FileExts[(int)SimEngine.SimEngineFileExtensions.Input] = ".ribd";
+            sim.FileExts[(int)FileExt.FileExtInput] = ".ribd";
 
-            sim.FileExts[(int)SimEngine.SimEngineFileExtensions.Log] = ".log";
+            sim.FileExts[(int)FileExt.FileExtLog] = ".log";
 
             // Save and Output share .csv, and Log and Error share .log. Replacing or deleting by
             // one of these extensions also affects files of the other kind.
-            sim.FileExts[(int)SimEngine.SimEngineFileExtensions.Save] = ".csv";
+            sim.FileExts[(int)FileExt.FileExtHourly] = ".csv";
 
-            sim.FileExts[(int)SimEngine.SimEngineFileExtensions.Output] = ".csv";
+            sim.FileExts[(int)FileExt.FileExtOutput] = ".csv";
 
-            sim.FileExts[(int)SimEngine.SimEngineFileExtensions.Error] = ".log";
+            sim.FileExts[(int)FileExt.FileExtError] = ".log";
 
-            sim.FileExts[(int)SimEngine.SimEngineFileExtensions.LCD] = ".txt";
+            sim.FileExts[(int)FileExt.FileExtInput2] = ".txt";
         }
     }
 }

@@ -133,13 +133,13 @@ namespace MELTEBEX.BEopt.SimMgrNS
 			try {
                 // Both runners are checked because either one may own the live engine process: sr
                 // runs the weather conversion and simRunner runs the simulation.
-                if (sr != null && sr.isRunning && !sr.theProcessHasExited) {
-					Sim.killProcess(sr.theProcessID);
+                if (sr != null && sr.IsRunning && !sr.TheProcessHasExited) {
+					Sim.killProcess(sr.TheProcessID);
 					
 				}
-                if (simRunner != null && simRunner.isRunning && !simRunner.theProcessHasExited)
+                if (simRunner != null && simRunner.IsRunning && !simRunner.TheProcessHasExited)
                 {
-					Sim.killProcess(simRunner.theProcessID);
+					Sim.killProcess(simRunner.TheProcessID);
 				}
 				return true;
 			} catch(System.Exception ex) {
@@ -354,7 +354,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                     simRunner.ErrOutHandlers.Add(new DataReceivedEventHandler(this.multiErrOutEvent));
                     simRunner.ExitDelegate = new processExitDelegate(onSimProcessExit);
 
-                    args = new SimStatusEventArgs(Path.GetFileName(bldgdescName), CommonEnums.SimulationStatus.running, simType.ToString(), simJobDirectory, null);
+                    args = new SimStatusEventArgs(Path.GetFileName(bldgdescName), CommonEnums.SimulationStatus.Running, simType.ToString(), simJobDirectory, null);
                     if (stateEventHandler != null)
                     {
                         stateEventHandler(this, args);
@@ -440,7 +440,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                     {
                         // The process may already be gone. The InvalidOperationException this
                         // raises is expected and ignored.
-                        Sim.killProcess(this.simRunner.theProcessID);
+                        Sim.killProcess(this.simRunner.TheProcessID);
                     }
                     catch (System.InvalidOperationException) { /* Process already exited */ }
 
@@ -631,7 +631,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
 				string destName;
 				// The destination folder comes from the field bldgdescName, not from the name
 				// parameter, so RunSim passes the same value for both.
-				string dir = Path.GetDirectoryName(bldgdescName.Replace(this.inputDataDirectory, this.outputDataDirectory));
+				string dir = Path.GetDirectoryName(bldgdescName.Replace(inputDataDirectory, outputDataDirectory));
 				
 				string[] exts = new string[] {this.sim.FileExts[2], this.sim.FileExts[3], this.sim.FileExts[1], this.sim.FileExts[4], this.sim.FileExts[5]};
 				
@@ -684,7 +684,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
 			try {
 				string[] exts = new string[] {this.sim.FileExts[2], this.sim.FileExts[3], this.sim.FileExts[1], this.sim.FileExts[4], this.sim.FileExts[5]};
 				string name = Path.GetFileNameWithoutExtension(bldgdescName);
-				name = Path.Combine( Path.GetDirectoryName(bldgdescName.Replace(this.inputDataDirectory, this.outputDataDirectory)), name );
+				name = Path.Combine( Path.GetDirectoryName(bldgdescName.Replace(inputDataDirectory, outputDataDirectory)), name );
 				
 				foreach( string ext in exts ) {
 					if( !CommonMethods.FileDeleteIfExists(name + ext, (SQLiteConnection)null, 5, 1000, doeSimLogger) )

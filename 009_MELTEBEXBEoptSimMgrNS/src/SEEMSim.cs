@@ -45,13 +45,13 @@ namespace MELTEBEX.BEopt.SimMgrNS
         {
             try
             {
-                if (sr != null && sr.isRunning && !sr.theProcessHasExited)
+                if (sr != null && sr.IsRunning && !sr.TheProcessHasExited)
                 {
-                    killProcess(sr.theProcessID);
+                    killProcess(sr.TheProcessID);
                 }
-                if (simRunner != null && simRunner.isRunning && !simRunner.theProcessHasExited)
+                if (simRunner != null && simRunner.IsRunning && !simRunner.TheProcessHasExited)
                 {
-                    killProcess(simRunner.theProcessID);
+                    killProcess(simRunner.TheProcessID);
                 }
                 return true;
             }
@@ -304,7 +304,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                     {
                         // Stops an engine left running by the failed building before the next one
                         // starts in the same folder.
-                        Sim.killProcess(simRunner.theProcessID);
+                        Sim.killProcess(simRunner.TheProcessID);
                     }
                     catch (InvalidOperationException)
                     {

@@ -36,7 +36,15 @@ namespace MELTEBEX.BEopt.SimMgrNS
         {
             try
             {
-                Sim aSim = new Sim();
+                // A console run names an engine folder and gets that engine's runner; otherwise
+                // the base runner runs the program's own workflow.
+                Sim aSim = String.IsNullOrEmpty(Sim.simEngineDirectory) ? new Sim() : Sim.simType switch
+                {
+                    SimEngine.SimEngineType.EnergyPlus => new EPlusSim(),
+                    SimEngine.SimEngineType.DOE2 => new Doe2Sim(),
+                    SimEngine.SimEngineType.CSE => new CSESim(),
+                    _ => (Sim)new SEEMSim()
+                };
                 ThreadStart threadStart = new ThreadStart(aSim.RunSim);
                 // Every Sim reuses slot zero, so the array holds only the most recent thread; the
                 // other slots stay null.

@@ -127,15 +127,15 @@ namespace MELTEBEX.BEopt.SimMgrNS
             try
             {
                 // preprocess or site run.
-                if (sr != null && sr.isRunning && !sr.theProcessHasExited)
+                if (sr != null && sr.IsRunning && !sr.TheProcessHasExited)
                 {
-                    killProcess(sr.theProcessID);
+                    killProcess(sr.TheProcessID);
                 }
 
                 // sim run.
-                if (simRunner != null && simRunner.isRunning && !simRunner.theProcessHasExited)
+                if (simRunner != null && simRunner.IsRunning && !simRunner.TheProcessHasExited)
                 {
-                    killProcess(simRunner.theProcessID);
+                    killProcess(simRunner.TheProcessID);
                 }
 
                 return true;
@@ -209,7 +209,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
             try
             {
                 IList<String> filename_list = new List<String>();
-                filename_list.Add(Path.Combine(_binDir, "Outputs", bldgdescName_abbrev + sim.FileExts[(int)SimEngine.FileExtensions.HOURLY_OUTPUTFILE]));
+                filename_list.Add(Path.Combine(_binDir, "Outputs", bldgdescName_abbrev + sim.FileExts[(int)FileExt.FileExtHourly]));
                 return filename_list;
             }
             catch (Exception ex)
@@ -389,7 +389,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
 
                     // generate an idf
                     simEngineInputFile = Path.GetFileName(bldgdescName);
-                    simEngineInputFile = simEngineInputFile.Remove(simEngineInputFile.Length - 4) + sim.FileExts[(int)SimEngine.FileExtensions.ENGINE_INPUTFILE];
+                    simEngineInputFile = simEngineInputFile.Remove(simEngineInputFile.Length - 4) + sim.FileExts[(int)FileExt.FileExtInput];
                     simEngineInputFile = Path.Combine(_binDir, "Inputs", simEngineInputFile);
                     if (dying || !PreProcess(this.bldgdescName, simEngineInputFile) || !File.Exists(simEngineInputFile))
                     {
@@ -400,7 +400,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                         continue;
                     }
                     // The input file is kept alongside the outputs only when summaryOutput is off.
-                    if (!summaryOutput) CommonMethods.FileCopy(simEngineInputFile, Path.Combine(this.outputDataDirectory, Path.GetFileName(simEngineInputFile)));
+                    if (!summaryOutput) CommonMethods.FileCopy(simEngineInputFile, Path.Combine(outputDataDirectory, Path.GetFileName(simEngineInputFile)));
 
                     if (createInputFilesOnly) continue;     // done for the createAnalysisInputsOnly case
 
@@ -548,7 +548,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                     {
                         // Makes sure no engine process for the failed building keeps running. The
                         // InvalidOperationException comes when no process was ever started.
-                        killProcess(simRunner.theProcessID);
+                        killProcess(simRunner.TheProcessID);
                     }
                     catch (InvalidOperationException) { }// if we don't have a process yet
                 }
@@ -583,8 +583,8 @@ namespace MELTEBEX.BEopt.SimMgrNS
         {
             try
             {
-                string outp = name.Remove(name.Length - sim.FileExts[(int)SimEngine.FileExtensions.OUTPUTFILE].Length);
-                outp = outp + sim.FileExts[(int)SimEngine.FileExtensions.ERROR];
+                string outp = name.Remove(name.Length - sim.FileExts[(int)FileExt.FileExtOutput].Length);
+                outp = outp + sim.FileExts[(int)FileExt.FileExtError];
                 return outp;
             }
             catch (Exception ex)
@@ -612,7 +612,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                 string filedest;
 
                 fileng = Path.GetFileName(bldgdescName);
-                fileng = fileng.Remove(fileng.Length - 4) + sim.FileExts[(int)SimEngine.FileExtensions.OUTPUTFILE];
+                fileng = fileng.Remove(fileng.Length - 4) + sim.FileExts[(int)FileExt.FileExtOutput];
                 outp = Path.Combine(_binDir, "Outputs", fileng);
                 filedest = Path.Combine(move_dir, fileng);
                 if (File.Exists(outp))
@@ -621,7 +621,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                 }
 
                 fileng = Path.GetFileName(bldgdescName);
-                fileng = fileng.Remove(fileng.Length - 4) + sim.FileExts[(int)SimEngine.FileExtensions.ERROR];
+                fileng = fileng.Remove(fileng.Length - 4) + sim.FileExts[(int)FileExt.FileExtError];
                 outp = Path.Combine(_binDir, "Outputs", fileng);
                 filedest = Path.Combine(move_dir, fileng);
                 if (File.Exists(outp))
@@ -630,7 +630,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                 }
 
                 fileng = Path.GetFileName(bldgdescName);
-                fileng = fileng.Remove(fileng.Length - 4) + sim.FileExts[(int)SimEngine.FileExtensions.HOURLY_OUTPUTFILE];
+                fileng = fileng.Remove(fileng.Length - 4) + sim.FileExts[(int)FileExt.FileExtHourly];
                 outp = Path.Combine(_binDir, "Outputs", fileng);
                 filedest = Path.Combine(move_dir, fileng);
                 if (File.Exists(outp))
@@ -656,9 +656,9 @@ namespace MELTEBEX.BEopt.SimMgrNS
             {
                 // which files to clean up
                 string[] rootCleanupFileExts = new string[] {
-                    sim.FileExts[(int)SimEngine.FileExtensions.ENGINE_INPUTFILE],
-                    sim.FileExts[(int)SimEngine.FileExtensions.OUTPUTFILE],
-                    sim.FileExts[(int)SimEngine.FileExtensions.ERROR] };
+                    sim.FileExts[(int)FileExt.FileExtInput],
+                    sim.FileExts[(int)FileExt.FileExtOutput],
+                    sim.FileExts[(int)FileExt.FileExtError] };
 
                 // build out the paths of the files we need to remove from our intended (possibly empty) destinations
                 string rootFilename = Path.GetFileNameWithoutExtension(bldgdescName);
@@ -702,12 +702,12 @@ namespace MELTEBEX.BEopt.SimMgrNS
             sim.ExePath = simEngineDirectory;
             // FLR_FILE shares ".err" with ERROR, so both point at the same file.
             sim.ExeFile = "";       // this will change after CopySimFiles()
-            sim.FileExts[(int)SimEngine.FileExtensions.ENGINE_INPUTFILE] = ".idf";
-            sim.FileExts[(int)SimEngine.FileExtensions.ERROR] = ".err";
-            sim.FileExts[(int)SimEngine.FileExtensions.OUTPUTFILE] = "Table.csv";
-            sim.FileExts[(int)SimEngine.FileExtensions.HOURLY_OUTPUTFILE] = ".csv";
-            sim.FileExts[(int)SimEngine.FileExtensions.STATUS_FILE] = "Status.txt";
-            sim.FileExts[(int)SimEngine.FileExtensions.FLR_FILE] = ".err";
+            sim.FileExts[(int)FileExt.FileExtInput] = ".idf";
+            sim.FileExts[(int)FileExt.FileExtError] = ".err";
+            sim.FileExts[(int)FileExt.FileExtOutput] = "Table.csv";
+            sim.FileExts[(int)FileExt.FileExtHourly] = ".csv";
+            sim.FileExts[(int)FileExt.FileExtStatus] = "Status.txt";
+            sim.FileExts[(int)FileExt.FileExtLog] = ".err";
         }
     }
 }

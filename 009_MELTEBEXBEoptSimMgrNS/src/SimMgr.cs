@@ -34,7 +34,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
 
         public string Message { get; set; }
 
-        public SimStatusEventArgs(string name, CommonEnums.SimulationStatus state, string proc_name = "main", string msg = null)
+        public SimStatusEventArgs(string name, CommonEnums.SimulationStatus state, string engine, string proc_name = "main", string msg = null)
         {
             this.FileName = name;
             this.SimStatus = state;
@@ -155,9 +155,9 @@ namespace MELTEBEX.BEopt.SimMgrNS
                 Directory.SetCurrentDirectory(ApplicationInfo.StartupPath);
 
                 this.XmlFileNames = xmlFileNames;
-                // Paused and Dying are static on Sim, so they are reset here before any runner
+                // Paused and dying are static on Sim, so they are reset here before any runner
                 // starts; a previous Stop would otherwise end the new batch at once.
-                Sim.Dying = false;
+                Sim.dying = false;
                 Sim.Paused = false;
 
                 SimMgrStatusEventArgs e = new SimMgrStatusEventArgs(SimMgrStatusEventArgs.Status.STARTED);
@@ -211,21 +211,59 @@ namespace MELTEBEX.BEopt.SimMgrNS
             }
         }
 
+        /// <summary>
+        /// The console's run: every xml file of inputData (a file, or a folder and its sub-folders)
+        /// on the engine found in simEngineDirectory. Outputs default to the input folder, the
+        /// engine's working copies to GetDefaultBaseDirectory(); paths are made full here because
+        /// Start moves to the startup folder.
+        /// </summary>
+        public bool Start(string inputData, string simEngineDirectory, string simProjsDirectory, string outputDataDirectory, string preProcessScript, string postProcessScript, int numProcessors, string pythonPath, string winePath, bool summaryOutput)
+        {
+            Func<string, string> full = p => String.IsNullOrEmpty(p) ? p : Path.GetFullPath(p);
+            inputData = full(inputData);
+            IList<string> files = Directory.Exists(inputData) ? Directory.GetFiles(inputData, "*.xml", SearchOption.AllDirectories) : new[] { inputData };
+            Sim.inputDataDirectory = Directory.Exists(inputData) ? inputData : Path.GetDirectoryName(inputData);
+            Sim.outputDataDirectory = full(outputDataDirectory) ?? Sim.inputDataDirectory;
+            foreach (string f in files) CommonMethods.MkDirIfNotExists(Path.GetDirectoryName(f.Replace(Sim.inputDataDirectory, Sim.outputDataDirectory)));
+            Sim.simProjsDirectory = full(simProjsDirectory) ?? GetDefaultBaseDirectory();
+            Sim.simType = (SimEngine.SimEngineType)simEngineDirectoryToType(simEngineDirectory);
+            Sim.simEngineDirectory = full(simEngineDirectory);
+            Sim.preProcessScript = full(preProcessScript);
+            Sim.postProcessScript = full(postProcessScript);
+            Sim.pythonPath = pythonPath;
+            Sim.winePath = winePath;
+            Sim.summaryOutput = summaryOutput;
+            return Start(files, numProcessors, false, false);
+        }
+
+        /// <summary>
+        /// The engine whose own check accepts the folder, or null.
+        /// </summary>
+        public static SimEngine.SimEngineType? simEngineDirectoryToType(string simEngineDirectory)
+        {
+            if (!Directory.Exists(simEngineDirectory)) return null;
+            if (!String.IsNullOrEmpty(EPlusSim.GetVersion(simEngineDirectory).Item1)) return SimEngine.SimEngineType.EnergyPlus;
+            if (Doe2Sim.isValidVersion(simEngineDirectory)) return SimEngine.SimEngineType.DOE2;
+            if (CSESim.isValidVersion(simEngineDirectory)) return SimEngine.SimEngineType.CSE;
+            if (SEEMSim.isValidVersion(simEngineDirectory)) return SimEngine.SimEngineType.SEEM;
+            return null;
+        }
+
         private void ConfigRunner(Sim runner, bool CreateInputFilesOnly, bool GenerateTimeseriesOutput)
         {
             try
             {
                 // All runners share the same list object, so each runner works from the full set
                 // of description files.
-                runner.BldgdescFileNames = _inputJobFileNames;
+                runner.bldgdescFileNames = _inputJobFileNames;
                 runner.ClientStdOutHandler = _clientStdOutHandler;
                 runner.ClientStdErrHandler = _clientStdErrHandler;
                 runner.RunnerFinished = new runnerFinished(RunnerFinished);
                 // Events are copied at configure time, so handlers added after Start do not reach
                 // runners already running.
-                runner.StateEventHandler = this.SimStateChangeEvent;
+                runner.stateEventHandler = this.SimStateChangeEvent;
                 runner.SimOutputReadEvent = this.SimOutputReadEvent;
-                runner.CreateInputFilesOnly = CreateInputFilesOnly;
+                runner.createInputFilesOnly = CreateInputFilesOnly;
                 runner.GenerateTimeseriesOutput = GenerateTimeseriesOutput;
             }
             catch (Exception ex)
@@ -323,7 +361,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                 {
                     // Sets the shared flag once, then calls Stop on each runner so every thread
                     // sees the request.
-                    if (runners.Length > 0) { Sim.Dying = true; }
+                    if (runners.Length > 0) { Sim.dying = true; }
                     for (int j=0; j<runners.Length; j++)
                     {
                         Console.WriteLine("stopping {0}", j);
@@ -344,10 +382,11 @@ namespace MELTEBEX.BEopt.SimMgrNS
         {
             try
             {
-                // Default directory is user appdata directory with .exe name removed
+                // Default directory is user appdata directory with .exe name removed (the
+                // program's own name: under Mono the process's main module is the runtime)
                 string defaultBaseDir = Path.Combine(
                     Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData),
-                    Path.GetFileName(System.Diagnostics.Process.GetCurrentProcess().MainModule.FileName));
+                    AppDomain.CurrentDomain.FriendlyName);
 
                 // remove .exe
                 defaultBaseDir = defaultBaseDir.Remove(defaultBaseDir.Length - 4);

@@ -1,9 +1,8 @@
-using BEopt.NESS;
 using System;
 using System.Collections.Generic;
 using System.Data.SQLite;
 using System.Windows.Forms;
-using MELTEBEX.BEopt.BEoptCommon.CommonEnums;
+using static MELTEBEX.BEopt.BEoptCommon.CommonEnums;
 
 namespace MELTEBEX.BEopt.ObjLibCS
 {

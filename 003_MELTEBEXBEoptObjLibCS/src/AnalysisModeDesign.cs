@@ -1,9 +1,8 @@
-using BEopt.NESS;
 using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows.Forms;
-using MELTEBEX.BEopt.BEoptCommon.CommonEnums;
+using static MELTEBEX.BEopt.BEoptCommon.CommonEnums;
 using System.Data.SQLite;
 
 namespace MELTEBEX.BEopt.ObjLibCS
@@ -102,7 +101,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
             int totalSuccessfulSims = 0;
             foreach (var sim in IterSims)
             {
-                if (sim.Status == MELTEBEX.BEopt.BEoptCommon.CommonEnums.SimulationStatus.successful) { ++totalSuccessfulSims; }
+                if (sim.Status == MELTEBEX.BEopt.BEoptCommon.CommonEnums.SimulationStatus.Successful) { ++totalSuccessfulSims; }
             }
 
             return totalSuccessfulSims; 

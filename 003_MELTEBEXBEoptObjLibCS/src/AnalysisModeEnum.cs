@@ -7,6 +7,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
     {
         design,
         parametric,
-        optimization
+        optimization,
+        BaseSingle = design
     }
 }

@@ -79,7 +79,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
                 //Add start point
                 BEoptDesign Start = aCase.GetDesign(BEoptDesign.DesignTypeEnum.Start);
                 OutputPoint StartOutdoorTemperatureOutputPoint = new OutputPoint(aCase, Start.SelectedDesignOptions, aCase.ApplicationType, (int)aCase.Economics.AnalysisPd, AllOutputPtsCopy, Start.Name, false, Start, SkipSizingRuns, SizingCapacitiesFan, ExistingDesign,
-                            IterNum: 0, PointNum: 0);
+                            IterationNum: 0, PointNum: 0);
                 StartOutdoorTemperatureOutputPoint.IsOptimal = true;
                 StartOutdoorTemperatureOutputPoint.OptimalDisplayOrder = 0;
 
@@ -213,7 +213,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
                             if (IterationNum == 1)
                                 ptNum -= 1;
                             OutputPoint OutdoorTemperatureOutputPoint = new OutputPoint(aCase, BestDesignOptsToBeModifieds, aCase.ApplicationType, (int)aCase.Economics.AnalysisPd, AllOutputPtsCopy, "Iter " + IterationNum + ", Pt " + ptNum, false, Design, SkipSizingRuns, SizingCapacitiesFan, ExistingDesign,
-                            IterNum: IterationNum, PointNum: ptNum);
+                            IterationNum: IterationNum, PointNum: ptNum);
                             if (OutdoorTemperatureOutputPoint.GetEquivalentOutputPointInList(AllOutputPtsCopy) == null)
                             {
                                 AdditionalOutputPtList.Add(OutdoorTemperatureOutputPoint);
@@ -481,7 +481,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
                 CurrentOutputPointOptions.Add(ParametricOption);
             }
 
-            Sims.Add(new Simulation(CurrentOutputPointOptions, HVACsizeType.autosize, HVACsizeType.autosize, HVACsizeType.autosize));
+            Sims.Add(new Simulation(CurrentOutputPointOptions, HVACsizeType.autosize, HVACsizeType.autosize, HVACsizeType.autosize, null, null, null, aCase));
             FilenameLists.Add(CurrentOutputPointOptions);
         }
 

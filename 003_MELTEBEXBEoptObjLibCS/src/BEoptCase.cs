@@ -18,6 +18,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
         #region VB Interfaced Objects
         public DrawingGeometry DwgGeo { get; set; }
         public Economics Economics { get; private set; }
+        public EconomicPropertySelectionGroup EconomicPropertySelectionGroup { get; set; }
         public IList<BEoptDesign> Designs { get; private set; }
         public IList<CaseFuel> Fuels { get; private set; }
         public IList<CaseCategory> CaseCategories { get; private set; }
@@ -1566,7 +1567,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
 
                         sw.WriteLine(",,Electricity Source/Site Ratio," + CaseFuelElectricity.SourceToSiteRatio);
 
-                        if (CaseFuelElectricity.CO2eType == CO2typeEnum.Factor)
+                        if (CaseFuelElectricity.CO2eType == CO2eTypes.AnnualFactor)
                             sw.WriteLine(",,Electricity CO2e Factor," + CaseFuelElectricity.CO2eFactor + ",lb/MWh");
                         else
                             sw.WriteLine(",,Electricity CO2e File," + CaseFuelElectricity.CO2eFile);
@@ -1749,7 +1750,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
                                             string optionText = o.Item1;
 
                                             // If EconLifetime <= 0, Measure is a wear out measure
-                                            if (o.Item2 == (int)OptionRetrofitMethodEnum.retrofit && ApplicationType == ApplicationTypeEnum.retrofit && !Design2.AllSelectedEconPropsInCategoryAreTheSpecifiedValue(category, EconomicType.Lifetime, Ex_BEopt_Des, 0))
+                                            if (o.Item2 == (int)RetrofitEvalType.EvalWearOut && ApplicationType == ApplicationTypeEnum.retrofit && !Design2.AllSelectedEconPropsInCategoryAreTheSpecifiedValue(category, EconomicType.Lifetime, Ex_BEopt_Des, 0))
                                             {
                                                 if (!Design2.AllSelectedEconPropsInCategoryAreTheSpecifiedValue(category, EconomicType.Lifetime, Ex_BEopt_Des, EconomicProperty.InfiniteLifetimeValue, true))
                                                 {
@@ -1772,7 +1773,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
                                     title.Append(optText + "Output - Cost/Energy Graph Metrics");
 
                                     // Iterate through metrics in the "Cost/Energy Graph" in order to generate appropriate header
-                                    foreach (CommonEnums.EnumCostEnergyMetric metric in Enum.GetValues(typeof(CommonEnums.EnumCostEnergyMetric)))
+                                    foreach (CommonEnums.EnumCostEnergyMetric metric in Enum.GetValues(typeof(CommonEnums.EnumCostEnergyMetric)).Cast<CommonEnums.EnumCostEnergyMetric>().Distinct())
                                     {
                                         OutputCostEnergyMetric outputCEmetric = OutputCostEnergyMetric.GetMetricFromEnum(metric);
 
@@ -1789,7 +1790,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
                                     }
 
                                     // Same procedure for y-axis values
-                                    foreach (CommonEnums.EnumCostEnergyMetric metric in Enum.GetValues(typeof(CommonEnums.EnumCostEnergyMetric)))
+                                    foreach (CommonEnums.EnumCostEnergyMetric metric in Enum.GetValues(typeof(CommonEnums.EnumCostEnergyMetric)).Cast<CommonEnums.EnumCostEnergyMetric>().Distinct())
                                     {
                                         OutputCostEnergyMetric outputCEmetric = OutputCostEnergyMetric.GetMetricFromEnum(metric);
 
@@ -1875,7 +1876,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
                                     title.Append(optText + "Output - End Use Graph Metrics");
 
                                     // Iterate through each end use metric in "End Use Graph"
-                                    foreach (EnumEndUseMetric outputIDs in Enum.GetValues(typeof(EnumEndUseMetric)))
+                                    foreach (EnumEndUseMetric outputIDs in Enum.GetValues(typeof(EnumEndUseMetric)).Cast<EnumEndUseMetric>().Distinct())
                                     {
                                         // Use first element _outputPoints only to extrapolate resulting end uses
                                         foreach (EndUseValue eu in OutputPoints[0].AllEndUseValues)
@@ -1943,7 +1944,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
                                     title.Append(optText + "Output - Options Graph Metrics");
 
                                     // Iterate through each metric in "Options Graph"
-                                    foreach (CommonEnums.EnumOptionsMetric outputIDs in Enum.GetValues(typeof(CommonEnums.EnumOptionsMetric)))
+                                    foreach (CommonEnums.EnumOptionsMetric outputIDs in Enum.GetValues(typeof(CommonEnums.EnumOptionsMetric)).Cast<CommonEnums.EnumOptionsMetric>().Distinct())
                                     {
                                         OutputOptionsMetric metric = OutputOptionsMetric.GetMetricFromEnum(outputIDs);
                                         foreach (CaseCategory cc in CaseCategories)
@@ -2910,7 +2911,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
 
         public BEoptDesign CreateDesign(BEoptCase aCase, BEoptDesign sourceDesign = null, BEoptDesign.DesignTypeEnum designType = BEoptDesign.DesignTypeEnum.Design)
         {
-            string name = designType.ToString();
+            string name = typeof(BEoptDesign.DesignTypeEnum).GetFields().First(f => f.IsLiteral && designType.Equals(f.GetValue(null))).Name;
             if (designType == BEoptDesign.DesignTypeEnum.Design)
             {
                 name = DefaultDesignName;
@@ -3131,7 +3132,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
                         show["unfinished_basement"] = true;
                     }
 
-                    if (above == Space.SpaceTypeEnum.CrawlSpace)
+                    if (above == Space.SpaceTypeEnum.Crawlspace)
                     {
                         show["crawlspace"] = true;
                     }
@@ -3151,7 +3152,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
                     }
                     if ((above == Space.SpaceTypeEnum.FinHeatedBasement) ||
                         (above == Space.SpaceTypeEnum.UnfinHeatedBasement) ||
-                        (above == Space.SpaceTypeEnum.CrawlSpace) ||
+                        (above == Space.SpaceTypeEnum.Crawlspace) ||
                         (above == Space.SpaceTypeEnum.PierBeamSpace))
                     {
                         show["floor_mass"] = true;
@@ -3633,6 +3634,8 @@ namespace MELTEBEX.BEopt.ObjLibCS
         {
             newConstruction = 0,
             retrofit = 1,
+            newcons = newConstruction, NewBuilding = newConstruction, Rated = newConstruction, Simulation = newConstruction, Residential = newConstruction,
+            ExistingHome = retrofit, LowRise = retrofit
         }
         public enum TerrainTypeEnum : int
         {

@@ -17,7 +17,11 @@ namespace MELTEBEX.BEopt.ObjLibCS
             Start,
             Parametric,
             Optimization,
-            Existing
+            Existing,
+            OptimalManual, Upgrade2, Multiple,
+            UserDesign = Design, Normal = Design, EndUse = Design, Default = Design, NotSet = Design,
+            ReferenceBuilding = Reference, Base = Start, Param = Parametric, Opt = Optimization, Optimal = Optimization,
+            ExistingBuilding = Existing, Retrofit = Existing
         }
 
         private const string _tableName = "BEoptDesign";
@@ -410,6 +414,23 @@ namespace MELTEBEX.BEopt.ObjLibCS
             }
         }
        
+        /// <summary>
+        /// Selects in each category the available option with a "Benchmark" performance level of the
+        /// given date; categories with none keep their selections.
+        /// </summary>
+        public void SelectBenchmarkOption(string levelDate)
+        {
+            MassSelect = true;
+            foreach (Category c in BEoptProject.AllCategories)
+            {
+                DesignOption benchmark = c.AvailableDesignOptionsForCategory(this, false).FirstOrDefault(d => d.Option.PerformanceLevels.Any(p => p.Type != null && p.Type.Name == "Benchmark" && p.PerformanceLevelDate == levelDate));
+                if (benchmark == null) continue;
+                foreach (DesignOption d in SelectedDesignOptionsInCategory(c)) d.Selected = false;
+                benchmark.Selected = true;
+            }
+            MassSelect = false;
+        }
+
         /// <summary>
         /// Ensures that exactly the available options stay selected and that there is at least one
         /// selection. A non-none option is preferred; a none option is the last resort. If nothing

@@ -37,6 +37,8 @@ namespace MELTEBEX.BEopt.ObjLibCS
         public static IList<ActionType> ActionTypes{get; private set;}
 
         public static IList<PerformanceLevelType> PerformanceLevelTypes { get; set; }
+        public static IList<EconomicPropertySelectionGroup> EconomicPropertySelectionGroups { get; set; } = new List<EconomicPropertySelectionGroup>();
+        public static IList<EconomicDataset> EconomicDatasets { get; set; } = new List<EconomicDataset>();
 
         public static IList<Group> Groups{get; internal set;}
 
@@ -1086,7 +1088,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
                         float? FixedHeatingSizekBtuh = reader.IsDBNull(10) ? ((float?)null) : reader.GetFloat(10);
                         float? FixedSupplHeatingSizekBtuh = reader.IsDBNull(11) ? ((float?)null) : reader.GetFloat(11);
 
-                        newDesign = new BEoptDesign(designId: DesignID, caseId: CaseID, name: DesignName, displayOrder: DisplayOrder, hasOutput: HasOutput, designType: (BEoptDesign.DesignTypeEnum)DesignType, coolingSizeType: (HVACsizeType)CoolingSizeType, heatingSizeType: (HVACsizeType)HeatingSizeType, suppHeatingSizeType: (HVACsizeType)SuppHeatingSizeType, fixedCoolingSizeTons: FixedCoolingSizeTons, fixedHeatingSizekBtuh: FixedHeatingSizekBtuh, fixedSupplHeatingSizekBtuh: FixedSupplHeatingSizekBtuh);
+                        newDesign = new BEoptDesign(DesignID, DisplayOrder, DesignName, CaseID, HasOutput, (BEoptDesign.DesignTypeEnum)DesignType, (HVACsizeType)CoolingSizeType, (HVACsizeType)HeatingSizeType, (HVACsizeType)SuppHeatingSizeType, FixedCoolingSizeTons, FixedHeatingSizekBtuh, FixedSupplHeatingSizekBtuh);
                         newDesign.Case.Designs.Add(newDesign);
                     }
                 }
@@ -1334,7 +1336,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
 
 
 
-                        aPhysicalPropertyType = new PhysicalPropertyType(physicalPropertyTypeId: PhysicalPropertyTypeID, categoryId: CategoryID, name: PropertyTypeName, xmlName: xmlName, units: Units, definition: Definition, propertyLinkingGroupId: LinkingGroupID, displayOrder: DisplayOrder, dataType: DataType, minInclude: MinInclude, minExclude: MinExclude, maxInclude: MaxInclude, maxExclude: MaxExclude);
+                        aPhysicalPropertyType = new PhysicalPropertyType(PhysicalPropertyTypeID, CategoryID, PropertyTypeName, xmlName, Units, Definition, LinkingGroupID, DisplayOrder, DataType, MinInclude, MinExclude, MaxInclude, MaxExclude);
 
 
                         aPhysicalPropertyType.Category.PhysicalPropertyTypes.Add(aPhysicalPropertyType);

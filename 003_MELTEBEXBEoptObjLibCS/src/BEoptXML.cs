@@ -23,7 +23,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
         {
             bldgdesc objToSerialize = new bldgdesc();
             int timestep = 0;
-            Tuple<BEoptCase, int> caseAndTimestep = DrawingGeometry.RetrieveCaseInput(ref dwgGeo, ref inputFile);
+            var caseAndTimestep = DrawingGeometry.RetrieveCaseInput(ref dwgGeo, ref inputFile);
             timestep = caseAndTimestep.Item2;
             // A timestep of zero means none was found, so the case keeps its current timestep.
             if (timestep != 0)

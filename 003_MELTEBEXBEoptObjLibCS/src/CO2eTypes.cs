@@ -6,6 +6,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
     public enum CO2eTypes
     {
         AnnualFactor,
-        DetailedFile
+        DetailedFile,
+        StaticFactor = AnnualFactor, Constant = AnnualFactor, TimeSeries = DetailedFile
     }
 }

@@ -4,6 +4,7 @@ using System.Linq;
 using System.IO;
 
 namespace MELTEBEX.BEopt.ObjLibCS {
+    using ObjLibVB = MELTEBEX.BEopt.ObjLibCS;
     /// <summary>
     /// Named group of chosen cost records, split by parent type: options in one dictionary,
     /// measures in the other. Both are keyed by the record's ID as a string.
@@ -46,7 +47,7 @@ namespace MELTEBEX.BEopt.ObjLibCS {
         public bool IsInCaseWithOutput {
             // Matches cases by reference to this exact instance, not by ID. A copy with the same
             // ID therefore does not count.
-            get { if (BEoptProject.Cases.Where(c => c.hasOutput && ((object)c.EconomicPropertySelectionGroup == this)).Select(c => c.ID).Count() > 0) { return true; } else { return false; } }
+            get { if (BEoptProject.Cases.Where(c => c.HasOutput && ((object)c.EconomicPropertySelectionGroup == this)).Select(c => c.ID).Count() > 0) { return true; } else { return false; } }
         }
         #endregion
 

@@ -6,6 +6,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
     public enum EconomicType
     {
         Cost,            
-        Lifetime
+        Lifetime,
+        Installation = Cost
     }
 }

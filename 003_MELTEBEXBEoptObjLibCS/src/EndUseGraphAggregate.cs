@@ -6,7 +6,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
     public enum EndUseGraphAggregate
     {
         None,
-        EndUse,
-        FuelType
+        ByEndUse,
+        ByFuelType
     }
 }

@@ -22,6 +22,9 @@ namespace MELTEBEX.BEopt.ObjLibCS
         DesignLoads = 16,
         HeatingComponentDesignLoads = 17,
         CoolingComponentDesignLoads = 18,
-        ResilienceBattery = 19
+        ResilienceBattery = 19,
+        UtilityBill = UtilityBills, EnergyAfterPV = SourceEnergy, SiteEnergyTotal = SiteEnergy, HVACCapacity = HVACCapacities, BatteryHoursOfStorage = ResilienceBattery,
+        ComponentLoadsHeating = HeatingComponentLoads, ComponentLoadsCooling = CoolingComponentLoads,
+        ComponentDesignLoadsHeating = HeatingComponentDesignLoads, ComponentDesignLoadsCooling = CoolingComponentDesignLoads
     }
 }

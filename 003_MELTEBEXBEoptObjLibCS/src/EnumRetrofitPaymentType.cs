@@ -7,6 +7,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
     {
         Loan,
         TaxDeductibleLoan,
-        Cash
+        Cash,
+        NewLoan = Loan, AllCash = Cash
     }
 }

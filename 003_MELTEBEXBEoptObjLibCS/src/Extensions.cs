@@ -7,6 +7,8 @@ namespace MELTEBEX.BEopt.ObjLibCS
 {
     public static class Extensions
     {
+        public static CaseFuel GetFuel(this IList<CaseFuel> fuels, string name) { return CaseFuel.GetFuel(fuels, name); }
+
         /// <summary>
         /// Returns one entry per project category, in the order of BEoptProject.AllCategories,
         /// holding the first selected option for that category. A category with no selected option

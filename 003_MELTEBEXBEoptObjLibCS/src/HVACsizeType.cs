@@ -8,5 +8,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
         autosize,
         sameAsExisting,
         fixedSize,
+        none,
+        marginalSize = autosize, Utility = autosize
     }
 }

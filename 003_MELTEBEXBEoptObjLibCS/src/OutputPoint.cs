@@ -1,5 +1,5 @@
 using MELTEBEX.BEopt.BEoptCommon;
-using MELTEBEX.BEopt.BEoptCommon.CommonEnums;
+using static MELTEBEX.BEopt.BEoptCommon.CommonEnums;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -865,7 +865,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
         {
             double t = 0;
             var euList = AllEndUseValues;
-            var metricName = metric.ToString();
+            var metricName = OutputEndUseMetric.GetMetricFromEnum(metric).Name;
             if (euList == null)
                 return t;
 
@@ -884,7 +884,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
         {
             double t = 0;
             var euList = AllEndUseValues;
-            var metricName = metric.ToString();
+            var metricName = OutputEndUseMetric.GetMetricFromEnum(metric).Name;
             if (euList == null)
                 return t;
 
@@ -1033,7 +1033,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
             var euList = AllEndUseValues;
             for (int i = 0; i < euList.Count; i++)
             {
-                if (euList[i].Metric.Name == metric.ToString() &&
+                if (euList[i].Metric.ID == (int)metric &&
                     euList[i].EndUse.EndUseOutputName == endUse)
                 {
 
@@ -1048,7 +1048,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
             var euList = AllEndUseValues;
             for (int i = 0; i < euList.Count; i++)
             {
-                if (euList[i].Metric.Name == metric.ToString() &&
+                if (euList[i].Metric.ID == (int)metric &&
                     euList[i].EndUse.OutputName == endUse)
                 {
                     t += euList[i].Value;
@@ -1062,7 +1062,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
             var euList = AllEndUseValues;
             for (int i = 0; i < euList.Count; i++)
             {
-                if (euList[i].Metric.Name == metric.ToString() &&
+                if (euList[i].Metric.ID == (int)metric &&
                     euList[i].EndUse.FuelType != null &&
                     euList[i].EndUse.FuelType.Name == fuelType)
                 {

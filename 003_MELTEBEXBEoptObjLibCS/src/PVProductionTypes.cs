@@ -6,6 +6,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
     public enum PVProductionTypes
     {
         NetMetering,
-        FeedInTariff
+        FeedInTariff,
+        NetMeteringWithSellback = NetMetering, RealEscalation = NetMetering
     }
 }

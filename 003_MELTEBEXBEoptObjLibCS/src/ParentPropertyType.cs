@@ -7,6 +7,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
     {
         Action,
         Option,
-        Measure
+        Measure,
+        None
     }
 }

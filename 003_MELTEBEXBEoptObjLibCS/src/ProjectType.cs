@@ -3,7 +3,6 @@ using MELTEBEX.BEopt.BEoptCommon;
 using System.Windows.Forms;
 using MELTEBEX.BEopt.ObjLibVB;
 using NLog;
-using MELTEBEX.BEopt.SimMgr;
 
 namespace MELTEBEX.BEopt.ObjLibCS
 {
@@ -14,6 +13,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
     {
         Standard = 0,
         CAutilityCostTests = 1,
-        BuildingAmerica = 2
+        BuildingAmerica = 2,
+        Residential = Standard
     }
 }

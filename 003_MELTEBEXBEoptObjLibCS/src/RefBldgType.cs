@@ -8,6 +8,8 @@ namespace MELTEBEX.BEopt.ObjLibCS
         FirstSelectedOption,
         UserDefined,
         Existing,
-        UserDesign
+        UserDesign,
+        Benchmark, AllExistingMFBlockAvg, HPWH, Standard,
+        Design = UserDesign
     }
 }

@@ -7,6 +7,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
     {
         EvalToday = 0,
         EvalWearOut = 1,
-        EvalEither = 2
+        EvalEither = 2,
+        Equivalent = EvalWearOut
     }
 }

@@ -384,7 +384,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
             if (aborting) return false;
 
             //Get outputPts for this iteration
-            _newCaseIterOutputPoints = CurrentCase.AnalysisMode.GetIterOutputPoints(_caseIterNum, CurrentCase.OutputPoints, CurrentCase, preOptDict);
+            _newCaseIterOutputPoints = CurrentCase.AnalysisMode.GetIterOutputPoints(_caseIterNum, CurrentCase.OutputPoints, CurrentCase, preOptDict, false);
 
             //For current iteration, make IList of simulations for each outputpoint; remove all but one Sim for each unique set of features - to avoid double running (for now)
             _newCaseIterSimulations = GetSimulationsFromOutputPoints(CurrentCase, _newCaseIterOutputPoints);
@@ -456,7 +456,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
                 return;
 
             //Add Ref Points, and if points added, convert them to sims
-            bool pointsAdded = AnalysisMode.AddRefOutputPoint(aCase, aCase.OutputPoints.ToList<OutputPoint>(), _newCaseIterOutputPoints);
+            bool pointsAdded = AnalysisMode.AddRefOutputPoint(aCase, aCase.OutputPoints.ToList<OutputPoint>(), _newCaseIterOutputPoints, false);
             if (pointsAdded)
                 _newCaseIterSimulations = GetSimulationsFromOutputPoints(aCase, _newCaseIterOutputPoints);
 

@@ -65,7 +65,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
         static void SimMgrStateChangeEventHandler(object sender, MELTEBEX.BEopt.SimMgrNS.SimMgrStatusEventArgs e)
         {
             if (aborting) return;
-            if (e.SimStatus == SimMgrStatusEventArgs.Status.Finished)
+            if (e.SimStatus == SimMgrStatusEventArgs.Status.FINISHED)
             {
                 if (_beoptMainForm.InvokeRequired)
                     _beoptMainForm.Invoke((processIterationDelegate)ProcessIteration);

@@ -195,7 +195,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
             //check to make sure all required assessment-type cost mult's are defined. Required is defined as "defined but not used in calc, but used for display"
             foreach (Category cat in BEoptProject.AllCategories)
                 foreach (EconomicPropertyType ept in cat.EconomicPropertyTypes)
-                    if (ept.Type == EconomicPropertyType.EconomicPropertyTypeEnum.OptionCost)
+                    if (ept.Type == EconomicType.Cost && ept.IsOptionType)
                     {
                         bool exists = false;
                         foreach (SimulationCostMultiplier scm in sim.CostMultipliers)

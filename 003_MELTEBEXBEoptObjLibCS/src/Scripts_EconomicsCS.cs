@@ -6,10 +6,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
 
     using MELTEBEX.BEopt;
     using MELTEBEX.BEopt.BEoptCommon;
-    using MELTEBEX.BEopt.Graphing;
-    using BEoptObjLib = MELTEBEX.BEopt.ObjLibVb;
-    using MELTEBEX.BEopt.SimMgrNS.SimEngine;
-    using MELTEBEX.BEopt.Costing;
+    using static MELTEBEX.BEopt.SimMgrNS.SimEngine;
 
     /// <summary>
     /// A value shown for a design category, with units, a definition and the name of a Python

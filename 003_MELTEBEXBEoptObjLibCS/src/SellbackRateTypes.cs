@@ -6,6 +6,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
     public enum SellbackRateTypes
     {
         Retail,
-        UserSpecified
+        UserSpecified,
+        FuelSameAsMarginalRate = Retail, Constant = Retail, TOU = UserSpecified
     }
 }

@@ -85,6 +85,7 @@ Public Partial Class DrawingGeometry
     Public RenderingZoomFactor As Single = 1.0F
 
     Public UsingGeoInputFile As Boolean = False
+    Public Property IsLoading As Boolean
 
     Private LastFoundationSpaceNum As UShort
     Private LastRoofSpaceNum As UShort

@@ -96,6 +96,7 @@ Public Class Surface
         NeighborRoof
         NeighborEave
         NeighborCeiling
+        ExposedFloor = FloorSim
     End Enum
     Public Enum WallAz
         ''' <summary>

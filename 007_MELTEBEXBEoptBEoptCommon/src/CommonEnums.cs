@@ -8,13 +8,10 @@ namespace MELTEBEX.BEopt.BEoptCommon
     {
         public enum EnumCostEnergyMetric
         {
-            SourceEnergyUseAbs, SourceEnergySavingsAbs, SourceEnergySavingsPercent,
-            SiteEnergyUseAbs, SiteEnergySavingsAbs, SiteEnergySavingsPercent,
-            CO2UseAbs, CO2SavingsAbs, CO2SavingsPercent,
-            AnnualizedCosts, NetPresentValue, LifeCycleCost, SimplePayback, ModifiedPayback,
-            InternalRateOfReturn, ModifiedInternalRateOfReturn, LevelizedCostOfEnergySource, TEDI,
-            Energy, Cost, Loads,
-            NPV = NetPresentValue
+            SourceEnergySavingsPercent = 1, AnnualizedCosts = 2, SourceEnergySavingsAbs = 3, SiteEnergySavingsAbs = 4, SiteEnergySavingsPercent = 5,
+            SourceEnergyUseAbs = 7, SiteEnergyUseAbs = 8, InternalRateOfReturn = 17, ModifiedInternalRateOfReturn = 18, NetPresentValue = 19, LifeCycleCost = 20,
+            CO2SavingsAbs = 21, CO2SavingsPercent = 22, CO2UseAbs = 23, SimplePayback = 27, ModifiedPayback = 28, LevelizedCostOfEnergySource = 29,
+            NPV = NetPresentValue, Cost = AnnualizedCosts, Energy = SourceEnergySavingsPercent, TEDI = SourceEnergySavingsPercent, Loads = SourceEnergyUseAbs
         }
 
         public enum SimulationStatus
@@ -34,7 +31,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
 
         public enum EnumToNextTier { Resume, Scale, Subtract }
 
-        public enum EnumOptionsMetric { InitialCost, PresentValue, IncrCapCost, TEDI, NPV = PresentValue }
+        public enum EnumOptionsMetric { InitialCost, PresentValue, IncrCapCost = InitialCost, TEDI = PresentValue, NPV = PresentValue }
 
         public enum DemandResponseSignalType { AvgDailyTemp, MaxDailyTemp, AvgDailyTDV, MaxDailyTDV }
 

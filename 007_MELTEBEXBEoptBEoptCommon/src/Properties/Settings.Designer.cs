@@ -414,7 +414,7 @@ namespace MELTEBEX.BEopt.BEoptCommon.Properties {
         }
 
         [global::System.Configuration.UserScopedSettingAttribute()]
-        [global::System.Configuration.DefaultSettingValueAttribute("2")]
+        [global::System.Configuration.DefaultSettingValueAttribute("1")]
         public int OptimizationXaxisMetricEnumValue {
             get {
                 return ((int)(this["OptimizationXaxisMetricEnumValue"]));
@@ -425,7 +425,7 @@ namespace MELTEBEX.BEopt.BEoptCommon.Properties {
         }
 
         [global::System.Configuration.UserScopedSettingAttribute()]
-        [global::System.Configuration.DefaultSettingValueAttribute("9")]
+        [global::System.Configuration.DefaultSettingValueAttribute("19")]
         public int OptimizationYaxisMetricEnumValue {
             get {
                 return ((int)(this["OptimizationYaxisMetricEnumValue"]));

@@ -133,6 +133,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
 
     public class Action
     {
+        public enum ActionTypes { Keep = 1, Add, Provide, Subtract, Disconnect, Replace, Acquire }
         private readonly IList<EconomicProperty> _defaultEconProperties;
         private Category _category;
         private ActionType _actionType;

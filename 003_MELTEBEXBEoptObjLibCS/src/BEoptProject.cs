@@ -43,6 +43,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
         public static IList<Group> Groups{get; internal set;}
 
         public static bool isNewProject;
+        public static int numDViewDialogsOpen;
 
         internal static readonly string NotLoadedMsg = "The Library has not been loaded.  Call the Reload method before referencing any of its methods or properties.";
         internal static readonly string OptionLockedMsg = "You can't modify or delete an option that is selected in a case with output.";

@@ -671,7 +671,7 @@ namespace MELTEBEX.BEopt.UICS
                     // In retrofit cases, an equivalent option gets the wear-out prefix unless
                     // every selected lifetime in the category is 0, or every one is the
                     // infinite-lifetime value.
-                    if (_beoptCase.ApplicationType == BEoptCase.ApplicationTypeEnum.Retrofit && selectedOption.RetrofitEvalType == RetrofitEvalType.Equivalent 
+                    if (_beoptCase.ApplicationType == BEoptCase.ApplicationTypeEnum.retrofit && selectedOption.RetrofitEvalType == RetrofitEvalType.Equivalent 
                         && !option.Design.AllSelectedEconPropsInCategoryAreTheSpecifiedValue(option.Option.Category, EconomicType.Lifetime, designMultiple, 0, false, null)
                         && !option.Design.AllSelectedEconPropsInCategoryAreTheSpecifiedValue(option.Option.Category, EconomicType.Lifetime, designMultiple, EconomicProperty.InfiniteLifetimeValue, true, null))
                     {

@@ -154,7 +154,7 @@ namespace MELTEBEX.BEopt.UICS
                 // "0.1,0.12". With no prices, the string stays empty.
                 rtpValues = string.Join(",", utilityRate.Rate.items[0].realtimepricing);
             }
-            _tcRealTimePricing.MapValues(ScheduleUnitsType.normalized, ScheduleWizardTabControl.TabType.RTUTab, rtpValues, false);
+            _tcRealTimePricing.MapValues(ScheduleUnitsType.Generic, ScheduleWizardTabControl.TabType.Annual, rtpValues, false);
         }
 
         private bool SaveValues()

@@ -201,14 +201,14 @@ namespace MELTEBEX.BEopt.UICS
                 {
                     for (int j = 7176; j >= 2305; j--)
                     {
-                        for (int i2 = 0; i2 < data.GetUpperBound(0); i2++)
+                        for (int i2 = 0; i2 <= data.GetUpperBound(0); i2++)
                         {
                             data[i2, j+1] = data[i2, j];
                         }
                     }
                 }
 
-                for (int i2 = 0; i2 < data.GetUpperBound(0); i2++)
+                for (int i2 = 0; i2 <= data.GetUpperBound(0); i2++)
                 {
                     if (!bEPW || (bEPW && epw_vars.ContainsKey(i2)))
                     {

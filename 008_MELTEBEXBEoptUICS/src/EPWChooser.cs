@@ -145,7 +145,7 @@ namespace MELTEBEX.BEopt.UICS
                         {
                             string fileName = Path.GetFileName(str3);
                             dstFile = Path.Combine(BEoptCommon.Properties.Settings.Default.EPWdir, fileName);
-                            client.DownloadFile(str3, dstFile);
+                            client.DownloadFile(Uri.IsWellFormedUriString(str3, UriKind.Absolute) ? str3 : Path.Combine(ApplicationInfo.StartupPath, str3), dstFile);
                             num++;
                             LastDownloadedFiles.Add(fileName);
                         }

@@ -21,6 +21,8 @@ namespace MELTEBEX.BEopt.UICS
 {
     public partial class OptionEditor : Form
     {
+        private static string ToBEoptString(object obj) => CommonMethods.ToBEoptString(obj);
+        private static string SetToolTipTextWidth(string text, int maxWidth) => CommonMethods.SetToolTipTextWidth(text, maxWidth);
 
         private const int NAME_COL_ORD = 0;
         private const int UNIT_COL_ORD = 1;

@@ -648,7 +648,7 @@ namespace MELTEBEX.BEopt.UICS
 
             //Create nodes for each category
             _maxTotalLabelWidth = 0;
-            using (Font newFont = new Font(Font.FontFamily, Font.Size, FontStyle.Regular))
+            Font newFont = new Font(Font.FontFamily, Font.Size, FontStyle.Regular);
             {
                 //Create nodes
                 foreach (var group in BEoptProject.Groups.OrderBy(g => g.DisplayOrder).ToList())

@@ -28,7 +28,7 @@ Partial Class BEopt_MainForm
     Friend WithEvents OptionManagerToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ClearAllToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents ClearAllCasesToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
-    Friend WithEvents tbCases As MELTEBEX.BEopt.CaseTabControl
+    Friend WithEvents tbCases As MELTEBEX.BEopt.BEoptUIVB.CaseTabControl
     Friend WithEvents TimeseriesOutputToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents GenerateDetailedReportToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents tmrHandleCountChecker As System.Windows.Forms.Timer

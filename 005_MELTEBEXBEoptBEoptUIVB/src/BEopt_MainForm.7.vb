@@ -12,8 +12,8 @@ Imports MELTEBEX.BEopt.BEoptCommon
 
 Partial Public Class BEopt_MainForm
     Inherits System.Windows.Forms.Form
+    Implements IMainForm
 
-    Private WithEvents SelectedCase As ObjLibCS.BEoptCase
 
     ''' <summary>
     ''' Event handlers on the case are detached first because adding a tab page changes the active

@@ -6,7 +6,6 @@ Partial Public Class BEopt_MainForm
     Inherits System.Windows.Forms.Form
 
 #Region "Members"
-    Private Property SelectedCase() As ObjLibCS.BEoptCase
 
     'Required by the Windows Form Designer
 
@@ -30,7 +29,7 @@ Partial Public Class BEopt_MainForm
     Private Sub SetRunButtonsVisibility()
         'Takes in a value telling whether to update the toolbar Run button
         Dim isAnyCaseWithoutOutput As Boolean = False
-        For Each NewCase In BEoptProject.Cases
+        For Each NewCase As BEoptCase In BEoptProject.Cases
             If NewCase.HasOutput = False Then
                 isAnyCaseWithoutOutput = True
                 Exit For
@@ -129,7 +128,7 @@ Partial Public Class BEopt_MainForm
 
     Private Sub SetControlsForAnyCasesWithOutput()
         Dim numCasesWithOutput As Integer = 0
-        For Each NewCase In BEoptProject.Cases
+        For Each NewCase As BEoptCase In BEoptProject.Cases
             If NewCase.HasOutput = True Then
                 numCasesWithOutput += 1
             End If
@@ -388,7 +387,7 @@ Partial Public Class BEopt_MainForm
         Dim Dlg As OptionManager = New OptionManager(CategoryName, Me.Font)
         If Not Dlg Is Nothing AndAlso Not Dlg.IsDisposed AndAlso Not Dlg.Disposing AndAlso Dlg.ShowDialog(Me) = System.Windows.Forms.DialogResult.OK Then
             'Update all cases with their default options
-            For Each NewCase In BEoptProject.Cases
+            For Each NewCase As BEoptCase In BEoptProject.Cases
                 ' On OK every case's selections are reset, not just the selected case's.
                 NewCase.DefaultSelections()
             Next

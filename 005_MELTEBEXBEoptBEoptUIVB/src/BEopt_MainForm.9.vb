@@ -21,6 +21,7 @@ Partial Public Class BEopt_MainForm
         OPTIONS = 1
         SITE = 2
         OUTPUT = 3
+        INPUTS = OPTIONS
     End Enum
 
 End Class

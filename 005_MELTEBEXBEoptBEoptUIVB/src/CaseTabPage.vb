@@ -11,7 +11,7 @@ Partial Public Class CaseTabPage
     Private _priorAnalysisMode As MELTEBEX.BEopt.ObjLibCS.AnalysisModeEnum
     Private _priorApplicationType As MELTEBEX.BEopt.ObjLibCS.BEoptCase.ApplicationTypeEnum
 
-    Private _Text As String
+    Private _Text As String = String.Empty
     Public Overrides Property Text() As String
         Get
             Return _Text
@@ -865,7 +865,7 @@ Partial Public Class CaseTabPage
 
         'Select New Tab for New Design
         If selectTab And Not tabPos Is Nothing Then
-            SelectedDesignTab = Me.DesignTabCtrl.TabPages.Item(tabPos)
+            SelectedDesignTab = Me.DesignTabCtrl.TabPages.Item(tabPos.Value)
             Me.OptionControl.CurrentDesign = SelectedDesignTab.Design
         End If
     End Sub
@@ -1038,7 +1038,7 @@ Partial Public Class CaseTabPage
             analysisPrompt = "Are you sure you wish to generate timeseries output for the selected points? This will involve running additional simulations."
         End If
 
-        Dim optionsOptions As New TimeseriesOutputDialog(analysisType,
+        Dim optionsOptions As New HourlyOutputDialog(analysisType,
                                                          analysisPrompt,
                                                          "Include reference building",
                                                          RefBldgExists,

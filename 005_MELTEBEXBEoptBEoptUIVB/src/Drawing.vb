@@ -1003,7 +1003,7 @@ Public Class Drawing
         'Do not draw roof attics until drawing is updated to show them
         For i = 0 To DwgGeo.NumSurfaces - 1
             With DwgGeo.Surfaces(i)
-                If .SurfaceType = Surface.SurfaceTypeEnum.RoofCeiling Or (.SurfaceType = Surface.SurfaceTypeEnum.Floor And .IsShade And DwgGeo.spaces(.SpaceBelow).SpaceType <> Space.SpaceTypeEnum.RoofAttic) Then
+                If .SurfaceType = Surface.SurfaceTypeEnum.Ceiling Or (.SurfaceType = Surface.SurfaceTypeEnum.FloorSim And .IsShade And DwgGeo.spaces(.SpaceBelow).SpaceType <> Space.SpaceTypeEnum.Roof) Then
                     tmpRoofAtticFloors(tmpRoofAtticFloors.Count - 1) = DwgGeo.Surfaces(i).DeepClone()
                     tmpRoofAtticFloors.Resize(tmpRoofAtticFloors.Count + 1, True)
                 End If

@@ -160,7 +160,7 @@ Class DrawingTestSuite
     Private Function ValidateDrawing(ByRef TestNum As Short, _
         ByRef PerformTest As Boolean) As Boolean
         Dim xmlDoc As String
-        xmlDoc = ObjLibCS.BEoptXML.CreateXMLFromGeometry(ObjLibCS.BEoptProject.Cases(Cases.Base), DwgGeo, False, TestGeometryDirectory & GetTestFileName(TestNum), Application.ProductVersion)
+        xmlDoc = ObjLibCS.BEoptXML.CreateXMLFromGeometry(ObjLibCS.BEoptProject.Cases(0), DwgGeo, False, TestGeometryDirectory & GetTestFileName(TestNum), Application.ProductVersion)
         ' When PerformTest is False, nothing is compared and the default False is returned.
         If PerformTest Then ValidateDrawing = CompareResults(xmlDoc, GetTestFileName(TestNum))
     End Function

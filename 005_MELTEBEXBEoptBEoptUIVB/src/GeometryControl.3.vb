@@ -70,7 +70,7 @@ Partial Public Class GeometryControl
     Private Sub GeometryControl_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseEnter
         RaiseEvent StatusMessage(String.Empty)
     End Sub
-    Private Sub GeometryControl_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize
+    Private Sub GeometryControl_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         Resize()
     End Sub
     Private Sub GeometryControl_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseWheel

@@ -22,7 +22,8 @@ Public Class HourlyOutputDialog
         End Try
     End Sub
 
-    Public Sub New(ByVal Title As String, ByVal Instructions As String, ByVal checkbox1Text As String, ByVal checkbox1checked As Boolean, ByVal checkbox1enabled As Boolean, Optional ByVal RetrofitAnalysisPeriod As Integer? = Nothing)
+    Public Sub New(ByVal Title As String, ByVal Instructions As String, ByVal checkbox1Text As String, ByVal checkbox1checked As Boolean, ByVal checkbox1enabled As Boolean, ByVal parentFont As Font, Optional ByVal RetrofitAnalysisPeriod As Integer? = Nothing)
+        Me.Font = parentFont
         InitializeComponent()
         Try
             'Set Title and Instructions

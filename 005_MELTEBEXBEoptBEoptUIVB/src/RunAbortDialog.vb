@@ -1,6 +1,6 @@
 Public Class RunAbortDialog
 
-    Public Sub New(ByVal caption As String, ByVal msg As String, ByVal ShowClearOutputCheckbox As Boolean, ByVal parentFont As Drawing.Font)
+    Public Sub New(ByVal caption As String, ByVal msg As String, ByVal ShowClearOutputCheckbox As Boolean, ByVal parentFont As System.Drawing.Font)
 
         ' Set before InitializeComponent so the added controls take the caller's font.
         Me.Font = parentFont

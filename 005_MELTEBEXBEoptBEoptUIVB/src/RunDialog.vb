@@ -204,7 +204,7 @@ Public Class RunDialog
         ' Any case with a geometry error sets the warning, and later rows never clear it.
         If someCase.DwgGeo.GeometryErrorID > 0 Then
             msgWarnLabel.Text = "* See errors on Geometry Screen."
-            msgWarnLabel.ForeColor = Drawing.Color.Red
+            msgWarnLabel.ForeColor = System.Drawing.Color.Red
         End If
     End Sub
     Private Sub TableLayoutAddRow(ByRef aRow As RunDlgRow)
@@ -331,7 +331,7 @@ Public Class RunDialog
             ErrorDisplayForm.ShowError(ex)
         End Try
     End Sub
-    Public Sub New(ByVal MainForm As Form, ByVal parentFont As Drawing.Font)
+    Public Sub New(ByVal MainForm As Form, ByVal parentFont As System.Drawing.Font)
         ' The font is assigned before InitializeComponent. The header fonts built in Load derive
         ' from it, and AutoScaleMode None means no rescaling.
         Me.Font = parentFont

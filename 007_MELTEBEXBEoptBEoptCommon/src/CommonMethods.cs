@@ -40,6 +40,15 @@ namespace MELTEBEX.BEopt.BEoptCommon
             return obj.ToString();
         }
 
+        /// <summary>
+        /// A Visual Basic form that imports CommonMethods calls ToBEoptString(x) unqualified, which
+        /// binds as an extension call on the form itself: it describes x.
+        /// </summary>
+        public static string ToBEoptString(this object receiver, object obj)
+        {
+            return ToBEoptString(obj);
+        }
+
         /// <summary>Quotes a CSV field when it holds a comma, a quote or a line break.</summary>
         public static string CsvFormat(this object value)
         {
@@ -214,14 +223,14 @@ namespace MELTEBEX.BEopt.BEoptCommon
             return FileCopy(source, destination, overwrite, retries, delay, logger, showError);
         }
 
-        public static bool FileMove(string source, string destination)
-        {
-            return FileMove(source, destination, null);
-        }
-
         public static bool FileMove(string source, string destination, SQLiteConnection connection, int retries = 5, int delay = 1000, Logger logger = null)
         {
             ReleaseConnection(connection);
+            return FileMove(source, destination, retries, delay, logger);
+        }
+
+        public static bool FileMove(string source, string destination, int retries = 5, int delay = 1000, Logger logger = null)
+        {
             return Retry("Move " + source + " to " + destination, () => { if (File.Exists(destination)) File.Delete(destination); File.Move(source, destination); }, retries, delay, logger);
         }
 

@@ -341,9 +341,12 @@ Partial Public Class BEopt_MainForm
         Try
             UIEventLogger.LogUIEvent("sender: " + ToBEoptString(sender) + ToBEoptString(e))
             ' The outgoing tab's view is saved first, while that tab is still the selected one.
-            ' Only after that is its option control hidden.
-            SetLastTabView()
-            If e.TabPage IsNot Nothing Then CType(e.TabPage, CaseTabPage).OptionControl.Visible = False
+            ' Only after that is its option control hidden. Mono also raises this when the first
+            ' tab is added, with no outgoing tab.
+            If e.TabPage IsNot Nothing Then
+                SetLastTabView()
+                CType(e.TabPage, CaseTabPage).OptionControl.Visible = False
+            End If
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
         End Try

@@ -21,21 +21,18 @@ Public Class Splash
     Private Delegate Sub CommonDelegate()
 
     ''' <summary>
-    ''' Shows the splash modally on its own STA thread, as Windows Forms requires, so the caller can
-    ''' keep loading. The thread is a background thread so it never keeps the process alive.
-    ''' Controls are re-enabled in case an earlier OK press disabled them.
+    ''' Shows the splash without blocking, so the caller can keep loading; the main form is
+    ''' disabled until the user has chosen. Controls are re-enabled in case an earlier OK press
+    ''' disabled them.
     ''' </summary>
     Public Sub ShowSplashScreen(Optional ByVal loadingProject As String = "", Optional ByVal ForceDoNotShowChoices As Boolean = False)
         Try
             _LoadingProject = loadingProject
             _forceDoNotShowChoices = ForceDoNotShowChoices
             SetUserChoiceControlsEnabled(True)
-            _thread = New Threading.Thread(
-                Sub()
-                    Me.ShowDialog()
-                End Sub) With {.IsBackground = True}
-            _thread.SetApartmentState(ApartmentState.STA)
-            _thread.Start()
+            ' Shown on the calling thread: Mono's X11 driver hangs when a second thread runs its own
+            ' message loop (a scroll on one thread waits for an event the other one takes).
+            Me.Show()
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
         End Try
@@ -133,8 +130,8 @@ Public Class Splash
             ' Closes only after the main form is shown. Otherwise the choice is just recorded, and
             ' CloseForm closes the splash later.
             If _mainFormVisible Then
-                Me.Close()
                 Me.Invoke(New CommonDelegate(AddressOf RaiseSplashScreenClosedEvent))
+                Me.Close()
             End If
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)

@@ -309,7 +309,7 @@ Partial Public Class BEopt_MainForm
         End Try
     End Sub
 
-    Private Sub TsbNewProject_Click(sender As Object, e As EventArgs) Handles tsbNewProject.Click
+    Private Sub TsbNewProject_Click(sender As Object, e As EventArgs) Handles tsbNewProject.Click, NewProjectToolStripMenuItem.Click
         Try
             UIEventLogger.LogUIEvent("sender: " & CommonMethods.ToBEoptString(sender))
             ' The following Refresh is needed to get rid of a black instance of prior 
@@ -321,7 +321,7 @@ Partial Public Class BEopt_MainForm
         End Try
     End Sub
 
-    Private Sub TsbOpenProject_Click(sender As Object, e As EventArgs) Handles tsbOpenProject.Click
+    Private Sub TsbOpenProject_Click(sender As Object, e As EventArgs) Handles tsbOpenProject.Click, OpenProjectToolStripMenuItem.Click
         Try
             UIEventLogger.LogUIEvent("sender: " & CommonMethods.ToBEoptString(sender))
             OpenProjectWithPrompt("")
@@ -330,7 +330,7 @@ Partial Public Class BEopt_MainForm
         End Try
     End Sub
 
-    Private Sub ToolStripButton2_Click(sender As Object, e As EventArgs) Handles tsbSaveProject.Click
+    Private Sub ToolStripButton2_Click(sender As Object, e As EventArgs) Handles tsbSaveProject.Click, SaveToolStripMenuItem.Click
         Try
             UIEventLogger.LogUIEvent("sender: " & CommonMethods.ToBEoptString(sender))
             SaveProject(BEoptProject.SaveFilename)

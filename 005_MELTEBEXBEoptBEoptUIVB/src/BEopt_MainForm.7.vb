@@ -181,7 +181,7 @@ Partial Public Class BEopt_MainForm
         Cursor.Current = Cursors.Default
     End Sub
 
-    Private Sub ClearCaseHandler()
+    Private Sub ClearCaseHandler() Handles ClearToolStripMenuItem.Click, ClearToolStripMenuItem1.Click
         ClearCase()
     End Sub
     Private Sub ClearCase(Optional ByVal clearAllCases As Boolean = False)

@@ -24,12 +24,15 @@ namespace MELTEBEX.BEopt.UICS
         private Category _gridCategory;
         private IList<DesignOption> _gridRows = new List<DesignOption>();
         private bool _evalAtColumn;
+        private readonly HashSet<string> _hiddenColumns = new HashSet<string>();
 
         public HScrollBar HBar { get; } = new HScrollBar { Dock = DockStyle.Bottom, Visible = false };
         /// <summary>
         /// The tree's selected node as "level||text".
         /// </summary>
         public string CurrentNode { get; set; }
+        /// <summary>The category whose options the grid shows, or null.</summary>
+        public Category GridCategory { get { return _gridCategory; } }
 
         public OptionControl(BEoptDesign design, BEoptCase aCase, Font parentFont)
         {
@@ -135,7 +138,7 @@ namespace MELTEBEX.BEopt.UICS
                 return;
             _gridRows = _gridCategory.AvailableDesignOptionsForCategory(_currentDesign, BEoptProject.ShowNonMeasureOptions);
             _evalAtColumn = _beoptCase.ApplicationType == BEoptCase.ApplicationTypeEnum.retrofit && _currentDesign.DesignType != BEoptDesign.DesignTypeEnum.Existing;
-            IList<PhysicalPropertyType> propTypes = _gridRows.SelectMany(d => d.Option.Properties.Select(p => p.PhysicalPropertyType)).Where(t => t != null).Distinct().OrderBy(t => t.DisplayOrder).ToList();
+            IList<PhysicalPropertyType> propTypes = GridPropertyTypes().Where(t => !_hiddenColumns.Contains(t.Name)).ToList();
             int firstProp = _evalAtColumn ? 2 : 1;
 
             _grid.Clear();
@@ -172,6 +175,31 @@ namespace MELTEBEX.BEopt.UICS
             _grid.ResizeRows();
             _grid.ReadOnly = ReadOnly;
             RefreshGridSelections();
+        }
+
+        private IList<PhysicalPropertyType> GridPropertyTypes()
+        {
+            return _gridRows.SelectMany(d => d.Option.Properties.Select(p => p.PhysicalPropertyType)).Where(t => t != null).Distinct().OrderBy(t => t.DisplayOrder).ToList();
+        }
+
+        /// <summary>
+        /// Lets the user pick which property columns the grid shows.
+        /// </summary>
+        public void ChooseColumns()
+        {
+            if (_gridCategory == null)
+                return;
+            IList<string> names = GridPropertyTypes().Select(t => t.Name).ToList();
+            using (var form = new ListSelectionForm("Columns to show:", "Choose Columns", names, names.Where(n => !_hiddenColumns.Contains(n)).ToList()))
+            {
+                if (form.ShowDialog(this) != DialogResult.OK)
+                    return;
+                foreach (string name in names)
+                {
+                    if (form.SelectedItems.Contains(name)) _hiddenColumns.Remove(name); else _hiddenColumns.Add(name);
+                }
+            }
+            RefreshGridOptions(_gridCategory);
         }
 
         /// <summary>

@@ -15,6 +15,12 @@ namespace MELTEBEX.BEopt.BEoptCommon
         {
             try
             {
+                // Off Windows the command shell's "cmd /C line" runs as "sh -c 'line'".
+                if (CommonMethods.RunningOnUnix && procName == "cmd" && procArgs.StartsWith("/C "))
+                {
+                    procName = "sh";
+                    procArgs = "-c '" + procArgs.Substring(3).Replace("'", "'\\''") + "'";
+                }
                 StartInfo.WorkingDirectory = workingDir;
                 StartInfo.FileName = procName;
                 StartInfo.Arguments = procArgs;

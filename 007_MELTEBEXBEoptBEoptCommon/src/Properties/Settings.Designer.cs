@@ -392,7 +392,7 @@ namespace MELTEBEX.BEopt.BEoptCommon.Properties {
         }
 
         [global::System.Configuration.UserScopedSettingAttribute()]
-        [global::System.Configuration.DefaultSettingValueAttribute("openstudio")]
+        [global::System.Configuration.DefaultSettingValueAttribute("openstudio/openstudio")]
         public string OpenStudioExe {
             get {
                 return ((string)(this["OpenStudioExe"]));
@@ -491,7 +491,7 @@ namespace MELTEBEX.BEopt.BEoptCommon.Properties {
         }
 
         [global::System.Configuration.UserScopedSettingAttribute()]
-        [global::System.Configuration.DefaultSettingValueAttribute("Modeling/rules.rb")]
+        [global::System.Configuration.DefaultSettingValueAttribute("Modeling/rules.py")]
         public string RulesScriptPath {
             get {
                 return ((string)(this["RulesScriptPath"]));

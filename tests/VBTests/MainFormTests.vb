@@ -1,0 +1,47 @@
+Imports System.Collections.ObjectModel
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports MELTEBEX.BEopt.BEoptCommon
+Imports MELTEBEX.BEopt.BEoptCommon.Properties
+Imports MELTEBEX.BEopt.BEoptUIVB
+
+''' <summary>
+''' The main program's start: its command line and the main form's first project.
+''' </summary>
+<Collection("Main form")>
+Public Class MainFormTests
+
+    ''' <summary>
+    ''' Runs from the test's folder, which holds the shipped data, with the given command line.
+    ''' </summary>
+    Private Shared Sub StartAs(ParamArray args As String())
+        Dim dir As String = Path.GetDirectoryName(GetType(MainFormTests).Assembly.Location)
+        GetType(ApplicationInfo).GetField("_startuppath", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, dir)
+        Dim myProject As Type = GetType(BEopt_MainForm).Assembly.GetType("MELTEBEX.BEopt.BEoptUIVB.My.MyProject")
+        Dim app As Object = myProject.GetProperty("Application", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        app.GetType().GetProperty("InternalCommandLine", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(app, New ReadOnlyCollection(Of String)(args))
+    End Sub
+
+    <Fact>
+    Public Sub MainFormLoadsWithTheNewProjectsCaseTab()
+        StartAs()
+        Settings.Default.DoNotAskAgainSplash = True
+        ApplicationInfo.IsProjectDirty = False
+        Using form As New BEopt_MainForm()
+            form.Show()
+            Application.DoEvents()
+            Assert.Equal(1, form.tbCases.TabPages.Count)
+            Assert.Equal(1, ObjLibCS.BEoptProject.Cases.Count)
+            form.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CommandLineRefusesAProjectWithAGeometryInput()
+        StartAs("--project", "house.BEopt", "--geoInput", "house.inp")
+        Assert.Throws(Of CmdLineArgManager.InvalidCmdLineArgs)(Sub() CmdLineArgManager.Init())
+        StartAs("--project", "house.BEopt")
+        CmdLineArgManager.Init()
+        Assert.Equal("house.BEopt", CmdLineArgManager.ProjectFile())
+    End Sub
+End Class

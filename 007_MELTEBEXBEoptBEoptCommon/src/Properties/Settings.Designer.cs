@@ -39,47 +39,35 @@ namespace MELTEBEX.BEopt.BEoptCommon.Properties {
             }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("Modeling/calc_utility_tariff.rb")]
         public string CalcUtilityTariffRb {
             get {
                 return ((string)(this["CalcUtilityTariffRb"]));
             }
-            set {
-                this["CalcUtilityTariffRb"] = value;
-            }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("Emissions")]
         public string CambiumDirectory {
             get {
                 return ((string)(this["CambiumDirectory"]));
             }
-            set {
-                this["CambiumDirectory"] = value;
-            }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("ReleaseNotes.txt")]
         public string Changelog {
             get {
                 return ((string)(this["Changelog"]));
             }
-            set {
-                this["Changelog"] = value;
-            }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("Data")]
         public string DataDirectory {
             get {
                 return ((string)(this["DataDirectory"]));
-            }
-            set {
-                this["DataDirectory"] = value;
             }
         }
 
@@ -116,14 +104,11 @@ namespace MELTEBEX.BEopt.BEoptCommon.Properties {
             }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("DView/DView.exe")]
         public string DViewExe {
             get {
                 return ((string)(this["DViewExe"]));
-            }
-            set {
-                this["DViewExe"] = value;
             }
         }
 
@@ -138,25 +123,19 @@ namespace MELTEBEX.BEopt.BEoptCommon.Properties {
             }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("Empty.Output.sqlite")]
         public string EmptyOutputDB {
             get {
                 return ((string)(this["EmptyOutputDB"]));
             }
-            set {
-                this["EmptyOutputDB"] = value;
-            }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("Empty.Project.sqlite")]
         public string EmptyProjectDB {
             get {
                 return ((string)(this["EmptyProjectDB"]));
-            }
-            set {
-                this["EmptyProjectDB"] = value;
             }
         }
 
@@ -237,14 +216,11 @@ namespace MELTEBEX.BEopt.BEoptCommon.Properties {
             }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("Weather/EPWs.csv")]
         public string EPWsCSVPath {
             get {
                 return ((string)(this["EPWsCSVPath"]));
-            }
-            set {
-                this["EPWsCSVPath"] = value;
             }
         }
 
@@ -259,14 +235,11 @@ namespace MELTEBEX.BEopt.BEoptCommon.Properties {
             }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("Help/index.html")]
         public string HelpFile {
             get {
                 return ((string)(this["HelpFile"]));
-            }
-            set {
-                this["HelpFile"] = value;
             }
         }
 
@@ -303,69 +276,51 @@ namespace MELTEBEX.BEopt.BEoptCommon.Properties {
             }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("Modeling/hpc/boto_example.cfg")]
         public string HPCAmazonBotoExampleConfigPath {
             get {
                 return ((string)(this["HPCAmazonBotoExampleConfigPath"]));
             }
-            set {
-                this["HPCAmazonBotoExampleConfigPath"] = value;
-            }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("Modeling/hpc/hpc_amazon.py")]
         public string HPCAmazonPath {
             get {
                 return ((string)(this["HPCAmazonPath"]));
             }
-            set {
-                this["HPCAmazonPath"] = value;
-            }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("Data Source={0};Version=3;BinaryGUID=False;")]
         public string LibraryDBConnection {
             get {
                 return ((string)(this["LibraryDBConnection"]));
             }
-            set {
-                this["LibraryDBConnection"] = value;
-            }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("100")]
         public int MaxCharsToDisplayInTextboxes {
             get {
                 return ((int)(this["MaxCharsToDisplayInTextboxes"]));
             }
-            set {
-                this["MaxCharsToDisplayInTextboxes"] = value;
-            }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("10")]
         public int MaxSelectedDesigns {
             get {
                 return ((int)(this["MaxSelectedDesigns"]));
             }
-            set {
-                this["MaxSelectedDesigns"] = value;
-            }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("Modeling")]
         public string ModelingDirectory {
             get {
                 return ((string)(this["ModelingDirectory"]));
-            }
-            set {
-                this["ModelingDirectory"] = value;
             }
         }
 
@@ -380,14 +335,11 @@ namespace MELTEBEX.BEopt.BEoptCommon.Properties {
             }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("OpenEI")]
         public string OpenEIRatesDirectory {
             get {
                 return ((string)(this["OpenEIRatesDirectory"]));
-            }
-            set {
-                this["OpenEIRatesDirectory"] = value;
             }
         }
 
@@ -435,14 +387,11 @@ namespace MELTEBEX.BEopt.BEoptCommon.Properties {
             }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("Modeling/pre_optimize.rb")]
         public string PreOptimizeRb {
             get {
                 return ((string)(this["PreOptimizeRb"]));
-            }
-            set {
-                this["PreOptimizeRb"] = value;
             }
         }
 
@@ -457,14 +406,11 @@ namespace MELTEBEX.BEopt.BEoptCommon.Properties {
             }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("Data Source={0};Version=3;BinaryGUID=False;")]
         public string ProjectDBConnection {
             get {
                 return ((string)(this["ProjectDBConnection"]));
-            }
-            set {
-                this["ProjectDBConnection"] = value;
             }
         }
 
@@ -479,36 +425,27 @@ namespace MELTEBEX.BEopt.BEoptCommon.Properties {
             }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("Rules.sqlite")]
         public string RulesDB {
             get {
                 return ((string)(this["RulesDB"]));
             }
-            set {
-                this["RulesDB"] = value;
-            }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("Modeling/rules.py")]
         public string RulesScriptPath {
             get {
                 return ((string)(this["RulesScriptPath"]));
             }
-            set {
-                this["RulesScriptPath"] = value;
-            }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("Modeling/run_simulation.rb")]
         public string RunSimulationRb {
             get {
                 return ((string)(this["RunSimulationRb"]));
-            }
-            set {
-                this["RunSimulationRb"] = value;
             }
         }
 
@@ -611,14 +548,11 @@ namespace MELTEBEX.BEopt.BEoptCommon.Properties {
             }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("Library.sqlite")]
         public string StartupLibraryDB {
             get {
                 return ((string)(this["StartupLibraryDB"]));
-            }
-            set {
-                this["StartupLibraryDB"] = value;
             }
         }
 
@@ -628,30 +562,21 @@ namespace MELTEBEX.BEopt.BEoptCommon.Properties {
             get {
                 return ((string)(this["TestGeometryDirectory"]));
             }
-            set {
-                this["TestGeometryDirectory"] = value;
-            }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("TestSimulations")]
         public string TestSimulationsDirectory {
             get {
                 return ((string)(this["TestSimulationsDirectory"]));
             }
-            set {
-                this["TestSimulationsDirectory"] = value;
-            }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
         [global::System.Configuration.DefaultSettingValueAttribute("Weather")]
         public string WeatherDirectory {
             get {
                 return ((string)(this["WeatherDirectory"]));
-            }
-            set {
-                this["WeatherDirectory"] = value;
             }
         }
 

@@ -44,7 +44,6 @@ namespace MELTEBEX.BEopt.ObjLibCS
                     {
                         IncentiveLimits.Add(new IncentiveLimit(aCase, entity, isTaxCredit, isPV, false));
                         var types = isPV ? new[] { EnumIncentiveType.Fixed, EnumIncentiveType.Percent, EnumIncentiveType.Capacity, EnumIncentiveType.Performance } : new[] { EnumIncentiveType.Fixed, EnumIncentiveType.Percent, EnumIncentiveType.Performance };
-                        if (isPV && !isTaxCredit) types = types.Concat(new[] { EnumIncentiveType.PerKWh }).ToArray();
                         foreach (EnumIncentiveType type in types)
                             Incentives.Add(new Incentive(aCase, entity, type, isTaxCredit, isPV, false, 0f, isPV ? EnumIncentiveTierMinType.kW : EnumIncentiveTierMinType.MinPVEfficiency));
                     }

@@ -176,7 +176,7 @@ Partial Public Class SiteControl
         End Try
     End Sub
 
-    Private Sub BtnCopyOpenEIRate_Click(sender As Object, e As EventArgs, Optional ByRef AutoSave As Boolean = False)
+    Private Sub BtnCopyOpenEIRate_Click(sender As Object, e As EventArgs, Optional ByRef AutoSave As Boolean = False) Handles btnCopyOpenEIRate.Click
         Dim newName As String
         Dim sPrevDir As String = Path.Combine(ApplicationInfo.GetTempInputDir(""), BEoptCommon.Properties.Settings.Default.DataDirectory, "CustomRates")
         Dim existingNames As IList(Of String)

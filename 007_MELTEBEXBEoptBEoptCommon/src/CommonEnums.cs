@@ -27,7 +27,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
 
         public enum EnumIncentiveEntity { Federal, State, Utility, Local }
 
-        public enum EnumIncentiveTierMinType { kW, MinPVCapacity, MinPVEfficiency }
+        public enum EnumIncentiveTierMinType { kW, MinPVEfficiency, MinPVCapacity = kW }
 
         public enum EnumToNextTier { Resume, Scale, Subtract }
 

@@ -206,12 +206,14 @@ namespace MELTEBEX.BEopt.ObjLibCS
                 CreateDesign(this, null, BEoptDesign.DesignTypeEnum.Design);
 
                 // A new case starts with the user-design reference building. Only the first match
-                // is taken.
+                // is taken; its type and name are kept too, as the setter keeps them, for Save.
                 foreach (RefBldg refBldg in _analysisMode.GetReferenceBuildings(_applicationType, this))
                 {
                     if (refBldg.Type == RefBldgType.UserDesign)
                     {
                         _referenceBuilding = refBldg;
+                        _referenceBuildingType = refBldg.Type;
+                        _referenceBuildingDesignName = refBldg.Name;
                         break;
                     }
                 }
@@ -227,6 +229,8 @@ namespace MELTEBEX.BEopt.ObjLibCS
                 // The reference building is deep-copied so the two cases do not share one RefBldg
                 // instance.
                 _referenceBuilding = sourceCase.ReferenceBuilding.DeepCopy();
+                _referenceBuildingType = sourceCase.ReferenceBuildingType;
+                _referenceBuildingDesignName = sourceCase.ReferenceBuildingDesignName;
                 _terrain = sourceCase.Terrain;
                 _groundConductivity = sourceCase.GroundConductivity;
                 _optimizationStopContraint = sourceCase.OptimizationStopContraint;

@@ -764,9 +764,9 @@ namespace MELTEBEX.BEopt.ObjLibCS
                 {
                     FilesToZip.Add(aCase.WeatherFileName);
                 }
-                // The custom rate path is built from the case's electricity fuel. Only an existing
-                // file is added.
-                string customRateFile = Path.Combine(ApplicationInfo.GetTempInputDir(), Settings.Default.DataDirectory, "CustomRates", CaseFuel.GetFuel(aCase.Fuels, "Electricity").CustomRateFilename);
+                // The custom rate path is built from the case's electricity fuel (a case that never
+                // had one has none). Only an existing file is added.
+                string customRateFile = Path.Combine(ApplicationInfo.GetTempInputDir(), Settings.Default.DataDirectory, "CustomRates", CaseFuel.GetFuel(aCase.Fuels, "Electricity").CustomRateFilename ?? "");
                 if (!string.IsNullOrEmpty(customRateFile) && File.Exists(customRateFile) && !FilesToZip.Contains(customRateFile))
                 {
                     FilesToZip.Add(customRateFile);

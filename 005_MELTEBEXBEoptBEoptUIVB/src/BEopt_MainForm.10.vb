@@ -12,6 +12,7 @@ Partial Public Class BEopt_MainForm
         InitializeComponent()
         _logger = LogManager.GetCurrentClassLogger()
         RecentFileList = New List(Of String)
+        _errorWindow = New UICS.Errors(Font)
     End Sub
 
     Private Sub BEopt_MainForm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
@@ -44,6 +45,7 @@ Partial Public Class BEopt_MainForm
             AddHandler RunMgr.UpdateProgressBar, AddressOf HandleUpdateProgressBar
             AddHandler RunMgr.UpdateProgressLabel, AddressOf HandleUpdateProgressLabel
             AddHandler RunMgr.UpdateProgressLabelString, AddressOf HandleUpdateProgressLabel
+            AddHandler RunMgr.OutputDataChanged, AddressOf HandleOutputDataChanged
 
             RefreshRecentFilesMenu()
 
@@ -61,6 +63,17 @@ Partial Public Class BEopt_MainForm
             If CmdLineArgManager.RunGeoTestSuite() Then
                 DrawingTestSuite.GetTestSuiteInstance(SelectedCase.DwgGeo).RunAllGeometryTests()
             End If
+        Catch ex As Exception
+            ErrorDisplayForm.ShowError(ex)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Each iteration's results are drawn on the case's output screen as they come in.
+    ''' </summary>
+    Private Sub HandleOutputDataChanged(aCase As BEoptCase)
+        Try
+            CaseTabPageFromCase(aCase)?.OutputControl.RefreshSubViews()
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
         End Try
@@ -140,7 +153,8 @@ Partial Public Class BEopt_MainForm
     Private Sub QuitToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles QuitToolStripMenuItem.Click
         Try
             UIEventLogger.LogUIEvent("sender: " & CommonMethods.ToBEoptString(sender))
-            Close()
+            ' Quitting closes the project first: its save prompt can cancel the quit.
+            If CloseProject() Then Close()
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
         End Try

@@ -374,6 +374,9 @@ Partial Public Class BEopt_MainForm
             If tbCases.isReorderingTabs = False Then
                 _selectedTab.GeoControl.Redraw()
                 SetView(SelectedCase)
+                ' The tab pages show and hide before _selectedTab is set, so the output menus are
+                ' set again for it.
+                HandleOutputScreenDisplayed(Nothing, Nothing)
                 SetAnalysisModeMenuChecks()
                 SetOutputButtonAndGraphMenu()
                 SetClearEnabledState()

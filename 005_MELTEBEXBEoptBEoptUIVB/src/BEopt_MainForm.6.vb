@@ -624,6 +624,9 @@ Partial Public Class BEopt_MainForm
             _caseTabNumToSelect = TabNum - 1
         End If
         ClearTabPage(TabNum)
+        ' Mono neither shows nor reports the tab that moves into the removed tab's place, so it is
+        ' selected anew.
+        If _caseTabNumToSelect = TabNum Then tbCases.SelectedIndex = -1 : tbCases.SelectedIndex = TabNum
         SetRunButtonsVisibility()
         SetControlsForAnyCasesWithOutput()
 

@@ -37,7 +37,7 @@ Partial Public Class BEopt_MainForm
         Next
 
         'Run button visibility
-        If _runMgrState = RunMgrState.Idle And RunMgr.isPostProcessing = False Then
+        If _runMgrState = RunMgrState.Running And RunMgr.isPostProcessing = False Then
             tslRun.Visible = True
             tsbRun.Visible = True
             RunToolStripMenuItem1.Enabled = True
@@ -47,7 +47,7 @@ Partial Public Class BEopt_MainForm
             AbortToolStripMenuItem.Enabled = True
         Else
             ' Here Run shows without Pause or Abort, and only while some case still lacks output.
-            If isAnyCaseWithoutOutput = True And (_runMgrState <> RunMgrState.Idle OrElse RunMgr.isPostProcessing = False) Then
+            If isAnyCaseWithoutOutput = True And (_runMgrState <> RunMgrState.Running OrElse RunMgr.isPostProcessing = False) Then
                 tslRun.Visible = True
                 tsbRun.Visible = True
                 tsbRun.Enabled = True
@@ -104,9 +104,9 @@ Partial Public Class BEopt_MainForm
             chkPurgeOutputChecked = True
         End If
 
-        ' Stop runs only when RunMgr.State is Idle. In any other state a confirmed abort changes
-        ' nothing here.
-        If RunMgr.State = RunMgrState.Idle Then
+        ' Stop runs only while RunMgr.State is Running. In any other state a confirmed abort
+        ' changes nothing here.
+        If RunMgr.State = RunMgrState.Running Then
             If AbortConfirmed Then
                 ' Run, pause and abort are disabled before Stop so they cannot be clicked again
                 ' while it runs under the wait cursor.

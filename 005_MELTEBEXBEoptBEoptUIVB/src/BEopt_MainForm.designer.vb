@@ -1231,6 +1231,8 @@ Partial Class BEopt_MainForm
         '
         'StatusStrip1
         '
+        ' Fixed height: under Mono an auto-sized strip shrinks while its labels are empty, and the case tab above it resizes.
+        Me.StatusStrip1.AutoSize = False
         Me.StatusStrip1.Font = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
         Me.StatusStrip1.ImageScalingSize = New System.Drawing.Size(20, 20)
         Me.StatusStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.sbr_message, Me.sbr_SelectedPoint, Me.sbr_progress, Me.tspb_progress})

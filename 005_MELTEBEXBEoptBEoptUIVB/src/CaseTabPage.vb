@@ -858,8 +858,9 @@ Partial Public Class CaseTabPage
             Me.DesignTabCtrl.TabPages.Add(tab)
         Else
             ' TabControl ignores TabPages.Insert until its window handle exists; reading Handle
-            ' forces it to be created.
-            Dim handle As System.IntPtr = Me.DesignTabCtrl.Handle
+            ' forces it to be created. Mono inserts without one, and there a handle made before
+            ' this page has its own would stay outside the page's window, so it is not forced.
+            Dim handle As System.IntPtr = If(CommonMethods.RunningOnUnix, IntPtr.Zero, Me.DesignTabCtrl.Handle)
             Me.DesignTabCtrl.TabPages.Insert(tabPos, tab)
         End If
 

@@ -153,9 +153,8 @@ Public Class CmdLineArgManager
     'Note also that for the set of buildings provided here (and for now, existing buildings), no design options are selected.
     Private Sub MakeSimTestSuiteXMLs()
 
-        ' The test folders are found two levels above the startup path, so this only works
-        ' from the expected build layout.
-        Dim testInpDir As String = IO.Path.Combine({ApplicationInfo.StartupPath, "..", "..", "Tests", "Simulation"})
+        ' The test folders are shipped beside the program with its other data.
+        Dim testInpDir As String = IO.Path.Combine({ApplicationInfo.StartupPath, "Tests", "Simulation"})
         Dim testIndDir As String = Path.Combine(testInpDir, "Inputs")
         Dim testOutDir As String = Path.Combine(testInpDir, "Outputs")
         If Not IO.Directory.Exists(testIndDir) Then Throw New Exception("Cannot find Simulation Test input dir.")
@@ -282,6 +281,9 @@ Public Class CmdLineArgManager
                 End If
             Next
         Next
+        ' Disposed here, on the form's own thread: left to finalizers at End, its tool-strip
+        ' controls crash Mono's shutdown.
+        BEopt_MainForm.Dispose()
         End
     End Sub
 
@@ -353,6 +355,9 @@ Public Class CmdLineArgManager
                 writer.Close()
             End If
         Next
+        ' Disposed here, as in MakeSimTestSuiteXMLs: left to finalizers at End, its controls
+        ' crash Mono's shutdown and the exit code is lost.
+        BEopt_MainForm.Dispose()
         End
     End Sub
 

@@ -87,8 +87,9 @@ Public Class Drawing
 
         m_font = New Font(Control.DefaultFont.FontFamily.Name, 8.25F)
 
-        'Keep from flickering when resizing.
-        Me.SetStyle(ControlStyles.DoubleBuffer, True)
+        'Keep from flickering when resizing. Windows buffers nothing for this style alone; Mono would, and its buffer would
+        'then cover what DrawSpaces draws straight to the window, so it is left off there.
+        Me.SetStyle(ControlStyles.DoubleBuffer, Not CommonMethods.RunningOnUnix)
     End Sub
     Public Sub DRAW_SetShowBelowOutline(ByVal NewVal As Boolean)
         ShowBelowOutline = NewVal

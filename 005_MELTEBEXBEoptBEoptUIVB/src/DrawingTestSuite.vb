@@ -124,7 +124,7 @@ Class DrawingTestSuite
         Dim lines() As String
         OutputFileNumber = FreeFile()
         FileOpen(OutputFileNumber, OutputFileName, OpenMode.Output)
-        lines = Split(VarText, vbCrLf)
+        lines = Split(VarText, Environment.NewLine)
         For LineNum = 0 To UBound(lines)
             PrintLine(OutputFileNumber, lines(LineNum))
         Next
@@ -182,14 +182,14 @@ Class DrawingTestSuite
         End If
         FileNum = FreeFile()
         FileOpen(FileNum, OutputFileName, OpenMode.Input)
-        ' Lines are rejoined with CRLF and the final separator is trimmed. This reproduces text
-        ' that CreateTestOutputFile wrote one line at a time.
+        ' Lines are rejoined with the XML's own line break (Environment.NewLine) and the final
+        ' separator is trimmed. This reproduces text that CreateTestOutputFile wrote one line at a time.
         Do While Not EOF(FileNum)
             line = LineInput(FileNum)
-            ReferenceFileText = ReferenceFileText & line & vbCrLf
+            ReferenceFileText = ReferenceFileText & line & Environment.NewLine
         Loop
         If Len(ReferenceFileText) > 0 Then
-            ReferenceFileText = Left(ReferenceFileText, Len(ReferenceFileText) - Len(vbCrLf))
+            ReferenceFileText = Left(ReferenceFileText, Len(ReferenceFileText) - Len(Environment.NewLine))
         End If
         FileClose(FileNum)
         ' On a mismatch the reference is overwritten with the new output, so an immediate rerun

@@ -56,8 +56,11 @@ Public Class HourlyOutputDialog
 
     Private Sub HourlyOutputDialog_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         Try
-            ' Runs at load, after the auto-sized instructions label has wrapped within its
-            ' 350-pixel maximum width, so the checkbox clears instructions of any length.
+            ' Runs at load: the instructions label takes its text's size wrapped within its
+            ' 350-pixel maximum width (Mono does not wrap an auto-sized label), so the checkbox
+            ' clears instructions of any length.
+            Me.LblInstructions.AutoSize = False
+            Me.LblInstructions.Size = TextRenderer.MeasureText(LblInstructions.Text, LblInstructions.Font, LblInstructions.MaximumSize, TextFormatFlags.WordBreak)
             Me.chkChoice1.Top = Me.LblInstructions.Top + LblInstructions.Height + 22
             If Me.lbl_AnalysisYear.Visible Then
                 Me.lbl_AnalysisYear.Top = Me.chkChoice1.Top + chkChoice1.Height + 8

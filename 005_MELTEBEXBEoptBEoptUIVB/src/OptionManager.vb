@@ -34,6 +34,8 @@ Public Class OptionManager
         Me.Controls.AddRange({dgvOptions, cmbCategory, buttons})
         Me.CancelButton = Cancel_Button
 
+        ' The library's options that the project lacks are listed too, until the dialog closes.
+        BEoptProject.LoadLibraryOnlyData()
         For Each cat As Category In BEoptProject.AllCategories.OrderBy(Function(c) c.Group.DisplayOrder).ThenBy(Function(c) c.DisplayOrder)
             cmbCategory.Items.Add(cat)
             If cat.Name = CategoryName Then cmbCategory.SelectedItem = cat
@@ -132,6 +134,10 @@ Public Class OptionManager
             Cursor = Cursors.Default
             ErrorDisplayForm.ShowError(ex)
         End Try
+    End Sub
+
+    Private Sub OptionManager_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        BEoptProject.UnloadLibraryOnlyData()
     End Sub
 
     Private Sub Cancel_Button_Click(sender As Object, e As EventArgs) Handles Cancel_Button.Click

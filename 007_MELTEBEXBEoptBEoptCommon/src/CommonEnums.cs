@@ -21,7 +21,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
             Successful, failed, Success = Successful, Complete = Successful, FINISHED = Successful
         }
 
-        public enum RunMgrState { Idle, Running, Paused, UserStopping, Cancelling, Aborting, Stopped, analysis_done_post_processing, Done }
+        public enum RunMgrState { Idle, Running, Paused, UserStopping, Cancelling, Stopped, Aborting = Cancelling, analysis_done_post_processing = Stopped, Done = Stopped }
 
         public enum EnumIncentiveType { Fixed, Percent, Capacity, Performance, Recurring, PerKWh, Percentage = Percent }
 

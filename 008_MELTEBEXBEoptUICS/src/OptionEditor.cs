@@ -906,6 +906,8 @@ namespace MELTEBEX.BEopt.UICS
             if (createForm.ShowDialog(this) == DialogResult.OK)
             {
                 dgvProperties.CurrentCell.Value = createForm.GetScheduleText();
+                // The open editor shows the new text too (Mono's EndEdit commits what the editor shows).
+                dgvProperties.RefreshEdit();
                 // The edit is ended and the cell is left and re-entered so that CellEndEdit copies
                 // the new text into the property and the editor reopens showing it.
                 // _updatingSchedule keeps the schedule button visible through this cycle.

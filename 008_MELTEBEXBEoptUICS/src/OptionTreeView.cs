@@ -244,6 +244,14 @@ namespace MELTEBEX.BEopt.UICS
                 {
                     SuspendLayout();
                     e.DrawDefault = true;
+                    // Mono's default drawing of a selected node gives it the highlight text colour
+                    // but no highlight behind it, so the label vanishes: it is drawn here instead.
+                    if (CommonMethods.RunningOnUnix && (e.State & TreeNodeStates.Selected) != 0)
+                    {
+                        e.Graphics.FillRectangle(SystemBrushes.Highlight, e.Bounds);
+                        TextRenderer.DrawText(e.Graphics, e.Node.Text, e.Node.NodeFont ?? Font, e.Bounds, SystemColors.HighlightText, TextFormatFlags.VerticalCenter);
+                        e.DrawDefault = false;
+                    }
 
                     if (e.Node.Level > 0)
                     {

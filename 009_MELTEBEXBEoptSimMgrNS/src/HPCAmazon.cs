@@ -103,6 +103,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                     (ApplicationInfo.GetTempInputDir("")
                     , BEoptCommon.Properties.Settings.Default.HPCAmazonBotoConfigPath);
 
+                CommonMethods.MkDirIfNotExists(Path.GetDirectoryName(to_path));
                 CommonMethods.FileCopy(from_path, to_path, true);
 
                 // All lines are read before the writer opens the same file with append false,

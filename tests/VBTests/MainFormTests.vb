@@ -5,6 +5,8 @@ Imports MELTEBEX.BEopt.BEoptCommon
 Imports MELTEBEX.BEopt.BEoptCommon.Properties
 Imports MELTEBEX.BEopt.BEoptUIVB
 
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The main program's start: its command line and the main form's first project.
 ''' </summary>

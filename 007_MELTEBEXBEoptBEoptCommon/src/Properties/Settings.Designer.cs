@@ -556,8 +556,8 @@ namespace MELTEBEX.BEopt.BEoptCommon.Properties {
             }
         }
 
-        [global::System.Configuration.UserScopedSettingAttribute()]
-        [global::System.Configuration.DefaultSettingValueAttribute("TestGeometry")]
+        [global::System.Configuration.ApplicationScopedSettingAttribute()]
+        [global::System.Configuration.DefaultSettingValueAttribute("..\\..\\tests\\data\\geometry\\")]
         public string TestGeometryDirectory {
             get {
                 return ((string)(this["TestGeometryDirectory"]));

@@ -46,4 +46,30 @@ Public Class MainFormTests
         CmdLineArgManager.Init()
         Assert.Equal("house.BEopt", CmdLineArgManager.ProjectFile())
     End Sub
+
+    Private Shared Function MenuItem(form As BEopt_MainForm, name As String) As ToolStripMenuItem
+        Return CType(GetType(BEopt_MainForm).GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), ToolStripMenuItem)
+    End Function
+
+    <Fact>
+    Public Sub ModeAndOptionsGraphMenuItemsChangeTheSelectedCase()
+        StartAs()
+        Settings.Default.DoNotAskAgainSplash = True
+        ApplicationInfo.IsProjectDirty = False
+        Using form As New BEopt_MainForm()
+            form.Show()
+            Application.DoEvents()
+            Dim aCase As ObjLibCS.BEoptCase = ObjLibCS.BEoptProject.Cases(0)
+            form.ParametricModeToolStripMenuItem.PerformClick()
+            Assert.Equal(ObjLibCS.AnalysisModeEnum.parametric, aCase.AnalysisModeID)
+            form.OptimizationModeToolStripMenuItem1.PerformClick()
+            Assert.Equal(ObjLibCS.AnalysisModeEnum.optimization, aCase.AnalysisModeID)
+            MenuItem(form, "presentToolStripMenuItem").PerformClick()
+            Assert.Equal(CommonEnums.EnumOptionsMetric.PresentValue, aCase.OptionsMetric)
+            MenuItem(form, "initialCostToolStripMenuItem").PerformClick()
+            Assert.Equal(CommonEnums.EnumOptionsMetric.InitialCost, aCase.OptionsMetric)
+            ApplicationInfo.IsProjectDirty = False
+            form.Close()
+        End Using
+    End Sub
 End Class

@@ -28,7 +28,6 @@ Partial Public Class BEopt_MainForm
             ApplicationInfo.IsLocal = CmdLineArgManager.IsLocal()
             If CmdLineArgManager.HideUI() Then
                 Me.Opacity = 0
-                Me.ShowInTaskbar = False
             End If
 
             SetUpLocalWeatherAndEmissionDirs()
@@ -287,7 +286,9 @@ Partial Public Class BEopt_MainForm
     Private Sub OpenTempDirToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles OpenTempDirToolStripMenuItem.Click
         Try
             UIEventLogger.LogUIEvent("sender: " & CommonMethods.ToBEoptString(sender))
-            Process.Start(New ProcessStartInfo(ApplicationInfo.GetTempInputDir("")) With {.UseShellExecute = True, .ErrorDialog = True})
+            ' Mono's shell execute opens no folder, so on Linux the desktop's opener is given it.
+            Dim dir As String = ApplicationInfo.GetTempInputDir("")
+            Process.Start(If(CommonMethods.RunningOnUnix, New ProcessStartInfo("xdg-open", """" & dir & """"), New ProcessStartInfo(dir) With {.UseShellExecute = True, .ErrorDialog = True}))
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
         End Try

@@ -1325,6 +1325,9 @@ Partial Public Class CaseTabPage
         ' ControlRemoved, which rebuilds the tooltips and the reorder flags.
         Me.ParentCase.DeleteDesign(designTab.Design)
         Me.DesignTabCtrl.TabPages.Remove(designTab)
+        ' Mono neither shows nor reports the tab that moves into the removed tab's place, so it is
+        ' selected anew.
+        If _designTabNumToSelect = selectedIndex Then Me.DesignTabCtrl.SelectedIndex = -1 : Me.DesignTabCtrl.SelectedIndex = selectedIndex
         Me.ParentCase.IsDirty = True
         For Each pt As ObjLibCS.OutputPoint In Me.ParentCase.OutputPoints
             If pt.Name = designName Then

@@ -286,9 +286,7 @@ Partial Public Class BEopt_MainForm
     Private Sub OpenTempDirToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles OpenTempDirToolStripMenuItem.Click
         Try
             UIEventLogger.LogUIEvent("sender: " & CommonMethods.ToBEoptString(sender))
-            ' Mono's shell execute opens no folder, so on Linux the desktop's opener is given it.
-            Dim dir As String = ApplicationInfo.GetTempInputDir("")
-            Process.Start(If(CommonMethods.RunningOnUnix, New ProcessStartInfo("xdg-open", """" & dir & """"), New ProcessStartInfo(dir) With {.UseShellExecute = True, .ErrorDialog = True}))
+            CommonMethods.OpenWithShell(ApplicationInfo.GetTempInputDir(""))
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
         End Try

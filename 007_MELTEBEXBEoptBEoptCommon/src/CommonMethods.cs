@@ -317,12 +317,21 @@ namespace MELTEBEX.BEopt.BEoptCommon
             string file = Path.Combine(helpDir, parts[0]);
             try
             {
-                Process.Start(new Uri(file).AbsoluteUri + (parts.Length > 1 ? "#" + parts[1] : ""));
+                OpenWithShell(new Uri(file).AbsoluteUri + (parts.Length > 1 ? "#" + parts[1] : ""));
             }
             catch (Exception ex)
             {
                 _logger.Warn("Unable to open help " + file + ": " + ex.Message);
             }
+        }
+
+        /// <summary>
+        /// Opens a file, folder or address with the desktop's program for it. Mono's shell execute
+        /// opens no folder, so off Windows the desktop's opener (xdg-open) is given it.
+        /// </summary>
+        public static void OpenWithShell(string target)
+        {
+            Process.Start(RunningOnUnix ? new ProcessStartInfo("xdg-open", "\"" + target + "\"") : new ProcessStartInfo(target) { UseShellExecute = true });
         }
 
         /// <summary>How many copies of this program are running, this one included.</summary>

@@ -101,12 +101,8 @@ Partial Public Class BEopt_MainForm
                 tspb_progress.Visible = False
                 sbr_progress.Visible = False
                 If state = RunMgrState.STOPPED AndAlso RunMgr.isGeneratingInputFiles AndAlso Not String.IsNullOrEmpty(_simInputFileDir) Then
-                    ' The StartInfo defaults are used apart from ErrorDialog, so the folder is
-                    ' opened through the shell. If the start fails, a dialog is shown.
-                    Dim proc As New Process()
-                    proc.StartInfo.FileName = _simInputFileDir
-                    proc.StartInfo.ErrorDialog = True
-                    proc.Start()
+                    ' The folder is opened through the shell; a failed start is shown by the Catch below.
+                    CommonMethods.OpenWithShell(_simInputFileDir)
                     ' This is cleared so a later stop does not open the same folder again.
                     _simInputFileDir = String.Empty
                 End If

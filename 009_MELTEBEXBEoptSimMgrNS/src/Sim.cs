@@ -106,6 +106,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                     bldgdescFileNames.RemoveAt(0);
                 }
                 RaiseState(SimulationStatus.Running);
+                if (createInputFilesOnly) continue;     // the description is the workflow's input file: nothing is simulated
                 bool ok = Cleanup();
                 try
                 {

@@ -144,6 +144,23 @@ namespace MELTEBEX.BEopt.Tests
         }
 
         [Fact]
+        public void GeneratingInputFilesWritesTheSelectedPointsInputsWithoutSimulating()
+        {
+            BEoptCase aCase = NewCase(AnalysisModeEnum.parametric);
+            Select(aCase.GetDesign(BEoptDesign.DesignTypeEnum.Parametric), "R-21, 2x6");
+            Run(aCase);
+            OutputPoint point = aCase.OutputPoints.First(p => Options(p, "Wood Stud") == "R-21, 2x6");
+
+            string folder = RunMgr.StartGenerateFileRuns(aCase, aCase.Economics.AnalysisPd, 0, new List<OutputPoint> { point }, true);
+            for (var clock = Stopwatch.StartNew(); RunMgr.State != RunMgrState.Done && clock.Elapsed.TotalSeconds < 60; Thread.Sleep(10))
+                Application.DoEvents();
+
+            // The building description and its weather file, which the workflow takes, and no simulation's results.
+            Assert.Equal(new[] { "1.xml", "USA_CO_Denver.epw" }, Directory.GetFiles(folder, "*", SearchOption.AllDirectories).Select(Path.GetFileName).OrderBy(f => f));
+            Assert.Contains("<CavityInsulationRvalue>21</CavityInsulationRvalue>", System.IO.File.ReadAllText(Path.Combine(folder, "1.xml")));
+        }
+
+        [Fact]
         public void ARunWithNoWeatherFileIsRefusedWithTheProgramsMessage()
         {
             BEoptCase aCase = NewCase(AnalysisModeEnum.design);

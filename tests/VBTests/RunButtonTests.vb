@@ -21,18 +21,27 @@ Public Class RunButtonTests
     Private ReadOnly _inputs As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
     Private ReadOnly _messages As New List(Of String)
     Private ReadOnly _answer As New Timer With {.Interval = 100}
+    ''' <summary>The file the user names in a save dialog.</summary>
+    Private _saveAs As String
 
     Public Sub New()
         Dim dir As String = Path.GetDirectoryName(GetType(RunButtonTests).Assembly.Location)
         GetType(ApplicationInfo).GetField("_startuppath", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, dir)
-        Dim app As Object = GetType(BEopt_MainForm).Assembly.GetType("MELTEBEX.BEopt.BEoptUIVB.My.MyProject").GetProperty("Application", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        Dim myProject As Type = GetType(BEopt_MainForm).Assembly.GetType("MELTEBEX.BEopt.BEoptUIVB.My.MyProject")
+        Dim app As Object = myProject.GetProperty("Application", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
         app.GetType().GetProperty("InternalCommandLine", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(app, New ReadOnlyCollection(Of String)({}))
         ' The run folder is numbered by counting the program's processes, which a test host has none of.
         GetType(RunMgr).GetField("_inputDirName", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, _inputs)
         Settings.Default.DoNotAskAgainSplash = True
         Settings.Default.DoNotAskAgainCostWarning = False
         ApplicationInfo.IsProjectDirty = False
-        _form = New BEopt_MainForm()
+        ' The program has one main form: the handlers that earlier tests' forms gave the run manager go with them.
+        For Each handlers In GetType(RunMgr).GetFields(BindingFlags.NonPublic Or BindingFlags.Static).Where(Function(f) GetType([Delegate]).IsAssignableFrom(f.FieldType))
+            handlers.SetValue(Nothing, Nothing)
+        Next
+        ' The program's main form is the form's default instance, which the drawing code calls.
+        Dim forms As Object = myProject.GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        _form = CType(forms.GetType().GetProperty("BEopt_MainForm").GetValue(forms), BEopt_MainForm)
         _form.Show()
         Application.DoEvents()
         _case = BEoptProject.Cases.Single()
@@ -55,6 +64,13 @@ Public Class RunButtonTests
                 CType(shown, RunDialog).runBtn.PerformClick()
             ElseIf TypeOf shown Is CostWarning Then
                 shown.Close()
+            ElseIf TypeOf shown Is HourlyOutputDialog Then
+                CType(shown, HourlyOutputDialog).OK_Button.PerformClick()
+            ElseIf shown.GetType().Name = "DialogForm" Then
+                ' A save dialog: the file's name is typed and Save pressed.
+                Dim dialog As Object = shown.GetType().GetField("owner", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(shown)
+                CType(GetType(FileDialog).GetField("fileNameComboBox", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog), ComboBox).Text = _saveAs
+                CType(GetType(FileDialog).GetField("openSaveButton", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog), Button).PerformClick()
             ElseIf shown.GetType().Name = "MessageBoxForm" Then
                 _messages.Add(CStr(shown.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(shown)))
                 shown.Close()
@@ -132,5 +148,67 @@ Public Class RunButtonTests
         Dim exported As BEoptDesign = BEoptProject.Cases.Last().Designs.Single(Function(d) d.DesignType = BEoptDesign.DesignTypeEnum.Design)
         Assert.Equal(point.Name, exported.Name)
         Assert.Equal("R-21, 2x6", exported.DesignOptions.Single(Function(d) d.Selected AndAlso d.Option.Category.Name = "Wood Stud").Option.Name)
+    End Sub
+
+
+    ''' <summary>Picks the result point of the better walls in the Output screen's point list, as the user does.</summary>
+    Private Function SelectBetterWalls() As OutputPoint
+        Dim point As OutputPoint = _case.OutputPoints.First(Function(p) p.OutputPointOptions.Any(Function(o) o.Option.Name = "R-21, 2x6"))
+        CType(_form.tbCases.SelectedTab, CaseTabPage).CaseOutputToolStripControl.tscbSelect.Text = point.Name
+        Return point
+    End Function
+
+    ''' <summary>Waits for a run that the last menu item started.</summary>
+    Private Shared Sub WaitForTheRun()
+        Dim clock = Stopwatch.StartNew()
+        Do Until RunMgr.State = RunMgrState.Done OrElse clock.Elapsed.TotalSeconds > 60
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
+    End Sub
+
+    <Fact>
+    Public Sub TheDetailedReportHoldsTheInputsAndEachPointsOutputs()
+        RunTwoWalls()
+        _saveAs = Path.Combine(_inputs, "Detailed Report.csv")
+
+        _form.GenerateDetailedReportToolStripMenuItem.PerformClick()
+
+        Dim lines As String() = File.ReadAllLines(_saveAs)
+        Assert.Equal("Case: " & _case.Name, lines(0))
+        Assert.Equal({",Input - General", ",Input - Geometry Screen", ",Input - Options Screen", ",Input - Site Screen", ",Output - Option Names", ",Output - Cost/Energy Graph Metrics",
+                      ",Output - End Use Graph Metrics", ",Output - Options Graph Metrics", ",Output - Simulation End Uses", ",Output - Simulation Utility Bills",
+                      ",Output - Simulation Cost Multipliers", ",Output - Cash Flows"}, lines.Where(Function(l) l.StartsWith(",Input") OrElse l.StartsWith(",Output")))
+        Assert.Contains(",,Analysis Mode,Parametric", lines)
+        Assert.Contains(lines, Function(l) l.StartsWith(",,Pt 2,North,""R-21, 2x6"","))
+    End Sub
+
+    <Fact>
+    Public Sub TheOptionsGraphExportsThePointAgainstTheReferenceAsCsv()
+        RunTwoWalls()
+        SelectBetterWalls()
+        _form.ShowDifferencesOnlyToolStripMenuItem.PerformClick()
+        _saveAs = Path.Combine(_inputs, "Options.csv")
+
+        CType(GetType(BEopt_MainForm).GetProperty("exportDataToolStripMenuItem", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(_form), ToolStripMenuItem).PerformClick()
+
+        Dim lines As String() = File.ReadAllLines(_saveAs)
+        Assert.Equal("Group Name,Category Name,Ref Option Name,Current Option Name,Present Value", lines(0))
+        ' Only the walls differ between the two points.
+        Assert.Equal(3, lines.Length)
+        Assert.Equal("Walls", lines(1))
+        Assert.StartsWith(",Wood Stud,""R-13, 2x4"",""R-21, 2x6"",""$", lines(2))
+    End Sub
+
+    <Fact>
+    Public Sub TimeseriesOutputNamesTheColumnsAfterThePoint()
+        RunTwoWalls()
+        Dim point As OutputPoint = SelectBetterWalls()
+
+        _form.TimeseriesOutputToolStripMenuItem.PerformClick()
+        WaitForTheRun()
+
+        Dim csv As String = RunMgr.DViewCSVsMap(point.Name)
+        Assert.Equal({point.Name & " - Date/Time", point.Name & " - Heating Load [W]", point.Name & " - Cooling Load [W]"}, File.ReadAllLines(csv)(1).Split(","c))
     End Sub
 End Class

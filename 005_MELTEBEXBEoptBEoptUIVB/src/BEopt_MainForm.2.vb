@@ -339,7 +339,7 @@ Partial Public Class BEopt_MainForm
         End Try
     End Sub
 
-    Private Sub CopyDataToolStripMenuItem2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub CopyDataToolStripMenuItem2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CopyDataToolStripMenuItem2.Click
         Try
             UIEventLogger.LogUIEvent("sender: " & ToBEoptString(sender))
             _selectedTab.OutputControl.bEoptEndUseChartControl1.CopyDataToolStripMenuItem_Click(Nothing, Nothing)

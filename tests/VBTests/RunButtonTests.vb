@@ -211,4 +211,25 @@ Public Class RunButtonTests
         Dim csv As String = RunMgr.DViewCSVsMap(point.Name)
         Assert.Equal({point.Name & " - Date/Time", point.Name & " - Heating Load [W]", point.Name & " - Cooling Load [W]"}, File.ReadAllLines(csv)(1).Split(","c))
     End Sub
+
+    <Fact>
+    Public Sub ASimulationsErrorIsShownInTheErrorWindow()
+        ' A weather file whose hour has no temperature: the simulation fails on it.
+        Dim weather As String = Directory.CreateDirectory(_inputs & "-weather").FullName
+        File.WriteAllText(Path.Combine(weather, "USA_CO_Denver.epw"), String.Join(vbLf, File.ReadLines(Path.Combine(ApplicationInfo.StartupPath, "Weather", "USA_CO_Denver.epw")).Take(8)) & vbLf & "1999,1,1,1,0,?,-,-" & vbLf)
+        Dim epwDir As String = Settings.Default.EPWdir
+        Settings.Default.EPWdir = weather
+        _case.WeatherFileName = Path.Combine(weather, "USA_CO_Denver.epw")
+        Try
+            RunTwoWalls()
+        Finally
+            Settings.Default.EPWdir = epwDir
+            CommonMethods.DirDeleteIfExists(weather)
+        End Try
+
+        Dim window As Form = Application.OpenForms.OfType(Of UICS.Errors)().Single()
+        Assert.True(window.Visible)
+        Assert.Contains("1.xml:  Error: ", window.Controls.OfType(Of TextBox)().Single().Text)
+        Assert.All(_case.OutputPoints.SelectMany(Function(p) p.Simulations), Sub(sim) Assert.Equal(SimulationStatus.failed, sim.Status))
+    End Sub
 End Class

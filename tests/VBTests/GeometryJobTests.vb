@@ -1,4 +1,3 @@
-Imports System.Collections.ObjectModel
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports System.Xml.Linq
@@ -15,27 +14,9 @@ Public Class GeometryJobTests
     ' A 30 x 20 ft living space and a 12 x 20 ft garage on a slab, under an attic and a garage roof.
     Private Shared ReadOnly HouseFile As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(GeometryJobTests).Assembly.Location), "..", "..", "..", "data", "geometry", "00001_house.inp"))
 
-    ''' <summary>
-    ''' Starts the main window from the test's folder, which holds the shipped data, with the given command line.
-    ''' </summary>
-    Private Shared Function StartMainForm(ParamArray args As String()) As BEopt_MainForm
-        GetType(ApplicationInfo).GetField("_startuppath", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Path.GetDirectoryName(GetType(GeometryJobTests).Assembly.Location))
-        Dim myProject As Type = GetType(BEopt_MainForm).Assembly.GetType("MELTEBEX.BEopt.BEoptUIVB.My.MyProject")
-        Dim app As Object = myProject.GetProperty("Application", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-        app.GetType().GetProperty("InternalCommandLine", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(app, New ReadOnlyCollection(Of String)(args))
-        Settings.Default.DoNotAskAgainSplash = True
-        ApplicationInfo.IsProjectDirty = False
-        ' The program's code reaches its main window as the form's default instance.
-        Dim forms As Object = myProject.GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-        Dim form = CType(forms.GetType().GetProperty("BEopt_MainForm").GetValue(forms), BEopt_MainForm)
-        form.Show()
-        Application.DoEvents()
-        Return form
-    End Function
-
     <Fact>
     Public Sub GeometryInputFile_ConvertsToTheBuildingDescriptionOfItsSpaces()
-        Using form = StartMainForm()
+        Using form = MainFormTests.StartMainForm()
             ' As --geoInput with --geoOutput converts it, into the first case.
             Dim xml = XElement.Parse(BEoptXML.CreateXMLFromGeometry(BEoptProject.Cases(0), BEoptProject.Cases(0).DwgGeo, False, HouseFile, "3.0.0"))
 
@@ -57,7 +38,7 @@ Public Class GeometryJobTests
     <Fact>
     Public Sub DrawnSpace_IsTakenAwayByUndoAndBroughtBackByRedo()
         ' --geoInput alone opens the file in the first case's drawing.
-        Using form = StartMainForm("--geoInput", HouseFile)
+        Using form = MainFormTests.StartMainForm("--geoInput", HouseFile)
             Dim geo = CType(form.tbCases.TabPages(0), CaseTabPage).GeoControl
             Dim view = geo.PlanView
             Assert.Equal("600", geo.txt_FFA.Text)

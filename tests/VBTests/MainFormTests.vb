@@ -16,13 +16,28 @@ Public Class MainFormTests
     ''' <summary>
     ''' Runs from the test's folder, which holds the shipped data, with the given command line.
     ''' </summary>
-    Private Shared Sub StartAs(ParamArray args As String())
+    Friend Shared Sub StartAs(ParamArray args As String())
         Dim dir As String = Path.GetDirectoryName(GetType(MainFormTests).Assembly.Location)
         GetType(ApplicationInfo).GetField("_startuppath", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, dir)
         Dim myProject As Type = GetType(BEopt_MainForm).Assembly.GetType("MELTEBEX.BEopt.BEoptUIVB.My.MyProject")
         Dim app As Object = myProject.GetProperty("Application", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
         app.GetType().GetProperty("InternalCommandLine", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(app, New ReadOnlyCollection(Of String)(args))
     End Sub
+
+    ''' <summary>
+    ''' Starts and shows the main window as the program does, with the given command line and no splash: the program's
+    ''' code reaches its main window as the form's default instance.
+    ''' </summary>
+    Friend Shared Function StartMainForm(ParamArray args As String()) As BEopt_MainForm
+        StartAs(args)
+        Settings.Default.DoNotAskAgainSplash = True
+        ApplicationInfo.IsProjectDirty = False
+        Dim forms As Object = GetType(BEopt_MainForm).Assembly.GetType("MELTEBEX.BEopt.BEoptUIVB.My.MyProject").GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        Dim form = CType(forms.GetType().GetProperty("BEopt_MainForm").GetValue(forms), BEopt_MainForm)
+        form.Show()
+        Application.DoEvents()
+        Return form
+    End Function
 
     <Fact>
     Public Sub MainFormLoadsWithTheNewProjectsCaseTab()
@@ -47,7 +62,7 @@ Public Class MainFormTests
         Assert.Equal("house.BEopt", CmdLineArgManager.ProjectFile())
     End Sub
 
-    Private Shared Function MenuItem(form As BEopt_MainForm, name As String) As ToolStripMenuItem
+    Friend Shared Function MenuItem(form As BEopt_MainForm, name As String) As ToolStripMenuItem
         Return CType(GetType(BEopt_MainForm).GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), ToolStripMenuItem)
     End Function
 

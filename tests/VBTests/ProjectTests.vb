@@ -20,20 +20,9 @@ Public Class ProjectTests
     Private WithEvents _answer As New Timer With {.Interval = 50}
 
     Public Sub New()
-        ' Started as the program is, from the test's folder with the shipped data, with no arguments and no splash.
-        GetType(ApplicationInfo).GetField("_startuppath", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Path.GetDirectoryName(GetType(ProjectTests).Assembly.Location))
-        Dim myProject As Type = GetType(BEopt_MainForm).Assembly.GetType("MELTEBEX.BEopt.BEoptUIVB.My.MyProject")
-        Dim app As Object = myProject.GetProperty("Application", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-        app.GetType().GetProperty("InternalCommandLine", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(app, New ObjectModel.ReadOnlyCollection(Of String)({}))
-        Settings.Default.DoNotAskAgainSplash = True
-        ApplicationInfo.IsProjectDirty = False
         Directory.CreateDirectory(_dir)
-        ' The program's main form is the form's default instance, which the drawing calls back.
-        Dim forms As Object = myProject.GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-        _form = forms.GetType().GetProperty("BEopt_MainForm").GetValue(forms)
         _answer.Start()
-        _form.Show()
-        Application.DoEvents()
+        _form = MainFormTests.StartMainForm()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -1,4 +1,3 @@
-Imports System.Collections.ObjectModel
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports MELTEBEX.BEopt.BEoptCommon
@@ -25,25 +24,14 @@ Public Class RunButtonTests
     Private _saveAs As String
 
     Public Sub New()
-        Dim dir As String = Path.GetDirectoryName(GetType(RunButtonTests).Assembly.Location)
-        GetType(ApplicationInfo).GetField("_startuppath", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, dir)
-        Dim myProject As Type = GetType(BEopt_MainForm).Assembly.GetType("MELTEBEX.BEopt.BEoptUIVB.My.MyProject")
-        Dim app As Object = myProject.GetProperty("Application", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-        app.GetType().GetProperty("InternalCommandLine", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(app, New ReadOnlyCollection(Of String)({}))
         ' The run folder is numbered by counting the program's processes, which a test host has none of.
         GetType(RunMgr).GetField("_inputDirName", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, _inputs)
-        Settings.Default.DoNotAskAgainSplash = True
         Settings.Default.DoNotAskAgainCostWarning = False
-        ApplicationInfo.IsProjectDirty = False
         ' The program has one main form: the handlers that earlier tests' forms gave the run manager go with them.
         For Each handlers In GetType(RunMgr).GetFields(BindingFlags.NonPublic Or BindingFlags.Static).Where(Function(f) GetType([Delegate]).IsAssignableFrom(f.FieldType))
             handlers.SetValue(Nothing, Nothing)
         Next
-        ' The program's main form is the form's default instance, which the drawing code calls.
-        Dim forms As Object = myProject.GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-        _form = CType(forms.GetType().GetProperty("BEopt_MainForm").GetValue(forms), BEopt_MainForm)
-        _form.Show()
-        Application.DoEvents()
+        _form = MainFormTests.StartMainForm()
         _case = BEoptProject.Cases.Single()
         ' The user's part: the cost warning and the message boxes are closed, and the run dialog's Run is pressed.
         AddHandler _answer.Tick, AddressOf Answer
@@ -190,7 +178,7 @@ Public Class RunButtonTests
         _form.ShowDifferencesOnlyToolStripMenuItem.PerformClick()
         _saveAs = Path.Combine(_inputs, "Options.csv")
 
-        CType(GetType(BEopt_MainForm).GetProperty("exportDataToolStripMenuItem", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(_form), ToolStripMenuItem).PerformClick()
+        MainFormTests.MenuItem(_form, "exportDataToolStripMenuItem").PerformClick()
 
         Dim lines As String() = File.ReadAllLines(_saveAs)
         Assert.Equal("Group Name,Category Name,Ref Option Name,Current Option Name,Present Value", lines(0))

@@ -16,7 +16,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
         /// <summary>
         /// Set by GetIterOutputPoints; it stays 0 until that has run for iteration 1.
         /// </summary>
-        private int _iterNumSims;
+        protected int _iterNumSims;
 
         public AnalysisModeDesign(AnalysisModeEnum Index)
         {

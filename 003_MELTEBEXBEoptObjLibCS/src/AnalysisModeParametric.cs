@@ -7,15 +7,14 @@ using static MELTEBEX.BEopt.BEoptCommon.CommonEnums;
 
 namespace MELTEBEX.BEopt.ObjLibCS
 {
-    public class AnalysisModeParametric : AnalysisMode
+    /// <summary>
+    /// Like the design mode, one pass of simulations with no iteration; only the points differ.
+    /// </summary>
+    public class AnalysisModeParametric : AnalysisModeDesign
     {
-        private int _iterNumSims;
-
-        public AnalysisModeParametric(AnalysisModeEnum Index)
+        public AnalysisModeParametric(AnalysisModeEnum Index) : base(Index)
         {
             Name = "Parametric";
-            this.Index = Index;
-            IsIterative = false;
         }
 
         public override RefBldg[] GetReferenceBuildings(BEoptCase.ApplicationTypeEnum ApplicationType, BEoptCase Case)
@@ -89,21 +88,6 @@ namespace MELTEBEX.BEopt.ObjLibCS
             return combination;
         }
 
-        public override IList<OutputPoint> DetermineIterOptimalPoints(BEoptCase aCase, int IterationNum, IList<OutputPoint> outputPts, EnumCostEnergyMetric Ymetric, EnumCostEnergyMetric Xmetric)
-        {
-            return null;
-        }
-
-        public override bool CheckIfFinishedIterating(IList<OutputPoint> prevOptimalList, BEoptCase aCase)
-        {
-            return true;
-        }
-
-        public override IList<Option> DetermineBestOptionCombinationForPreOptimization(BEoptCase aCase, Category CategoryProvider, string inputDirName)
-        {
-            return new List<Option>();
-        }
-
         /// <summary>
         /// The reference point is selected and active; the user picks the points to compare from the cloud.
         /// </summary>
@@ -118,14 +102,5 @@ namespace MELTEBEX.BEopt.ObjLibCS
                 outputPt.IsActive = true;
             }
         }
-
-        public override int GetProgressBarTotal() { return _iterNumSims; }
-
-        public override int GetProgressBarCurrent(IList<Simulation> IterSims, IList<OutputPoint> outputPts)
-        {
-            return IterSims.Count(sim => sim.Status == SimulationStatus.Complete);
-        }
-
-        public override int GetCurrFileNum(int CurrIterNum, BEoptCase aCase) { return 1; }
     }
 }

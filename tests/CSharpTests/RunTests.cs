@@ -97,14 +97,20 @@ namespace MELTEBEX.BEopt.Tests
             return string.Join("|", categories.Select(c => point.OutputPointOptions.First(o => o.Option.Category.Name == c).Option.Name));
         }
 
-        /// <summary>Starts the case's run and pumps the form's messages until the run manager is done.</summary>
+        /// <summary>Starts the case's run and waits until the run manager is done.</summary>
         private void Run(BEoptCase aCase)
         {
             RunMgr.StartCaseRuns(new List<BEoptCase> { aCase }, new List<int> { 0 }, false);
-            for (var clock = Stopwatch.StartNew(); RunMgr.State != RunMgrState.Done && clock.Elapsed.TotalSeconds < 60; Thread.Sleep(10))
-                Application.DoEvents();
+            WaitForTheRun();
             Assert.Empty(_errors);
             Assert.Equal(RunMgrState.Done, RunMgr.State);
+        }
+
+        /// <summary>Pumps the form's messages until the run manager is done, for at most a minute.</summary>
+        private static void WaitForTheRun()
+        {
+            for (var clock = Stopwatch.StartNew(); RunMgr.State != RunMgrState.Done && clock.Elapsed.TotalSeconds < 60; Thread.Sleep(10))
+                Application.DoEvents();
         }
 
         [Fact]
@@ -152,8 +158,7 @@ namespace MELTEBEX.BEopt.Tests
             OutputPoint point = aCase.OutputPoints.First(p => Options(p, "Wood Stud") == "R-21, 2x6");
 
             string folder = RunMgr.StartGenerateFileRuns(aCase, aCase.Economics.AnalysisPd, 0, new List<OutputPoint> { point }, true);
-            for (var clock = Stopwatch.StartNew(); RunMgr.State != RunMgrState.Done && clock.Elapsed.TotalSeconds < 60; Thread.Sleep(10))
-                Application.DoEvents();
+            WaitForTheRun();
 
             // The building description and its weather file, which the workflow takes, and no simulation's results.
             Assert.Equal(new[] { "1.xml", "USA_CO_Denver.epw" }, Directory.GetFiles(folder, "*", SearchOption.AllDirectories).Select(Path.GetFileName).OrderBy(f => f));

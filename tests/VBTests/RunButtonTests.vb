@@ -90,11 +90,7 @@ Public Class RunButtonTests
         _case.GetDesign(BEoptDesign.DesignTypeEnum.Parametric).DesignOptions.First(Function(d) d.Option.Name = "R-21, 2x6").Selected = True
 
         _form.RunToolStripMenuItem1.PerformClick()
-        Dim clock = Stopwatch.StartNew()
-        Do Until (RunMgr.State = RunMgrState.Done AndAlso _messages.Any()) OrElse clock.Elapsed.TotalSeconds > 60
-            Application.DoEvents()
-            Threading.Thread.Sleep(10)
-        Loop
+        PumpUntil(Function() RunMgr.State = RunMgrState.Done AndAlso _messages.Any())
     End Sub
 
     <Fact>
@@ -146,10 +142,10 @@ Public Class RunButtonTests
         Return point
     End Function
 
-    ''' <summary>Waits for a run that the last menu item started.</summary>
-    Private Shared Sub WaitForTheRun()
+    ''' <summary>Pumps the form's messages until the condition holds, for at most a minute.</summary>
+    Private Shared Sub PumpUntil(done As Func(Of Boolean))
         Dim clock = Stopwatch.StartNew()
-        Do Until RunMgr.State = RunMgrState.Done OrElse clock.Elapsed.TotalSeconds > 60
+        Do Until done() OrElse clock.Elapsed.TotalSeconds > 60
             Application.DoEvents()
             Threading.Thread.Sleep(10)
         Loop
@@ -194,7 +190,7 @@ Public Class RunButtonTests
         Dim point As OutputPoint = SelectBetterWalls()
 
         _form.TimeseriesOutputToolStripMenuItem.PerformClick()
-        WaitForTheRun()
+        PumpUntil(Function() RunMgr.State = RunMgrState.Done)
 
         Dim csv As String = RunMgr.DViewCSVsMap(point.Name)
         Assert.Equal({point.Name & " - Date/Time", point.Name & " - Heating Load [W]", point.Name & " - Cooling Load [W]"}, File.ReadAllLines(csv)(1).Split(","c))

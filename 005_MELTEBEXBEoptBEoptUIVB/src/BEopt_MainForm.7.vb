@@ -34,6 +34,12 @@ Partial Public Class BEopt_MainForm
         ' straight after, so adding the page does not run it.
         RemoveHandler newPage.OptionControl.VisibleChanged, AddressOf newPage.OptionControl.OptionControl_VisibleChanged
         tbCases.TabPages.Add(newPage)
+        ' Windows Forms creates a page as it is added, so the geometry control's Load sets up its
+        ' plan view; Mono adds the page hidden and creates it only once it is shown.
+        If Not newPage.Created Then
+            newPage.Show()
+            newPage.Hide()
+        End If
         AddHandler newPage.OptionControl.VisibleChanged, AddressOf newPage.OptionControl.OptionControl_VisibleChanged
         newPage.ResumeLayout()
         ' This is whatever the tab control reports as selected after the add, which need not be

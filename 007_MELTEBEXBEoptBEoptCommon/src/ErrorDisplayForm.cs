@@ -29,10 +29,16 @@ namespace MELTEBEX.BEopt.BEoptCommon
             this.AcceptButton = btnOK;
         }
 
+        /// <summary>
+        /// Set by the program on the thread that runs its message loop, which Mono's
+        /// Application.MessageLoop never reports.
+        /// </summary>
+        [ThreadStatic] public static bool MessageLoopRuns;
+
         public static void ShowError(Exception ex)
         {
             _logger.Error(ex, ex.Message);
-            if (Application.MessageLoop && Environment.UserInteractive)
+            if (Application.MessageLoop || MessageLoopRuns)
             {
                 using (var form = new ErrorDisplayForm(ex)) form.ShowDialog();
             }

@@ -26,7 +26,9 @@ namespace MELTEBEX.BEopt.UICS
             try
             {
                 //Constructor.
-                t.AutoPopDelay = 0;
+                // Shown while the pointer rests, as long as a tooltip can stay: Mono takes the
+                // delay as a timer's interval, which must be above 0.
+                t.AutoPopDelay = short.MaxValue;
                 t.InitialDelay = 0;
                 t.ReshowDelay = 0;
                 //Force the ToolTip text to be displayed whether or not the form is active.

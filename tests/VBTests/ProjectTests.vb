@@ -130,6 +130,23 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub ANewCaseMadeOnTheOptionsScreenSwitchesWithoutAnError()
+        Dim errors As New StringWriter(), stderr As TextWriter = Console.Error
+        Console.SetError(errors)
+        Try
+            _form.TsbOptions_Click(Nothing, EventArgs.Empty)
+            _form.NewCaseToolStripMenuItem.PerformClick()
+            _form.tbCases.SelectedIndex = 0
+            _form.tbCases.SelectedIndex = 1
+        Finally
+            Console.SetError(stderr)
+        End Try
+
+        Assert.Equal("", errors.ToString())
+        Assert.True(CType(_form.tbCases.SelectedTab, CaseTabPage).OptionControl.Visible)
+    End Sub
+
+    <Fact>
     Public Sub AProjectHoldsTwentyCasesAtMost()
         For i As Integer = 2 To 20
             Run("NewCase")

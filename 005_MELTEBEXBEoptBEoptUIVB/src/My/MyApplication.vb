@@ -17,6 +17,11 @@ Namespace My
         Protected Overrides Sub OnCreateMainForm()
             Me.MainForm = My.Forms.BEopt_MainForm
         End Sub
+        Protected Overrides Sub OnRun()
+            ErrorDisplayForm.MessageLoopRuns = True
+            MyBase.OnRun()
+            ErrorDisplayForm.MessageLoopRuns = False
+        End Sub
         Protected Overrides Function OnInitialize(ByVal commandLineArgs As ReadOnlyCollection(Of String)) As Boolean
             ' Zero means the main form never waits on a splash screen.
             Me.MinimumSplashScreenDisplayTime = 0

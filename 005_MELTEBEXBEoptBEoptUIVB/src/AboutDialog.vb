@@ -46,7 +46,7 @@ Partial Public Class AboutDialog
             Dim A1 As String = System.IO.Path.Combine(ApplicationInfo.StartupPath(), MELTEBEX.BEopt.BEoptCommon.Properties.Settings.Default.Changelog)
             ' In a modal dialog this button also closes the dialog, because the designer gives
             ' it DialogResult.Cancel.
-            System.Diagnostics.Process.Start("notepad.exe", A1)
+            CommonMethods.OpenWithShell(A1)
         Catch ex As Exception
             Call ErrorDisplayForm.ShowError(ex)
         End Try

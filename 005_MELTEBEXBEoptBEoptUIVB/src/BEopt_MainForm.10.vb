@@ -11,7 +11,7 @@ Partial Public Class BEopt_MainForm
     Public Sub New()
         InitializeComponent()
         _logger = LogManager.GetCurrentClassLogger()
-        RecentFileList = New List(Of String)
+        RecentFileList = New List(Of String)(Properties.Settings.Default.RecentFiles.Split({"|"c}, StringSplitOptions.RemoveEmptyEntries))
         _errorWindow = New UICS.Errors(Font)
     End Sub
 
@@ -58,7 +58,14 @@ Partial Public Class BEopt_MainForm
             Catch ex As CmdLineArgManager.InvalidCmdLineArgs
                 Console.Error.WriteLine(ex.Message)
                 MessageBox.Show(Me, ex.Message, "BEopt", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Catch ex As Exception When CmdLineArgManager.HideUI()
+                ErrorDisplayForm.ShowError(ex)
             End Try
+            ' A conversion that succeeds ends in Process; one that fails ends here, after its message.
+            If CmdLineArgManager.HideUI() Then
+                Dispose()
+                End
+            End If
             If CmdLineArgManager.RunGeoTestSuite() Then
                 DrawingTestSuite.GetTestSuiteInstance(SelectedCase.DwgGeo).RunAllGeometryTests()
             End If

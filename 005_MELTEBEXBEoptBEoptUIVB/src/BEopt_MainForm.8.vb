@@ -303,6 +303,9 @@ Partial Public Class BEopt_MainForm
 
     End Sub
     Private Sub RefreshRecentFilesMenu()
+        ' The list is kept in the user's settings, so the next start has it too.
+        BEoptCommon.Properties.Settings.Default.RecentFiles = String.Join("|", RecentFileList)
+        BEoptCommon.Properties.Settings.Default.Save()
         'Unwire the tsmi click event for each existing child tool strip menu item
         For Each mi As ToolStripMenuItem In Me.RecentFilesToolStripMenuItem.DropDownItems
             ' Handlers come off before the items are dropped, so no discarded item still calls

@@ -1,8 +1,8 @@
 Imports MELTEBEX.BEopt.BEoptCommon
 
 ''' <summary>
-''' Finds a utility rate in the bundled list by a ZIP code or a part of its name and selects it in
-''' the Site screen's rate list. A case with results shows the list without changing it.
+''' Finds a utility rate in the bundled list by a part of its name and selects it in the Site
+''' screen's rate list. A case with results shows the list without changing it.
 ''' </summary>
 Public Class UtilityRateChooser
     Inherits Form
@@ -24,7 +24,7 @@ Public Class UtilityRateChooser
         Me.ShowInTaskbar = False
         Dim buttons As New Panel With {.Dock = DockStyle.Bottom, .Height = 30}
         buttons.Controls.AddRange({OK_Button, Cancel_Button})
-        Me.Controls.AddRange({lstRates, New Label With {.Text = "ZIP code or utility name:", .Dock = DockStyle.Top, .AutoSize = True}, buttons})
+        Me.Controls.AddRange({lstRates, New Label With {.Text = "Part of the rate name:", .Dock = DockStyle.Top, .AutoSize = True}, buttons})
         Me.Controls.Add(txtLookup)
         txtLookup.BringToFront()
         lstRates.BringToFront()

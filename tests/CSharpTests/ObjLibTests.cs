@@ -103,6 +103,20 @@ namespace MELTEBEX.BEopt.Tests
         }
 
         [Fact]
+        public void AValueOutsideItsTypesBoundsIsRefusedWithTheRangeTheLibraryGives()
+        {
+            _ = Project.Value;
+            PhysicalProperty rValue = BEoptProject.AllOptions.First(o => o.Name == "R-21, 2x6").Properties.First(p => p.PhysicalPropertyType.Name == "Cavity Insulation Nominal R-value");
+            string before = rValue.Value;
+            rValue.Value = "-5";
+            string errors = rValue.PropertyValidationErrors;
+            rValue.Value = before;
+
+            Assert.StartsWith("Property 'Cavity Insulation Nominal R-value' has an invalid value of '-5'.", errors);
+            Assert.Contains(": The energy efficiency measure(s): \"Wood Stud\" take values of 0 or more.", errors);
+        }
+
+        [Fact]
         public void EconomicsDiscountsEachPointsCostsAndBillsAndComparesThemWithTheReference()
         {
             BEoptCase aCase = NewCase(AnalysisModeEnum.design);

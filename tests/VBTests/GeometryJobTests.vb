@@ -12,7 +12,7 @@ Imports MELTEBEX.BEopt.ObjLibCS
 <Collection("Main form")>
 Public Class GeometryJobTests
     ' A 30 x 20 ft living space and a 12 x 20 ft garage on a slab, under an attic and a garage roof.
-    Private Shared ReadOnly HouseFile As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(GeometryJobTests).Assembly.Location), "..", "..", "..", "data", "geometry", "00001_house.inp"))
+    Friend Shared ReadOnly HouseFile As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(GeometryJobTests).Assembly.Location), "..", "..", "..", "data", "geometry", "00001_house.inp"))
 
     <Fact>
     Public Sub GeometryInputFile_ConvertsToTheBuildingDescriptionOfItsSpaces()

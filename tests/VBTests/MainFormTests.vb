@@ -62,6 +62,18 @@ Public Class MainFormTests
         Assert.Equal("house.BEopt", CmdLineArgManager.ProjectFile())
     End Sub
 
+    <Fact>
+    Public Sub WithLocalTheProgramFindsItsDataTwoFoldersUpAndConverts()
+        Dim program As String = Path.GetFullPath(Path.Combine(Path.GetDirectoryName(GetType(MainFormTests).Assembly.Location), "..", "..", "..", "..", "005_MELTEBEXBEoptBEoptUIVB", "src", "bin", "Debug", "MELTEBEX.BEopt.BEoptUIVB.exe"))
+        Dim output As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() & ".xml")
+        Using run = Process.Start(New ProcessStartInfo("mono", $"""{program}"" --local --geoInput ""{GeometryJobTests.HouseFile}"" --geoOutput ""{output}""") With {.UseShellExecute = False})
+            If Not run.WaitForExit(120000) Then run.Kill()
+        End Using
+
+        Assert.True(File.Exists(output))
+        File.Delete(output)
+    End Sub
+
     Friend Shared Function MenuItem(form As BEopt_MainForm, name As String) As ToolStripMenuItem
         Return CType(GetType(BEopt_MainForm).GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), ToolStripMenuItem)
     End Function

@@ -130,6 +130,18 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub ASavedProjectIsAmongTheRecentFilesOfTheNextStart()
+        Dim file As String = Path.Combine(_dir, "recent.BEopt")
+        Run("SaveProject", file)
+        Settings.Default.Reload()
+
+        Using restarted As New BEopt_MainForm()
+            RunOn(restarted, "RefreshRecentFilesMenu")
+            Assert.Equal(file, restarted.RecentFilesToolStripMenuItem.DropDownItems(0).Text)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ANewCaseMadeOnTheOptionsScreenSwitchesWithoutAnError()
         Dim errors As New StringWriter(), stderr As TextWriter = Console.Error
         Console.SetError(errors)

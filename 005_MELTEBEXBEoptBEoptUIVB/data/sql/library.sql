@@ -18,12 +18,12 @@ INSERT INTO CategoryOptionType VALUES (1, 1, 'Orientation', 'azimuth'), (2, 2, '
 INSERT INTO PropertyLinkingGroup VALUES (1, 1, 'Orientation'), (2, 2, 'Wood Stud'), (3, 3, 'Central Air Conditioner'), (4, 4, 'Furnace'), (5, 5, 'PV System');
 
 INSERT INTO PhysicalPropertyType VALUES
- (1, 1, 'Azimuth', 'Azimuth', 'degrees', 'Compass direction of the front of the house (0 = north).', 1, 1, 'FLOAT', 0, NULL, NULL, 360),
- (2, 2, 'Cavity Insulation Nominal R-value', 'CavityInsulationRvalue', 'h-ft^2-R/Btu', 'Nominal R-value of the stud cavity insulation.', 2, 2, 'FLOAT', 0, NULL, NULL, NULL),
+ (1, 1, 'Azimuth', 'Azimuth', 'degrees', 'Compass direction of the front of the house (0 = north).\n\nRange: The energy efficiency measure(s): "Orientation" take values from 0 up to but not including 360.', 1, 1, 'FLOAT', 0, NULL, NULL, 360),
+ (2, 2, 'Cavity Insulation Nominal R-value', 'CavityInsulationRvalue', 'h-ft^2-R/Btu', 'Nominal R-value of the stud cavity insulation.\n\nRange: The energy efficiency measure(s): "Wood Stud" take values of 0 or more.', 2, 2, 'FLOAT', 0, NULL, NULL, NULL),
  (3, 2, 'Stud Size', 'StudSize', '', 'Nominal stud size.', 2, 3, 'VARCHAR', NULL, NULL, NULL, NULL),
- (4, 3, 'SEER', 'SEER', 'Btu/W-h', 'Seasonal energy efficiency ratio.', 3, 4, 'FLOAT', 8, NULL, 40, NULL),
- (5, 4, 'AFUE', 'AFUE', 'frac', 'Annual fuel utilization efficiency.', 4, 5, 'FLOAT', NULL, 0, 1, NULL),
- (6, 5, 'Size', 'PVSizeInkW', 'kW', 'Rated DC size of the PV array.', 5, 6, 'FLOAT', 0, NULL, NULL, NULL);
+ (4, 3, 'SEER', 'SEER', 'Btu/W-h', 'Seasonal energy efficiency ratio.\n\nRange: The energy efficiency measure(s): "Central Air Conditioner" take values from 8 to 40.', 3, 4, 'FLOAT', 8, NULL, 40, NULL),
+ (5, 4, 'AFUE', 'AFUE', 'frac', 'Annual fuel utilization efficiency.\n\nRange: The energy efficiency measure(s): "Furnace" take values above 0 and up to 1.', 4, 5, 'FLOAT', NULL, 0, 1, NULL),
+ (6, 5, 'Size', 'PVSizeInkW', 'kW', 'Rated DC size of the PV array.\n\nRange: The energy efficiency measure(s): "PV System" take values of 0 or more.', 5, 6, 'FLOAT', 0, NULL, NULL, NULL);
 INSERT INTO PhysicalPropertyTypePossibleValue VALUES (3, '2x4'), (3, '2x6');
 
 -- Every option type lists every property type of its category.
@@ -159,17 +159,17 @@ INSERT INTO PropertyLinkingGroup VALUES
  (15, 15, 'Interzonal Floor'),
  (16, 16, 'Floor Mass');
 INSERT INTO PhysicalPropertyType VALUES
- (7, 6, 'Cavity Insulation Nominal R-value', 'InterzonalCavityInsulationRvalue', 'h-ft^2-R/Btu', 'Cavity Insulation Nominal R-value.', 6, 7, 'FLOAT', 0, NULL, NULL, NULL),
- (8, 7, 'Ceiling Insulation Nominal R-value', 'CeilingInsulationRvalue', 'h-ft^2-R/Btu', 'Ceiling Insulation Nominal R-value.', 7, 8, 'FLOAT', 0, NULL, NULL, NULL),
- (9, 8, 'Cavity Insulation Nominal R-value', 'RoofCavityInsulationRvalue', 'h-ft^2-R/Btu', 'Cavity Insulation Nominal R-value.', 8, 9, 'FLOAT', 0, NULL, NULL, NULL),
- (10, 9, 'Emissivity', 'RadiantBarrierEmissivity', 'frac', 'Emissivity.', 9, 10, 'FLOAT', NULL, 0, 1, NULL),
- (11, 10, 'Perimeter Insulation Nominal R-value', 'PerimeterInsulationRvalue', 'h-ft^2-R/Btu', 'Perimeter Insulation Nominal R-value.', 10, 11, 'FLOAT', 0, NULL, NULL, NULL),
- (12, 11, 'Wall Insulation Nominal R-value', 'FinishedBasementWallInsulationRvalue', 'h-ft^2-R/Btu', 'Wall Insulation Nominal R-value.', 11, 12, 'FLOAT', 0, NULL, NULL, NULL),
- (13, 12, 'Wall Insulation Nominal R-value', 'UnfinishedBasementWallInsulationRvalue', 'h-ft^2-R/Btu', 'Wall Insulation Nominal R-value.', 12, 13, 'FLOAT', 0, NULL, NULL, NULL),
- (14, 13, 'Wall Insulation Nominal R-value', 'CrawlspaceWallInsulationRvalue', 'h-ft^2-R/Btu', 'Wall Insulation Nominal R-value.', 13, 14, 'FLOAT', 0, NULL, NULL, NULL),
- (15, 14, 'Floor Cavity Insulation Nominal R-value', 'PierBeamFloorInsulationRvalue', 'h-ft^2-R/Btu', 'Floor Cavity Insulation Nominal R-value.', 14, 15, 'FLOAT', 0, NULL, NULL, NULL),
- (16, 15, 'Floor Cavity Insulation Nominal R-value', 'InterzonalFloorInsulationRvalue', 'h-ft^2-R/Btu', 'Floor Cavity Insulation Nominal R-value.', 15, 16, 'FLOAT', 0, NULL, NULL, NULL),
- (17, 16, 'Thickness', 'FloorMassThickness', 'in', 'Thickness.', 16, 17, 'FLOAT', 0, NULL, NULL, NULL);
+ (7, 6, 'Cavity Insulation Nominal R-value', 'InterzonalCavityInsulationRvalue', 'h-ft^2-R/Btu', 'Cavity Insulation Nominal R-value.\n\nRange: The energy efficiency measure(s): "Interzonal Walls" take values of 0 or more.', 6, 7, 'FLOAT', 0, NULL, NULL, NULL),
+ (8, 7, 'Ceiling Insulation Nominal R-value', 'CeilingInsulationRvalue', 'h-ft^2-R/Btu', 'Ceiling Insulation Nominal R-value.\n\nRange: The energy efficiency measure(s): "Unfinished Attic" take values of 0 or more.', 7, 8, 'FLOAT', 0, NULL, NULL, NULL),
+ (9, 8, 'Cavity Insulation Nominal R-value', 'RoofCavityInsulationRvalue', 'h-ft^2-R/Btu', 'Cavity Insulation Nominal R-value.\n\nRange: The energy efficiency measure(s): "Finished Roof" take values of 0 or more.', 8, 9, 'FLOAT', 0, NULL, NULL, NULL),
+ (10, 9, 'Emissivity', 'RadiantBarrierEmissivity', 'frac', 'Emissivity.\n\nRange: The energy efficiency measure(s): "Radiant Barrier" take values above 0 and up to 1.', 9, 10, 'FLOAT', NULL, 0, 1, NULL),
+ (11, 10, 'Perimeter Insulation Nominal R-value', 'PerimeterInsulationRvalue', 'h-ft^2-R/Btu', 'Perimeter Insulation Nominal R-value.\n\nRange: The energy efficiency measure(s): "Slab" take values of 0 or more.', 10, 11, 'FLOAT', 0, NULL, NULL, NULL),
+ (12, 11, 'Wall Insulation Nominal R-value', 'FinishedBasementWallInsulationRvalue', 'h-ft^2-R/Btu', 'Wall Insulation Nominal R-value.\n\nRange: The energy efficiency measure(s): "Finished Basement" take values of 0 or more.', 11, 12, 'FLOAT', 0, NULL, NULL, NULL),
+ (13, 12, 'Wall Insulation Nominal R-value', 'UnfinishedBasementWallInsulationRvalue', 'h-ft^2-R/Btu', 'Wall Insulation Nominal R-value.\n\nRange: The energy efficiency measure(s): "Unfinished Basement" take values of 0 or more.', 12, 13, 'FLOAT', 0, NULL, NULL, NULL),
+ (14, 13, 'Wall Insulation Nominal R-value', 'CrawlspaceWallInsulationRvalue', 'h-ft^2-R/Btu', 'Wall Insulation Nominal R-value.\n\nRange: The energy efficiency measure(s): "Crawlspace" take values of 0 or more.', 13, 14, 'FLOAT', 0, NULL, NULL, NULL),
+ (15, 14, 'Floor Cavity Insulation Nominal R-value', 'PierBeamFloorInsulationRvalue', 'h-ft^2-R/Btu', 'Floor Cavity Insulation Nominal R-value.\n\nRange: The energy efficiency measure(s): "Pier & Beam" take values of 0 or more.', 14, 15, 'FLOAT', 0, NULL, NULL, NULL),
+ (16, 15, 'Floor Cavity Insulation Nominal R-value', 'InterzonalFloorInsulationRvalue', 'h-ft^2-R/Btu', 'Floor Cavity Insulation Nominal R-value.\n\nRange: The energy efficiency measure(s): "Interzonal Floor" take values of 0 or more.', 15, 16, 'FLOAT', 0, NULL, NULL, NULL),
+ (17, 16, 'Thickness', 'FloorMassThickness', 'in', 'Thickness.\n\nRange: The energy efficiency measure(s): "Floor Mass" take values of 0 or more.', 16, 17, 'FLOAT', 0, NULL, NULL, NULL);
 INSERT INTO CategoryOptionTypePhysicalPropertyType VALUES
  (8, 7, 0, 'NA'), (9, 7, 1, ''),
  (10, 8, 0, 'NA'), (11, 8, 1, ''),

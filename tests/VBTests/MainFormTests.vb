@@ -41,12 +41,7 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub MainFormLoadsWithTheNewProjectsCaseTab()
-        StartAs()
-        Settings.Default.DoNotAskAgainSplash = True
-        ApplicationInfo.IsProjectDirty = False
-        Using form As New BEopt_MainForm()
-            form.Show()
-            Application.DoEvents()
+        Using form = StartMainForm()
             Assert.Equal(1, form.tbCases.TabPages.Count)
             Assert.Equal(1, ObjLibCS.BEoptProject.Cases.Count)
             form.Close()
@@ -80,12 +75,7 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub ModeAndOptionsGraphMenuItemsChangeTheSelectedCase()
-        StartAs()
-        Settings.Default.DoNotAskAgainSplash = True
-        ApplicationInfo.IsProjectDirty = False
-        Using form As New BEopt_MainForm()
-            form.Show()
-            Application.DoEvents()
+        Using form = StartMainForm()
             Dim aCase As ObjLibCS.BEoptCase = ObjLibCS.BEoptProject.Cases(0)
             form.ParametricModeToolStripMenuItem.PerformClick()
             Assert.Equal(ObjLibCS.AnalysisModeEnum.parametric, aCase.AnalysisModeID)

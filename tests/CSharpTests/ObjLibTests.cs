@@ -106,11 +106,12 @@ namespace MELTEBEX.BEopt.Tests
         public void AValueOutsideItsTypesBoundsIsRefusedWithTheRangeTheLibraryGives()
         {
             _ = Project.Value;
-            PhysicalProperty rValue = BEoptProject.AllOptions.First(o => o.Name == "R-21, 2x6").Properties.First(p => p.PhysicalPropertyType.Name == "Cavity Insulation Nominal R-value");
-            string before = rValue.Value;
+            // As in the editor, on a copy: the option itself may be locked by another test's case with output.
+            Option copy = BEoptProject.AllOptions.First(o => o.Name == "R-21, 2x6").DeepCopy("R-21, 2x6 copy");
+            PhysicalProperty rValue = copy.Properties.First(p => p.PhysicalPropertyType.Name == "Cavity Insulation Nominal R-value");
             rValue.Value = "-5";
             string errors = rValue.PropertyValidationErrors;
-            rValue.Value = before;
+            copy.Category.Options.Remove(copy);
 
             Assert.StartsWith("Property 'Cavity Insulation Nominal R-value' has an invalid value of '-5'.", errors);
             Assert.Contains(": The energy efficiency measure(s): \"Wood Stud\" take values of 0 or more.", errors);

@@ -114,8 +114,7 @@ Public Class Splash
             UIEventLogger.LogUIEvent("sender: " & CommonMethods.ToBEoptString(sender))
             ' The Changelog setting is taken as a path relative to the startup folder.
             Dim ReadmePath = Path.Combine(ApplicationInfo.StartupPath, Properties.Settings.Default.Changelog)
-            ' Notepad is Windows' own: on Linux the desktop's opener shows the text file.
-            System.Diagnostics.Process.Start(If(CommonMethods.RunningOnUnix, "xdg-open", "notepad.exe"), """" & ReadmePath & """")
+            CommonMethods.OpenWithShell(ReadmePath)
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
         End Try

@@ -124,9 +124,9 @@ namespace MELTEBEX.BEopt.ObjLibCS
         public bool HasOutput
         {
             get { return _hasOutput; }
-            // HasOutput uses the cached case, which is null for designs built by the ID
-            // constructor until Case is read.
-            set { _hasOutput = value; IsDirty = true; _case.RaiseDesignHasOutputChangedEvent(); }
+            // HasOutput uses the Case property, which loads the case for designs built by the ID
+            // constructor.
+            set { _hasOutput = value; IsDirty = true; Case.RaiseDesignHasOutputChangedEvent(); }
         }
         public HVACsizeType CoolingSizeType
         {
@@ -805,9 +805,9 @@ namespace MELTEBEX.BEopt.ObjLibCS
                 {
                     if (d.Option == sel && d.Selected==false)
                     {
-                        // This sets MassSelect on this design, not on the child, and does not
-                        // clear it here.
-                        MassSelect = true;
+                        // This sets MassSelect on the child, which is cleared once the category
+                        // selections are settled.
+                        child.MassSelect = true;
                         d.Selected = true;
                     }
                 }
@@ -817,6 +817,10 @@ namespace MELTEBEX.BEopt.ObjLibCS
                 
                 //Make sure at least one is selected
                 child.SelectFirstNonNoneOptionIfNoSelection(cat);
+                if (child.MassSelect)
+                {
+                    child.MassSelect = false;
+                }
 
                 //Apply to other categories and update Retrofit Evals
                 if (updateMutuallyExclusiveCategories)

@@ -108,7 +108,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
             {
                 Tuple.Create("DesignOptionID",DesignOptionID.ToString()),
                 Tuple.Create("PropertyLinkingGroupID",LinkingGroupID.ToString()),
-                Tuple.Create("Value",Value.ToString())
+                Tuple.Create("Value",Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             });
         }
         #endregion

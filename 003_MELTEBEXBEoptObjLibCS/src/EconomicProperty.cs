@@ -347,8 +347,8 @@ namespace MELTEBEX.BEopt.ObjLibCS
 		        Tuple.Create<string, string>("EconomicPropertyValue", this._value.ToString())
 		    }, this.ID);
 		    // IsDeleted is captured before saving. After a deleted row is saved, the property is
-		    // removed from its parent's EconProperties. Any non-Option parent, including an
-		    // Action, is treated as a Measure here.
+		    // removed from its parent's EconProperties. Only Option and Measure parents are
+		    // handled here.
 		    if (!isDeleted)
 		    {
 		        return;
@@ -358,7 +358,10 @@ namespace MELTEBEX.BEopt.ObjLibCS
 		        this.Option.EconProperties.Remove(this);
 		        return;
 		    }
-		    this.Measure.EconProperties.Remove(this);
+		    if (this.ParentPropType == ParentPropertyType.Measure)
+		    {
+		        this.Measure.EconProperties.Remove(this);
+		    }
 		}
 
 		public override string ToString()

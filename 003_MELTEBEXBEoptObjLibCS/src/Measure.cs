@@ -179,14 +179,14 @@ namespace MELTEBEX.BEopt.ObjLibCS
         public Guid BeforeOptionId
 		{
 			get { return _beforeOptionId; }
-			// Setting an ID does not clear the cached option, so BeforeOption and AfterOption keep
-			// returning the old option.
-			set { IsDirty = true; _beforeOptionId = value; }
+			// Setting an ID also clears the cached option, so BeforeOption and AfterOption look up
+			// the new option.
+			set { IsDirty = true; _beforeOptionId = value; _beforeOption = null; }
 		}
         public Guid AfterOptionId
 		{
 			get { return _afterOptionId; }
-			set { IsDirty = true; _afterOptionId = value; }
+			set { IsDirty = true; _afterOptionId = value; _afterOption = null; }
 		}
 
         public IList<EconomicProperty> EconProperties { get { return _econProperties; } }

@@ -536,8 +536,8 @@ namespace MELTEBEX.BEopt.ObjLibCS
                             {
                                 // Columns 2 onward are read into values. A database null becomes
                                 // NaN so that missing metrics stay distinguishable from zero.
-                                var values = new float[18];
-                                for (int i = 0; i < 18; i++)
+                                var values = new float[17];
+                                for (int i = 0; i < 17; i++)
                                 {
                                     values[i] = float.NaN;
                                     if (!reader.IsDBNull(i + 2))

@@ -79,9 +79,8 @@ namespace MELTEBEX.BEopt.ObjLibCS
 
         public float YearsUntilFirstReplacement(BEoptDesign existingDesign, PropertyLinkingGroup linkingGroup, BEoptCase aCase, IDictionary<Option, RetrofitEvalType> optionEvalTypes)
         {
-            // This passes the cached _option, which is still null if Option has never been read or
-            // set.
-            return aCase.Economics.YearsUntilFirstReplacement(existingDesign, linkingGroup, aCase, _option, optionEvalTypes);
+            // This passes the Option property, which resolves the option if it is not yet cached.
+            return aCase.Economics.YearsUntilFirstReplacement(existingDesign, linkingGroup, aCase, Option, optionEvalTypes);
         }
 
         public override string ToString()

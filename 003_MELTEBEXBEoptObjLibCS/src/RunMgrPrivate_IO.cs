@@ -223,8 +223,8 @@ namespace MELTEBEX.BEopt.ObjLibCS
                             float enduseNative, peakFuelNative, peakElecNative;
                             enduseNative = float.Parse(opts[2]);
                             // A peak value that does not parse is stored as 0.
-                            if (!float.TryParse(opts[3], out peakFuelNative)) peakFuelNative = 0f;
-                            if (!float.TryParse(opts[4], out peakElecNative)) peakElecNative = 0f;
+                            if (!(opts.Length > 3 && float.TryParse(opts[3], out peakFuelNative))) peakFuelNative = 0f;
+                            if (!(opts.Length > 4 && float.TryParse(opts[4], out peakElecNative))) peakElecNative = 0f;
                             SimulationEndUse seu = new SimulationEndUse(eu, enduseNative, peakFuelNative, peakElecNative);
                             sim.EndUses.Add(seu);
                         }

@@ -347,8 +347,8 @@ namespace MELTEBEX.BEopt.ObjLibCS
 
         public bool HasData()
         {
-            // An empty end-use list, such as one left after dehydrating, also counts as no data.
-            if (EndUses.Count == 0)
+            // A missing or empty end-use list, such as one left after dehydrating, also counts as no data.
+            if (EndUses == null || EndUses.Count == 0)
             {
                 return false;
             }

@@ -4,6 +4,7 @@ using System.Data;
 using System.Data.SQLite;
 using System.Linq;
 using System.Text;
+using System.Text.RegularExpressions;
 using System.Windows.Forms;
 using System.IO.Compression;
 using System.Security.Cryptography;
@@ -83,7 +84,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 {
                     while (reader.Read())
                     {
-                        triggers.Add(reader.GetString(0), reader.GetString(1).Trim());
+                        Triggers.Add(reader.GetString(0), reader.GetString(1).Trim());
                     }
                 }
             }
@@ -119,13 +120,13 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 i = createTable.IndexOf(",CONSTRAINT ");
                 if (createTable.Substring(i + 12, 1) == "\"")
                 {
-                    tableConstraints = createTable.Substring(0, i);
-                    createTable = tableConstraints + createTable.Substring(createTable.IndexOf("\"", i + 13));
+                    tableConstraints = createTable.Substring(0, i + 1);
+                    createTable = tableConstraints + createTable.Substring(createTable.IndexOf("\"", i + 13) + 1).TrimStart();
                 }
                 else
                 {
-                    tableConstraints = createTable.Substring(0, i);
-                    createTable = tableConstraints + createTable.Substring(createTable.IndexOf(" ", i + 13));
+                    tableConstraints = createTable.Substring(0, i + 1);
+                    createTable = tableConstraints + createTable.Substring(createTable.IndexOf(" ", i + 13) + 1);
                 }
             }
             while (createTable.Contains(" CONSTRAINT\""))
@@ -137,8 +138,8 @@ namespace MELTEBEX.BEopt.BEoptCommon
             while (createTable.Contains(",CONSTRAINT\""))
             {
                 i = createTable.IndexOf(",CONSTRAINT\"");
-                tableConstraints = createTable.Substring(0, i);
-                createTable = tableConstraints + createTable.Substring(createTable.IndexOf("\"", i + 12));
+                tableConstraints = createTable.Substring(0, i + 1);
+                createTable = tableConstraints + createTable.Substring(createTable.IndexOf("\"", i + 12) + 1).TrimStart();
             }
 
             // Extract any table constraints with their column names
@@ -153,9 +154,9 @@ namespace MELTEBEX.BEopt.BEoptCommon
             fk = createTable.ToUpper().LastIndexOf(",FOREIGN KEY(");
             ck = createTable.ToUpper().LastIndexOf(",CHECK(");
             // All four indexes are -1 only when no table-level constraint is left. Each branch
-            // cuts the text and searches again for the other kinds, and sets its own kind to -1. A
-            // second constraint of the same kind would hit Dictionary.Add with a key already
-            // present, which throws.
+            // cuts the text and searches again; only the primary key, which a table has once, is
+            // set to -1. A second constraint of the same kind is appended, after a comma, to the
+            // entry already present.
             while (i != -1 || uk != -1 || fk != -1 || ck != -1)
             {
                 if (i > uk && i > fk && i > ck)
@@ -176,10 +177,10 @@ namespace MELTEBEX.BEopt.BEoptCommon
                     // The offset 8 is the length of ",UNIQUE(".
                     tableConstraints = createTable.Substring(uk + 8);
                     tableConstraints = tableConstraints.Substring(0, tableConstraints.LastIndexOf(")"));
-                    tableConstraintDefns.Add("UNIQUE", tableConstraints);
+                    tableConstraintDefns["UNIQUE"] = tableConstraintDefns.ContainsKey("UNIQUE") ? tableConstraintDefns["UNIQUE"] + "," + tableConstraints : tableConstraints;
                     createTable = createTable.Substring(0, uk);
                     i = createTable.ToUpper().LastIndexOf(",PRIMARY KEY(");
-                    uk = -1;
+                    uk = createTable.ToUpper().LastIndexOf(",UNIQUE(");
                     fk = createTable.ToUpper().LastIndexOf(",FOREIGN KEY(");
                     ck = createTable.ToUpper().LastIndexOf(",CHECK(");
                 }
@@ -187,11 +188,11 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 {
                     tableConstraints = createTable.Substring(fk + 13);
                     tableConstraints = tableConstraints.Substring(0, tableConstraints.LastIndexOf(")"));
-                    tableConstraintDefns.Add("FOREIGN KEY", tableConstraints);
+                    tableConstraintDefns["FOREIGN KEY"] = tableConstraintDefns.ContainsKey("FOREIGN KEY") ? tableConstraintDefns["FOREIGN KEY"] + "," + tableConstraints : tableConstraints;
                     createTable = createTable.Substring(0, fk);
                     i = createTable.ToUpper().LastIndexOf(",PRIMARY KEY(");
                     uk = createTable.ToUpper().LastIndexOf(",UNIQUE(");
-                    fk = -1;
+                    fk = createTable.ToUpper().LastIndexOf(",FOREIGN KEY(");
                     ck = createTable.ToUpper().LastIndexOf(",CHECK(");
                 }
                 else
@@ -199,17 +200,17 @@ namespace MELTEBEX.BEopt.BEoptCommon
                     // The offset 7 is the length of ",CHECK(".
                     tableConstraints = createTable.Substring(ck + 7);
                     tableConstraints = tableConstraints.Substring(0, tableConstraints.LastIndexOf(")"));
-                    tableConstraintDefns.Add("CHECK", tableConstraints);
+                    tableConstraintDefns["CHECK"] = tableConstraintDefns.ContainsKey("CHECK") ? tableConstraintDefns["CHECK"] + "," + tableConstraints : tableConstraints;
                     createTable = createTable.Substring(0, ck);
                     i = createTable.ToUpper().LastIndexOf(",PRIMARY KEY(");
                     uk = createTable.ToUpper().LastIndexOf(",UNIQUE(");
                     fk = createTable.ToUpper().LastIndexOf(",FOREIGN KEY(");
-                    ck = -1;
+                    ck = createTable.ToUpper().LastIndexOf(",CHECK(");
                 }
             }
 
             // Split out the column definitions
-            foreach (string colDef in createTable.Split(",".ToCharArray()))
+            foreach (string colDef in SplitColumnDefinitions(createTable))
             {
                 tableConstraints = colDef.Trim();
                 if (tableConstraints.Substring(0, 1) == "\"")
@@ -245,6 +246,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
             string pkWhereClause = string.Join(" AND ", Columns.Where(c => c.IsPrimaryKeyCol).Select(c => c.Name + " = @" + c.Name).ToArray());
             string bkWhereClause = string.Join(" AND ", Columns.Where(c => c.IsBusinessKeyCol).Select(c => c.Name + " = @" + c.Name).ToArray());
             string setClause = string.Join(", ", Columns.Where(c => !c.IsPrimaryKeyCol).Select(c => c.Name + " = @" + c.Name).ToArray());
+            if (setClause.Length == 0) setClause = pkWhereClause.Replace(" AND ", ", ");
             string setClauseWithNewKey = string.Join(", ", Columns.Where(c => !c.IsPrimaryKeyCol).Select(c => c.Name + " = @" + c.Name).ToArray());
             // For an autonumber key the key column is left out of the insert, so SQLite assigns it
             // and no parameter is bound for it.
@@ -293,7 +295,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
             UpdateWithNewIDSQL = "UPDATE " + _tableName + " SET " + setClauseWithNewKey.ToString();
             foreach (string s in PrimaryKeyColumnNames)
             {
-                UpdateWithNewIDSQL = UpdateWithNewIDSQL + ", " + s + " = @New" + s;
+                UpdateWithNewIDSQL = UpdateWithNewIDSQL + (UpdateWithNewIDSQL.EndsWith(" SET ") ? string.Empty : ", ") + s + " = @New" + s;
             }
             UpdateWithNewIDSQL = UpdateWithNewIDSQL + " WHERE " + pkWhereClause;
             foreach (SQLColumn c in Columns)
@@ -371,6 +373,36 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 }
             }
             return stmt;
+        }
+
+        private static IList<string> SplitColumnDefinitions(string text)
+        {
+            List<string> parts = new List<string>();
+            int depth = 0;
+            int start = 0;
+            char quote = '\0';
+            for (int p = 0; p < text.Length; p++)
+            {
+                char ch = text[p];
+                if (quote != '\0')
+                {
+                    if (ch == quote)
+                        quote = '\0';
+                }
+                else if (ch == '\'' || ch == '"')
+                    quote = ch;
+                else if (ch == '(')
+                    depth++;
+                else if (ch == ')')
+                    depth--;
+                else if (ch == ',' && depth == 0)
+                {
+                    parts.Add(text.Substring(start, p - start));
+                    start = p + 1;
+                }
+            }
+            parts.Add(text.Substring(start));
+            return parts;
         }
 
         internal string GetEmptyProjectInitializationInsertStatement()
@@ -633,20 +665,25 @@ namespace MELTEBEX.BEopt.BEoptCommon
                     def = -1;
                 }
             }
-            // Table-level constraints are matched with Contains on the constraint text. A matching
+            // Table-level constraints are matched by whole name on the constraint text. A matching
             // FOREIGN KEY or CHECK replaces any column-level value and is prefixed with "TABLE
             // LEVEL: ".
             foreach (KeyValuePair<string, string> tableConstraint in TableConstraintDefs)
             {
-                if (tableConstraint.Key == "PRIMARY KEY" && tableConstraint.Value.Contains(Name))
+                if (tableConstraint.Key == "PRIMARY KEY" && NamesColumn(tableConstraint.Value, Name))
                     IsPrimaryKeyCol = true;
-                if (tableConstraint.Key == "UNIQUE" && tableConstraint.Value.Contains(Name))
+                if (tableConstraint.Key == "UNIQUE" && NamesColumn(tableConstraint.Value, Name))
                     IsBusinessKeyCol = true;
-                if (tableConstraint.Key == "FOREIGN KEY" && tableConstraint.Value.Contains(Name))
+                if (tableConstraint.Key == "FOREIGN KEY" && NamesColumn(tableConstraint.Value, Name))
                     ForeignKeyClause = "TABLE LEVEL: " + tableConstraint.Value;
-                if (tableConstraint.Key == "CHECK" && tableConstraint.Value.Contains(Name))
+                if (tableConstraint.Key == "CHECK" && NamesColumn(tableConstraint.Value, Name))
                     CheckConstraint = "TABLE LEVEL: " + tableConstraint.Value;
             }
+        }
+
+        private static bool NamesColumn(string constraintText, string name)
+        {
+            return Regex.IsMatch(constraintText, @"(?<!\w)" + Regex.Escape(name) + @"(?!\w)");
         }
 
         public override string ToString()

@@ -151,7 +151,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
             {
                 sqlText = currentVersionDBInfo[TableName].InsertSQL;
                 // These parameter objects belong to the cached schema and are reused on every
-                // call, so any parameter not assigned below keeps its earlier Value.
+                // call, so every parameter is given a Value below before it is used.
                 sqlParams = currentVersionDBInfo[TableName].InsertParams;
             }
             else if (IsDirty && !IsNew && !IsDeleted)
@@ -227,6 +227,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 }
                 else
                 {
+                    param.Value = DBNull.Value;
                     foreach (var saveParam in saveParams)
                     {
                         if (param.ParameterName == "@" + saveParam.Item1)

@@ -95,7 +95,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
                     {
                         while (reader.Read())
                         {
-                            tmpOpt.EcoProps.Add(new MigrationEcoProp(reader.GetGuid(0), reader.GetString(1), reader.GetString(2), reader.GetInt32(3), reader.GetString(4), reader.GetInt32(5), reader.GetString(6), reader.GetString(7)));
+                            tmpOpt.EcoProps.Add(new MigrationEcoProp(reader.GetGuid(0), reader.GetString(1), reader.GetString(2), reader.GetInt32(3), reader.IsDBNull(4) ? String.Empty : reader.GetString(4), reader.GetInt32(5), reader.GetString(6), reader.GetString(7)));
                         }
                     }
                 }
@@ -226,7 +226,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 Cursor.Current = Cursors.WaitCursor;
                 SaveOption();
                 // On the last option the click saves and closes instead of advancing.
-                if (_currentOptOrdinal == OptionList.Count - 1)
+                if (_currentOptOrdinal >= OptionList.Count - 1)
                 {
                     // if at end, close
                     this.Close();

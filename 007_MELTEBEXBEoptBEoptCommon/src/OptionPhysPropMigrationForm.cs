@@ -298,7 +298,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 SaveOption();
 
                 // On the last option, Close runs FormClosing, which sets the dialog result.
-                if (this._currentOptOrdinal == this.OptionList.Count - 1)
+                if (this._currentOptOrdinal >= this.OptionList.Count - 1)
                 {
                     Close();
                 }
@@ -570,8 +570,8 @@ namespace MELTEBEX.BEopt.BEoptCommon
 
             foreach (MigrationProperty prop in this._option.Props.OrderBy(prop => prop.DisplayOrder).ToList())
             {
-                IsEditable = optType.PhysicalPropertyTypeIsEditable[prop.TypeID];
-                NonEditableValue = optType.PhysicalPropertyTypeNonEditableValues[prop.TypeID];
+                IsEditable = !optType.PhysicalPropertyTypeIsEditable.ContainsKey(prop.TypeID) || optType.PhysicalPropertyTypeIsEditable[prop.TypeID];
+                NonEditableValue = optType.PhysicalPropertyTypeNonEditableValues.ContainsKey(prop.TypeID) ? optType.PhysicalPropertyTypeNonEditableValues[prop.TypeID] : string.Empty;
 
                 // Skip properties tagged with 'NA' to begin with that are NOT editable.
                 if (!IsEditable && NonEditableValue.ToUpper() == "NA") { prop.SetValue(NonEditableValue); continue; }

@@ -53,9 +53,9 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 _srError.Clear();
                 scriptCompleted = _sr.RunMultiOutputScript(workingDirectory, Settings.Default.PythonFile, PythonArgs, envvars:envvars);
 
-                // Passes the static lists themselves, not copies, so the next run clears the
+                // Passes copies of the static lists, so the next run does not clear the
                 // result the caller holds.
-                var returnPyOut = new PythonScriptOutput(scriptCompleted, _srOutput, _srError);
+                var returnPyOut = new PythonScriptOutput(scriptCompleted, new List<string>(_srOutput), new List<string>(_srError));
                 return returnPyOut;
             }
             catch (Exception e)

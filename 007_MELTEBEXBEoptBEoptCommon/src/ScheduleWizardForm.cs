@@ -353,7 +353,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 var optionName = key.Item1;
                 var scheduleName = key.Item2;
 
-                if (optionName == cmbOptionComparison.SelectedItem.ToString()) {
+                if (cmbOptionComparison.SelectedItem != null && optionName == cmbOptionComparison.SelectedItem.ToString()) {
                     if (scheduleName.StartsWith("<") || AllowComparison(_comparisonSchedules[key])) {
                         cmbComparison.Items.Add(scheduleName);
                     }

@@ -328,7 +328,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 UIEventLogger.LogUIEvent("sender: " + CommonMethods.ToBEoptString(sender) + CommonMethods.ToBEoptString(e));
                 // Shift+Insert and Ctrl+V both paste, and this handler is attached to both the
                 // grid and the control.
-                if ((e.Shift && e.KeyCode == Keys.Insert) || (e.Control && e.KeyCode == Keys.V)) { PasteData(); }
+                if (!_isReadOnly && ((e.Shift && e.KeyCode == Keys.Insert) || (e.Control && e.KeyCode == Keys.V))) { PasteData(); }
             }
             catch (Exception ex)
             {
@@ -488,6 +488,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
                     if (vals[i] < minValue) { minValue = vals[i]; }
                 }
                 minValue = (float)Math.Floor((double)(minValue / 10f)) * 10f;
+                if (maxValue <= minValue) { maxValue = minValue + 10f; }
             }
             // OnOff always plots 0..1 with one separation, so only the 0 and 1 labels appear.
             if (_scheduleUnitsType == ScheduleUnitsType.OnOff)

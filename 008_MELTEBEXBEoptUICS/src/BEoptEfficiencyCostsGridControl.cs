@@ -143,7 +143,7 @@ namespace MELTEBEX.BEopt.UICS
                     {
                         if (_mouseOverCell.IsActive || _mouseOverCell.OverrideActive)
                         {
-                            e.Graphics.FillRectangle(new SolidBrush(Color.White), e.ClipRectangle);
+                            e.Graphics.FillRectangle(Brushes.White, _mouseOverCell.TooltipRect);
                             e.Graphics.DrawString(_mouseOverCell.DisplayValue, this.Font, Brushes.Black, _mouseOverCell.TooltipRect.Left, _mouseOverCell.TooltipRect.Top);
                         }
                     }
@@ -191,13 +191,14 @@ namespace MELTEBEX.BEopt.UICS
             // Set the tip if available:
             try
             {
-                Graphics g = this.CreateGraphics();
                 ChartCell lastMouseOverCell = _mouseOverCell;
                 MouseOverValue(e);
 
                 if (_mouseOverCell != null)
                 {
-                    Size tipSize = g.MeasureString(_mouseOverCell.DisplayValue, this.Font).ToSize();
+                    Size tipSize;
+                    using (Graphics g = this.CreateGraphics())
+                        tipSize = g.MeasureString(_mouseOverCell.DisplayValue, this.Font).ToSize();
                     //Update tip size
                     Rectangle newTooltipRect = new Rectangle(new Point(_mouseOverCell.Bounds.X + _mouseOverCell.Bounds.Width + 10, _mouseOverCell.Bounds.Y), tipSize);
                     // The tooltip sits 10 px right of the cell. If that would run under the

@@ -471,12 +471,16 @@ namespace MELTEBEX.BEopt.UICS.Charts
 
             double yValue = _maxEndUseValue;
 
-            // The spacing is integer pixels over the axis height. For example, 250 / 6 = 41.
+            // Each tick sits at its value's position on the same scale as the bars, measured from
+            // the x axis. yOffset (integer pixels over the axis height) is used only when the range
+            // is empty.
             int yOffset = (X_end.Y - Y_end.Y) / ticks;
 
             for (int j = 0; j < ticks + 1; j++)
             {
-                start = new Point(X_origin.X, _chartRectangle.Top + j * yOffset);
+                start = new Point(X_origin.X, _maxEndUseValue > _minEndUseValue
+                    ? X_origin.Y - (int)(yValue * _scaleFactor)
+                    : _chartRectangle.Top + j * yOffset);
                 end = new Point(start.X - _majorTickLength, start.Y);
                 g.DrawLine(_pen, start, end);
 

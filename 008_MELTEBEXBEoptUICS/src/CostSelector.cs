@@ -261,7 +261,10 @@ namespace MELTEBEX.BEopt.UICS {
                 
                 if ((input.ShowDialog(this) == System.Windows.Forms.DialogResult.OK)) {
                     // Offers to save unsaved changes to the group being left before switching.
-                    this.SaveGroup(true, this._currentGroup);
+                    if ((this.SaveGroup(true, this._currentGroup) == false) && this.CancelFlag) {
+                        this.CancelFlag = false;
+                        return;
+                    }
                     
                     foreach (MELTEBEX.BEopt.ObjLibCS.EconomicPropertySelectionGroup g in MELTEBEX.BEopt.ObjLibCS.BEoptProject.EconomicPropertySelectionGroups) {
                         // The chosen name is matched exactly, and the first match is loaded.
@@ -311,6 +314,10 @@ namespace MELTEBEX.BEopt.UICS {
                     // SetDefaultGroup lists only groups not flagged deleted, so this group cannot
                     // be picked again.
                     this.SetDefaultGroup();
+                    if ((MELTEBEX.BEopt.ObjLibCS.BEoptProject.DefaultSelectionGroupID == this._currentGroup.ID)) {
+                        this._currentGroup.IsDeleted = false;
+                        return;
+                    }
                 }
                 
                 foreach (MELTEBEX.BEopt.ObjLibCS.BEoptCase c in cases) {

@@ -229,6 +229,7 @@ namespace MELTEBEX.BEopt.OptionGrid
                 {
                     grdOption.Selections.Add(GridRangeInfo.Row(rowNum));
                 }
+                ParseRange();
 
                 grdOption.SelectionChanging += GrdOption_SelectionChanging;
                 grdOption.SelectionChanged += GrdOption_SelectionChanged;

@@ -127,7 +127,7 @@ namespace MELTEBEX.BEopt.UICS
                 cbOptionType.SelectedIndexChanged -= CbOptionType_SelectedIndexChanged;
                 // The "None" type is listed only when the option already has that type. Otherwise
                 // it cannot be chosen.
-                if (_option.OptionType.Name != "None")
+                if (_option.OptionType?.Name != "None")
                 {
                     cbOptionType.DataSource = _option.Category.OptionTypes.Where(ot => ot.Name != "None").OrderBy(ot => ot.Name).ToList();
                 }

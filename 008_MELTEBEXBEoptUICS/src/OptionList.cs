@@ -219,6 +219,7 @@ namespace MELTEBEX.BEopt.UICS
                 UIEventLogger.LogUIEvent("sender: " + sender.ToBEoptString());
 
                 if (_suspendListRefresh) { return; }
+                if (_readOnly) { RefreshSelections(); return; }
 
                 // MassSelect stays true for the whole two-pass update, so the design sees one bulk
                 // change instead of one per option. It is reset only on the normal path; if an

@@ -70,6 +70,33 @@ namespace MELTEBEX.BEopt.Tests
         }
 
         [Fact]
+        public void AClickOnTheStripOfADesignThatAnotherFillsChangesNothing()
+        {
+            // In a parametric case whose reference is the first selected option, as the case's tool strip
+            // first offers it, the reference design follows the parametric one.
+            BEoptCase aCase = NewProjectCase();
+            aCase.AnalysisMode = AnalysisModeFactory.GetAnalysisModeObject(AnalysisModeEnum.parametric);
+            aCase.ReferenceBuilding = aCase.AnalysisMode.GetReferenceBuildings(aCase.ApplicationType, aCase)[0];
+            BEoptDesign reference = aCase.GetDesign(BEoptDesign.DesignTypeEnum.Reference);
+            using (Form form = new Form { Size = new Size(900, 700) })
+            {
+                OptionControl ctrl = new OptionControl(aCase.GetDesign(BEoptDesign.DesignTypeEnum.Parametric), aCase, form.Font) { Dock = DockStyle.Fill };
+                form.Controls.Add(ctrl);
+                form.Show();
+                // The reference's design tab is chosen.
+                ctrl.CurrentDesign = reference;
+                Assert.True(ctrl.ReadOnly);
+                OptionList strip = Find<OptionList>(ctrl).First(o => o.Name == "Wood Stud");
+                ListBox list = Find<ListBox>(strip).Single();
+                string chosen = string.Join("|", reference.SelectedOptions.Select(o => o.Name));
+
+                list.SelectedIndex = list.Items.Count - 1 - list.SelectedIndex;
+
+                Assert.Equal(chosen, string.Join("|", reference.SelectedOptions.Select(o => o.Name)));
+            }
+        }
+
+        [Fact]
         public void CostEnergyGraphExportsEachPointAtItsAxisValues()
         {
             BEoptCase aCase = NewProjectCase();

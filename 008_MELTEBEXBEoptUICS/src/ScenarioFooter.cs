@@ -110,6 +110,8 @@ namespace MELTEBEX.BEopt.UICS
 			double total, refTotal;
 
 			_numSelected = _beoptCase.NumberOfSelectedOutputPoints;
+			while( this.Controls.Count > 0 )
+				this.Controls[ 0 ].Dispose( );
 			this.Controls.Clear( );
 
 			switch( _numSelected )

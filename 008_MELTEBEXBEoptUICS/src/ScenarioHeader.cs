@@ -115,7 +115,7 @@ namespace MELTEBEX.BEopt.UICS
 			this.BackColor = Color.White;
 			// Cleared before the switch, so the header ends up empty when one or two points are
 			// selected.
-			this.Controls.Clear( );
+			ClearOutputPoints( );
 			switch( _beoptCase.NumberOfSelectedOutputPoints )
 			{
 				case 1:
@@ -137,7 +137,7 @@ namespace MELTEBEX.BEopt.UICS
 		internal void UpdateView( )
 		{
 			// Cleared even when no case is set yet, so the header is emptied either way.
-			this.Controls.Clear( );
+			ClearOutputPoints( );
 			if( _beoptCase == null )
 				return;
 
@@ -157,6 +157,18 @@ namespace MELTEBEX.BEopt.UICS
 					break;
 			}
 			_outputPointCount = 0;
+		}
+
+		private void ClearOutputPoints( )
+		{
+			Control[ ] old = new Control[ this.Controls.Count ];
+			this.Controls.CopyTo( old, 0 );
+			this.Controls.Clear( );
+			foreach( Control c in old )
+			{
+				_tooltip.SetToolTip( c, null );
+				c.Dispose( );
+			}
 		}
 
 		public void UpdatePositions( Point autoScrollPosition )

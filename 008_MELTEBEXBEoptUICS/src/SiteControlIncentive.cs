@@ -541,7 +541,7 @@ namespace MELTEBEX.BEopt.UICS
                 // every box from the model.
                 _incentive.Value = results.Item2;
                 if (results.Item1) { MapData(); }
-                txtSimpleInput.Leave += TxtSimpleInput_Leave;
+                if (!results.Item1) { txtSimpleInput.Leave += TxtSimpleInput_Leave; }
             }
             catch (Exception ex)
             {
@@ -576,7 +576,7 @@ namespace MELTEBEX.BEopt.UICS
                 Tuple<bool, Int16> results = CommonMethods.ValidateTextInputShort(txtIncentiveTerm, "Term", false, true);
                 _incentive.Term = results.Item2;
                 if (results.Item1) { MapData(); }
-                txtIncentiveTerm.Leave += TxtIncentiveTerm_Leave;
+                if (!results.Item1) { txtIncentiveTerm.Leave += TxtIncentiveTerm_Leave; }
             }
             catch (Exception ex)
             {
@@ -594,7 +594,7 @@ namespace MELTEBEX.BEopt.UICS
                 Tuple<bool, float> results = CommonMethods.ValidatePercentInput(_incentive.Escalation, this.txtIncentiveNomEscalation, "Escalation", false, false, false);
                 _incentive.Escalation = results.Item2;
                 if (results.Item1) { MapData(); }
-                txtIncentiveNomEscalation.Leave += TxtIncentiveNomEscalation_Leave;
+                if (!results.Item1) { txtIncentiveNomEscalation.Leave += TxtIncentiveNomEscalation_Leave; }
             }
             catch (Exception ex)
             {

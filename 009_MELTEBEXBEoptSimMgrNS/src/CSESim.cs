@@ -108,9 +108,15 @@ namespace MELTEBEX.BEopt.SimMgrNS
                 CommonMethods.DirectoryCopy(sim.ExePath, thePath, true, 5, 1000, cseSimLogger);
 
                 #region Weather file handling
-                // The weather file is taken from the first building description only, so this
-                // throws when the list is empty.
-                string weatherFileName = getWeatherFileName(bldgdescFileNames[0]);
+                // The weather file is taken from the first remaining building description only;
+                // with none left, no weather file is handled.
+                string firstBldgdescName = null;
+                lock (bldgFileNamesLock)
+                {
+                    if (bldgdescFileNames.Count > 0)
+                        firstBldgdescName = bldgdescFileNames[0];
+                }
+                string weatherFileName = firstBldgdescName == null ? string.Empty : getWeatherFileName(firstBldgdescName);
 
                 // For the artificial test weather, its CSW is copied over the engine's
                 // CTZ01S13.CSW so that the engine reads it in place of that file.

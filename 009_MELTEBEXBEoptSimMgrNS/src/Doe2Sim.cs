@@ -30,6 +30,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
         private string _logmsg;
         private string _DOEBDL;
         private string _DOESIM;
+        private string _binSourceWeather;
         static System.Collections.Generic.IDictionary<string, string> envvars = new System.Collections.Generic.Dictionary<string, string>();
 
         /// <summary>
@@ -732,8 +733,8 @@ namespace MELTEBEX.BEopt.SimMgrNS
         }
 
         /// <summary>
-        /// The converted weather file is cached per worker as weather\DOEWTHR.bin. Once it exists,
-        /// every later building on this worker reuses it without reading name again.
+        /// The converted weather file is cached per worker as weather\DOEWTHR.bin. Later buildings
+        /// on this worker reuse it only while name is the same source file it was made from.
         /// </summary>
         private string createBinFromEPW(string name)
         {
@@ -743,7 +744,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
 
                 string binPath = Path.Combine(_binDir, "weather", "DOEWTHR.bin");
 
-                if (File.Exists(binPath))
+                if (File.Exists(binPath) && name == _binSourceWeather)
                 {
                     log("SimMgrLogger", NLog.LogLevel.Trace, "End createBinFromEPW().");
                     return binPath;
@@ -867,6 +868,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                     try
                     {
                         CommonMethods.FileMove(Path.Combine(_binDir, exent_dir, "NEWTH.TMP"), binPath, (SQLiteConnection)null, 5, 1000, doeSimLogger);
+                        _binSourceWeather = name;
                     }
                     catch (IOException e)
                     {

@@ -194,11 +194,11 @@ namespace MELTEBEX.BEopt.SimMgrNS
 
                 if (_aborting) return false;
 
-                // The job id that SubmitJob returns is discarded. The check below looks only at
-                // _jobGuid, so a failed submit still goes on to RetrieveResults.
-                SubmitJob(arg_1_engine, inputData, arg_4_simsPerBatch, _jobGuid);
+                // The job id that SubmitJob returns is checked, so a failed submit does not go
+                // on to RetrieveResults.
+                string jobId = SubmitJob(arg_1_engine, inputData, arg_4_simsPerBatch, _jobGuid);
 
-                if (string.IsNullOrEmpty(_jobGuid))
+                if (string.IsNullOrEmpty(jobId))
                     return false;
 
                 if (_aborting) return false;
@@ -210,6 +210,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
             {
                 amazonRunnerLogger.ErrorException(ex.Message, ex);
                 ShutDownInstances();
+                return false;
             }
 
             return true;
@@ -234,7 +235,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                 if (!string.IsNullOrEmpty(guidArg))
                     args += " --guid " + guidArg;
 
-                args += " " + xmlPathArg;
+                args += " \"" + xmlPathArg + "\"";
 
                 Dictionary<string, string> envVars = new Dictionary<string, string>();
 
@@ -336,7 +337,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                 // Results go through the long-running ScriptRunner so that stdout lines reach
                 // multiStdOutEvent as they arrive, instead of being collected at the end like the
                 // other commands.
-                string args = "\"" + _pythonPath + "\" retrieve_results " + _jobGuid + " " + outputpathArg;
+                string args = "\"" + _pythonPath + "\" retrieve_results " + _jobGuid + " \"" + outputpathArg + "\"";
 
                 string exeDir = Path.Combine(ApplicationInfo.StartupPath, BEoptCommon.Properties.Settings.Default.ModelingDirectory);
 

@@ -213,7 +213,8 @@ namespace MELTEBEX.BEopt.SimMgrNS
                     }
                     // Must apply the same prefix cut as the rename above, otherwise the path would
                     // point at a file that was just moved away.
-                    simEngineInputFile = Path.Combine(Path.GetDirectoryName(simEngineInputFile), Path.GetFileName(simEngineInputFile).Substring(NbLetters));
+                    if (!summaryOutput)
+                        simEngineInputFile = Path.Combine(Path.GetDirectoryName(simEngineInputFile), Path.GetFileName(simEngineInputFile).Substring(NbLetters));
                     if (createInputFilesOnly == true)
                         continue;
 
@@ -261,7 +262,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                     outputFile = simEngineInputFile.Replace("inputs", "outputs");
                     // The engine runs through cmd /C with its own per-job copy of the executable,
                     // so jobs in separate folders do not share one process image.
-                    cmdLineArgsToBatFile = "/C " + simEngineExeProcName + " " + Path.GetFileName(simEngineInputFile) + " " + Path.GetFileName(outputFile) + " " + _binDir + " nopause";
+                    cmdLineArgsToBatFile = "/C " + simEngineExeProcName + " " + Path.GetFileName(simEngineInputFile) + " " + Path.GetFileName(outputFile) + " \"" + _binDir + "\\\" nopause";
                     e = new SimStatusEventArgs(Path.GetFileName(bldgdescName), CommonEnums.SimulationStatus.Running, simType.ToString(), simJobDirectory);
                     if (stateEventHandler != null)
                         stateEventHandler(this, e);

@@ -490,7 +490,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                     log("SimMgrLogger", NLog.LogLevel.Trace, "End Simulation.");
 
                     // copy output files
-                    if (CommonMethods.RunningOnUnix)
+                    if (CommonMethods.RunningOnUnix && Directory.Exists(Path.Combine(_binDir, "Inputs", "Output")))
                     {
                         foreach (string file in Directory.GetFiles(Path.Combine(_binDir, "Inputs","Output")))
                         {

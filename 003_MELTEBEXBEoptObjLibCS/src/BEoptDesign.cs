@@ -1043,9 +1043,9 @@ namespace MELTEBEX.BEopt.ObjLibCS
                 Tuple.Create("CoolingSizeType", ((int)_coolingSizeType).ToString()),
                 Tuple.Create("HeatingSizeType", ((int)_heatingSizeType).ToString()),
                 Tuple.Create("SupplHeatingSizeType", ((int)_supplHeatingSizeType).ToString()),
-                Tuple.Create("FixedCoolingSizeTons", _fixedCoolingSizeTons.ToString()),
-                Tuple.Create("FixedHeatingSizekBtuh", _fixedHeatingSizekBtuh.ToString()),
-                Tuple.Create("FixedSupplHeatingSizekBtuh", _fixedSupplHeatingSizekBtuh.ToString()),
+                Tuple.Create("FixedCoolingSizeTons", _fixedCoolingSizeTons?.ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                Tuple.Create("FixedHeatingSizekBtuh", _fixedHeatingSizekBtuh?.ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                Tuple.Create("FixedSupplHeatingSizekBtuh", _fixedSupplHeatingSizekBtuh?.ToString(System.Globalization.CultureInfo.InvariantCulture)),
             };
 
             base.Save(propVals);

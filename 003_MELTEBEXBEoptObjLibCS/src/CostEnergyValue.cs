@@ -245,23 +245,23 @@ namespace MELTEBEX.BEopt.ObjLibCS
             base.Save(new List<Tuple<string, string>>()
             {
                 Tuple.Create<string, string>("OutputPointID", OutputPointID.ToString()),
-                Tuple.Create<string, string>("SourceEnergySavingsPercent", (float.IsNaN(this._sourceEnergySavingsPercent) ? null : this._sourceEnergySavingsPercent.ToString())),
-                Tuple.Create<string, string>("AnnualizedCosts", (float.IsNaN(this._annualizedCosts) ? null : this._annualizedCosts.ToString())),
-                Tuple.Create<string, string>("NetPresentValue", (float.IsNaN(this._netPresentValue) ? null : this._netPresentValue.ToString())),
-                Tuple.Create<string, string>("LifeCycleCost", (float.IsNaN(this._lifeCycleCost) ? null : this._lifeCycleCost.ToString())),
-                Tuple.Create<string, string>("SourceEnergySavingsAbs", (float.IsNaN(this._sourceEnergySavingsAbs) ? null : this._sourceEnergySavingsAbs.ToString())),
-                Tuple.Create<string, string>("SiteEnergySavingsAbs", (float.IsNaN(this._siteEnergySavingsAbs) ? null : this._siteEnergySavingsAbs.ToString())),
-                Tuple.Create<string, string>("SiteEnergySavingsPercent", (float.IsNaN(this._siteEnergySavingsPercent) ? null : this._siteEnergySavingsPercent.ToString())),
-                Tuple.Create<string, string>("SourceEnergyUseAbs", (float.IsNaN(this._sourceEnergyUseAbs) ? null : this._sourceEnergyUseAbs.ToString())),
-                Tuple.Create<string, string>("SiteEnergyUseAbs", (float.IsNaN(this._siteEnergyUseAbs) ? null : this._siteEnergyUseAbs.ToString())),
-                Tuple.Create<string, string>("InternalRateOfReturn", (float.IsNaN(this._internalRateOfReturn) ? null : this._internalRateOfReturn.ToString())),
-                Tuple.Create<string, string>("ModifiedInternalRateOfReturn", (float.IsNaN(this._modifiedInternalRateOfReturn) ? null : this._modifiedInternalRateOfReturn.ToString())),
-                Tuple.Create<string, string>("CO2SavingsAbs", (float.IsNaN(this._co2SavingsAbs) ? null : this._co2SavingsAbs.ToString())),
-                Tuple.Create<string, string>("CO2SavingsPercent", (float.IsNaN(this._co2SavingsPercent) ? null : this._co2SavingsPercent.ToString())),
-                Tuple.Create<string, string>("CO2UseAbs", (float.IsNaN(this._co2UseAbs) ? null : this._co2UseAbs.ToString())),
-                Tuple.Create<string, string>("SimplePayback", (float.IsNaN(this._simplePayback) ? null : this._simplePayback.ToString())),
-                Tuple.Create<string, string>("ModifiedPayback", (float.IsNaN(this._modifiedPayback) ? null : this._modifiedPayback.ToString())),
-                Tuple.Create<string, string>("LevelizedCostOfEnergy", (float.IsNaN(this._levelizedCostOfEnergy) ? null : this._levelizedCostOfEnergy.ToString()))
+                Tuple.Create<string, string>("SourceEnergySavingsPercent", (float.IsNaN(this._sourceEnergySavingsPercent) ? null : this._sourceEnergySavingsPercent.ToString(System.Globalization.CultureInfo.InvariantCulture))),
+                Tuple.Create<string, string>("AnnualizedCosts", (float.IsNaN(this._annualizedCosts) ? null : this._annualizedCosts.ToString(System.Globalization.CultureInfo.InvariantCulture))),
+                Tuple.Create<string, string>("NetPresentValue", (float.IsNaN(this._netPresentValue) ? null : this._netPresentValue.ToString(System.Globalization.CultureInfo.InvariantCulture))),
+                Tuple.Create<string, string>("LifeCycleCost", (float.IsNaN(this._lifeCycleCost) ? null : this._lifeCycleCost.ToString(System.Globalization.CultureInfo.InvariantCulture))),
+                Tuple.Create<string, string>("SourceEnergySavingsAbs", (float.IsNaN(this._sourceEnergySavingsAbs) ? null : this._sourceEnergySavingsAbs.ToString(System.Globalization.CultureInfo.InvariantCulture))),
+                Tuple.Create<string, string>("SiteEnergySavingsAbs", (float.IsNaN(this._siteEnergySavingsAbs) ? null : this._siteEnergySavingsAbs.ToString(System.Globalization.CultureInfo.InvariantCulture))),
+                Tuple.Create<string, string>("SiteEnergySavingsPercent", (float.IsNaN(this._siteEnergySavingsPercent) ? null : this._siteEnergySavingsPercent.ToString(System.Globalization.CultureInfo.InvariantCulture))),
+                Tuple.Create<string, string>("SourceEnergyUseAbs", (float.IsNaN(this._sourceEnergyUseAbs) ? null : this._sourceEnergyUseAbs.ToString(System.Globalization.CultureInfo.InvariantCulture))),
+                Tuple.Create<string, string>("SiteEnergyUseAbs", (float.IsNaN(this._siteEnergyUseAbs) ? null : this._siteEnergyUseAbs.ToString(System.Globalization.CultureInfo.InvariantCulture))),
+                Tuple.Create<string, string>("InternalRateOfReturn", (float.IsNaN(this._internalRateOfReturn) ? null : this._internalRateOfReturn.ToString(System.Globalization.CultureInfo.InvariantCulture))),
+                Tuple.Create<string, string>("ModifiedInternalRateOfReturn", (float.IsNaN(this._modifiedInternalRateOfReturn) ? null : this._modifiedInternalRateOfReturn.ToString(System.Globalization.CultureInfo.InvariantCulture))),
+                Tuple.Create<string, string>("CO2SavingsAbs", (float.IsNaN(this._co2SavingsAbs) ? null : this._co2SavingsAbs.ToString(System.Globalization.CultureInfo.InvariantCulture))),
+                Tuple.Create<string, string>("CO2SavingsPercent", (float.IsNaN(this._co2SavingsPercent) ? null : this._co2SavingsPercent.ToString(System.Globalization.CultureInfo.InvariantCulture))),
+                Tuple.Create<string, string>("CO2UseAbs", (float.IsNaN(this._co2UseAbs) ? null : this._co2UseAbs.ToString(System.Globalization.CultureInfo.InvariantCulture))),
+                Tuple.Create<string, string>("SimplePayback", (float.IsNaN(this._simplePayback) ? null : this._simplePayback.ToString(System.Globalization.CultureInfo.InvariantCulture))),
+                Tuple.Create<string, string>("ModifiedPayback", (float.IsNaN(this._modifiedPayback) ? null : this._modifiedPayback.ToString(System.Globalization.CultureInfo.InvariantCulture))),
+                Tuple.Create<string, string>("LevelizedCostOfEnergy", (float.IsNaN(this._levelizedCostOfEnergy) ? null : this._levelizedCostOfEnergy.ToString(System.Globalization.CultureInfo.InvariantCulture)))
              });
         }
     }

@@ -344,7 +344,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
 		        Tuple.Create<string, string>("OptionGUID", this.OptionId.ToString()), 
 		        Tuple.Create<string, string>("ActionID", this.ActionId == 0 ? string.Empty : this.ActionId.ToString()), 
 		        Tuple.Create<string, string>("MeasureGUID", this.MeasureId.ToString()), 
-		        Tuple.Create<string, string>("EconomicPropertyValue", this._value.ToString())
+		        Tuple.Create<string, string>("EconomicPropertyValue", this._value.ToString(System.Globalization.CultureInfo.InvariantCulture))
 		    }, this.ID);
 		    // IsDeleted is captured before saving. After a deleted row is saved, the property is
 		    // removed from its parent's EconProperties. Only Option and Measure parents are

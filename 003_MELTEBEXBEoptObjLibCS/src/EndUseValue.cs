@@ -75,7 +75,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
                 Tuple.Create<string, string>("OutputPointID", OutputPointID.ToString()),
                 Tuple.Create<string, string>("EndUseGraphMetricID", this._metricID.ToString()),
                 Tuple.Create<string, string>("EndUseID", this._endUseID.ToString()),
-                Tuple.Create<string, string>("OutputPointEndUseGraphValue", this._value.ToString())
+                Tuple.Create<string, string>("OutputPointEndUseGraphValue", this._value.ToString(System.Globalization.CultureInfo.InvariantCulture))
             });
         }
     }

@@ -125,8 +125,8 @@ namespace MELTEBEX.BEopt.ObjLibCS
       {
         Tuple.Create("CaseIncentiveID", IncentiveID.ToString()),
         Tuple.Create("Number", Number.ToString()),
-        Tuple.Create("Min", _min.ToString()),
-        Tuple.Create("Value", _value.ToString()),
+        Tuple.Create("Min", _min.ToString(System.Globalization.CultureInfo.InvariantCulture)),
+        Tuple.Create("Value", _value.ToString(System.Globalization.CultureInfo.InvariantCulture)),
         Tuple.Create("ToNextTier", _toNextTier.ToString("d"))
       };
       
@@ -289,8 +289,8 @@ namespace MELTEBEX.BEopt.ObjLibCS
         Tuple.Create("FuelTypeID", (FuelTypeID == 0) ? string.Empty : FuelTypeID.ToString()),
         Tuple.Create("isTaxCredit", _isTaxCredit ? "1": "0"),
         Tuple.Create("isPV", IsPV ? "1": "0"),
-        Tuple.Create("MaxAmount", _maxAmount.ToString()),
-        Tuple.Create("MaxPercent", _maxPercent.ToString()),
+        Tuple.Create("MaxAmount", _maxAmount?.ToString(System.Globalization.CultureInfo.InvariantCulture)),
+        Tuple.Create("MaxPercent", _maxPercent?.ToString(System.Globalization.CultureInfo.InvariantCulture)),
         Tuple.Create("ApplyToRef", _applyToRef ? "1": "0")
       };
       
@@ -605,9 +605,9 @@ namespace MELTEBEX.BEopt.ObjLibCS
         Tuple.Create("isTaxCredit", _isTaxCredit ? "1": "0"),
         Tuple.Create("isPV", IsPV ? "1": "0"),
         Tuple.Create("Enabled", _enabled ? "1": "0"),
-        Tuple.Create("Value", _value.ToString()),
+        Tuple.Create("Value", _value.ToString(System.Globalization.CultureInfo.InvariantCulture)),
         Tuple.Create("Term", _term.ToString()),
-        Tuple.Create("Escalation", _escalation.ToString()),
+        Tuple.Create("Escalation", _escalation.ToString(System.Globalization.CultureInfo.InvariantCulture)),
         Tuple.Create("UseTiers", _useTiers ? "1": "0"),
         Tuple.Create("TiersMinType", _tiersMinType.ToString("d"))
       };

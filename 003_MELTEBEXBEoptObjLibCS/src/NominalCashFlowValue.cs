@@ -130,16 +130,16 @@ namespace MELTEBEX.BEopt.ObjLibCS
             {
                 Tuple.Create<string,string>("OutputPointID", OutputPointID.ToString()),
                 Tuple.Create<string,string>("Year", this._year.ToString()),
-                Tuple.Create<string,string>("LoanPrincipal", (this._loanPrincipal*100).ToString()),
-                Tuple.Create<string,string>("LoanInterest", (this._loanInterest*100).ToString()),
-                Tuple.Create<string,string>("ReplacementCost", (this._replacementCost*100).ToString()),
-                Tuple.Create<string,string>("UtilityBill", (this._utilityBill*100).ToString()),
-                Tuple.Create<string,string>("LoanTaxDeduction", (this._loanTaxDeduction*100).ToString()),
-                Tuple.Create<string,string>("ResidualValue", (this._residualValue*100).ToString()),
-                Tuple.Create<string,string>("Incentives", (this._incentives*100).ToString()),
-                Tuple.Create<string,string>("FederalTaxCredits", (this._federalTaxCredits*100).ToString()),
-                Tuple.Create<string,string>("NonFederalTaxCredits", (this._nonfederalTaxCredits*100).ToString()),
-                Tuple.Create<string,string>("CashPayment", (this._cashPayment*100).ToString())
+                Tuple.Create<string,string>("LoanPrincipal", (this._loanPrincipal*100).ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                Tuple.Create<string,string>("LoanInterest", (this._loanInterest*100).ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                Tuple.Create<string,string>("ReplacementCost", (this._replacementCost*100).ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                Tuple.Create<string,string>("UtilityBill", (this._utilityBill*100).ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                Tuple.Create<string,string>("LoanTaxDeduction", (this._loanTaxDeduction*100).ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                Tuple.Create<string,string>("ResidualValue", (this._residualValue*100).ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                Tuple.Create<string,string>("Incentives", (this._incentives*100).ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                Tuple.Create<string,string>("FederalTaxCredits", (this._federalTaxCredits*100).ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                Tuple.Create<string,string>("NonFederalTaxCredits", (this._nonfederalTaxCredits*100).ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                Tuple.Create<string,string>("CashPayment", (this._cashPayment*100).ToString(System.Globalization.CultureInfo.InvariantCulture))
             });
         }
     }

@@ -98,8 +98,8 @@ namespace MELTEBEX.BEopt.ObjLibCS
             {
                 Tuple.Create("OutputPointID",OutputPointID.ToString()),
                 Tuple.Create("CategoryID",_categoryID.ToString()),
-                Tuple.Create("CapitalCost",_initialCost.ToString()),
-                Tuple.Create("PresentValue",_presentValue.ToString()),
+                Tuple.Create("CapitalCost",_initialCost.ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                Tuple.Create("PresentValue",_presentValue.ToString(System.Globalization.CultureInfo.InvariantCulture)),
             });
         }
     }

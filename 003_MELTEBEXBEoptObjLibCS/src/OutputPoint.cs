@@ -1148,7 +1148,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
                 , Tuple.Create("IsRefBldg", IsRefBldg ? "1" : "0")
                 , Tuple.Create("IterationNum", IterationNumber.ToString())
                 , Tuple.Create("PointNum", PointNumber.ToString())
-                , Tuple.Create("PVsizeInKW", PVsizeInKW.ToString())
+                , Tuple.Create("PVsizeInKW", PVsizeInKW.ToString(System.Globalization.CultureInfo.InvariantCulture))
                 });
             if (!IsDeleted)
             {

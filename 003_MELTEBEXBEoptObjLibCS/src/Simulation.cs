@@ -453,7 +453,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
             this.SkipLoadingFromDB = true;
             // Sizing types are stored as integers. A null fixed size becomes an empty string
             // through the nullable ToString.
-            base.Save(new List<Tuple<string, string>>() { Tuple.Create("CoolingSizeType", ((int)this.CoolingSizeType).ToString("d")), Tuple.Create("HeatingSizeType", ((int)this.HeatingSizeType).ToString("d")), Tuple.Create("SupplHeatingSizeType", ((int)this.SupplHeatingSizeType).ToString("d")), Tuple.Create("FixedCoolingSizeTons", this.FixedCoolingSizeTons.ToString()), Tuple.Create("FixedHeatingSizekBtuh", this.FixedHeatingSizekBtuh.ToString()), Tuple.Create("FixedSupplHeatingSizekBtuh", this.FixedSupplHeatingSizekBtuh.ToString()) });
+            base.Save(new List<Tuple<string, string>>() { Tuple.Create("CoolingSizeType", ((int)this.CoolingSizeType).ToString("d")), Tuple.Create("HeatingSizeType", ((int)this.HeatingSizeType).ToString("d")), Tuple.Create("SupplHeatingSizeType", ((int)this.SupplHeatingSizeType).ToString("d")), Tuple.Create("FixedCoolingSizeTons", this.FixedCoolingSizeTons?.ToString(System.Globalization.CultureInfo.InvariantCulture)), Tuple.Create("FixedHeatingSizekBtuh", this.FixedHeatingSizekBtuh?.ToString(System.Globalization.CultureInfo.InvariantCulture)), Tuple.Create("FixedSupplHeatingSizekBtuh", this.FixedSupplHeatingSizekBtuh?.ToString(System.Globalization.CultureInfo.InvariantCulture)) });
             // Each result row is saved against the reference simulation of year 1, which it needs
             // in order to store only its differences from that simulation.
             var origSim = this._case.RefOutputPoint.GetSimulationOfYear(1);

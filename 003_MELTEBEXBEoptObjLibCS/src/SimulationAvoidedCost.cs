@@ -91,7 +91,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
                     Tuple.Create("SimulationID", SimID.ToString()),
                     Tuple.Create("FuelTypeID", _fuelTypeID.ToString()),
                     Tuple.Create("Year", Year.ToString()),
-                    Tuple.Create("SimulationAvoidedCostValue", Value.ToString())
+                    Tuple.Create("SimulationAvoidedCostValue", Value.ToString(System.Globalization.CultureInfo.InvariantCulture))
                 });
             }
         }

@@ -85,7 +85,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
                       Tuple.Create("SimulationID", SimID.ToString()),
                       Tuple.Create("CategoryID", _categoryID.ToString()),
                       Tuple.Create("DisplayUnits", _displayUnits.ToString()),
-                      Tuple.Create("SimulationCostMultiplierValue", _value.ToString())
+                      Tuple.Create("SimulationCostMultiplierValue", _value.ToString(System.Globalization.CultureInfo.InvariantCulture))
                   });
             }
         }

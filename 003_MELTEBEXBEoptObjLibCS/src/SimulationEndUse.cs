@@ -111,9 +111,9 @@ namespace MELTEBEX.BEopt.ObjLibCS
                   {      
                       Tuple.Create("SimulationID", SimID.ToString()),
                       Tuple.Create("EndUseID", _endUseID.ToString()),
-                      Tuple.Create("AnnualValue", AnnualValue.ToString()),
-                      Tuple.Create("AnnualSourceValue", AnnualSourceValue.ToString()),
-                      Tuple.Create("AnnualCO2eValue", AnnualCO2eValue.ToString())
+                      Tuple.Create("AnnualValue", AnnualValue.ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                      Tuple.Create("AnnualSourceValue", AnnualSourceValue.ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                      Tuple.Create("AnnualCO2eValue", AnnualCO2eValue.ToString(System.Globalization.CultureInfo.InvariantCulture))
                   });
             }
         }

@@ -126,19 +126,19 @@ namespace MELTEBEX.BEopt.ObjLibCS
                     Tuple.Create("SimulationID", SimID.ToString()),
                     Tuple.Create("FuelTypeID", _fuelTypeID.ToString()),
                     Tuple.Create("IsConsumption", IsConsumption ? "1" : "0"),
-                    Tuple.Create("AnnualTDVValue", AnnualTDVValue.ToString()),
-                    Tuple.Create("MonthValue1", MonthlyValues[0].ToString()),
-                    Tuple.Create("MonthValue2", MonthlyValues[1].ToString()),
-                    Tuple.Create("MonthValue3", MonthlyValues[2].ToString()),
-                    Tuple.Create("MonthValue4", MonthlyValues[3].ToString()),
-                    Tuple.Create("MonthValue5", MonthlyValues[4].ToString()),
-                    Tuple.Create("MonthValue6", MonthlyValues[5].ToString()),
-                    Tuple.Create("MonthValue7", MonthlyValues[6].ToString()),
-                    Tuple.Create("MonthValue8", MonthlyValues[7].ToString()),
-                    Tuple.Create("MonthValue9", MonthlyValues[8].ToString()),
-                    Tuple.Create("MonthValue10", MonthlyValues[9].ToString()),
-                    Tuple.Create("MonthValue11", MonthlyValues[10].ToString()),
-                    Tuple.Create("MonthValue12", MonthlyValues[11].ToString())        
+                    Tuple.Create("AnnualTDVValue", AnnualTDVValue.ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                    Tuple.Create("MonthValue1", MonthlyValues[0].ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                    Tuple.Create("MonthValue2", MonthlyValues[1].ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                    Tuple.Create("MonthValue3", MonthlyValues[2].ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                    Tuple.Create("MonthValue4", MonthlyValues[3].ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                    Tuple.Create("MonthValue5", MonthlyValues[4].ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                    Tuple.Create("MonthValue6", MonthlyValues[5].ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                    Tuple.Create("MonthValue7", MonthlyValues[6].ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                    Tuple.Create("MonthValue8", MonthlyValues[7].ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                    Tuple.Create("MonthValue9", MonthlyValues[8].ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                    Tuple.Create("MonthValue10", MonthlyValues[9].ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                    Tuple.Create("MonthValue11", MonthlyValues[10].ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                    Tuple.Create("MonthValue12", MonthlyValues[11].ToString(System.Globalization.CultureInfo.InvariantCulture))        
                 });
             }
         }

@@ -179,10 +179,10 @@ namespace MELTEBEX.BEopt.ObjLibCS
                   {      
                       Tuple.Create("SimulationID", SimID.ToString()),
                       Tuple.Create("FuelTypeID", _fuelTypeID.ToString()),
-                      Tuple.Create("fixedAnnualCharge", FixedAnnualCharge.ToString()),
-                      Tuple.Create("energyAnnualCharge", EnergyAnnualCharge.ToString()),
-                      Tuple.Create("demandAnnualCharge", DemandAnnualCharge.ToString()),
-                      Tuple.Create("productionAnnualCredit", ProductionAnnualCredit.ToString())
+                      Tuple.Create("fixedAnnualCharge", FixedAnnualCharge.ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                      Tuple.Create("energyAnnualCharge", EnergyAnnualCharge.ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                      Tuple.Create("demandAnnualCharge", DemandAnnualCharge.ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                      Tuple.Create("productionAnnualCredit", ProductionAnnualCredit.ToString(System.Globalization.CultureInfo.InvariantCulture))
                   });
             }
         }

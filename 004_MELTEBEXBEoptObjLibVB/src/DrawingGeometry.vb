@@ -510,14 +510,14 @@ Public Partial Class DrawingGeometry
         DBManagement.ProjectDBCommand.Parameters.Clear()
 
         MyBase.Save(New List(Of Tuple(Of String, String))(New Tuple(Of String, String)() { _
-                Tuple.Create(Of String, String)("RetrofitAgeOfHome", _RetrofitAgeOfHome.ToString),
-                Tuple.Create(Of String, String)("CrawlspaceHeight", _CrawlspaceHeight.ToString),
-                Tuple.Create(Of String, String)("BasementHeight", _BasementHeight.ToString),
-                Tuple.Create(Of String, String)("FoundationAboveGradeHeight", _FoundationAboveGradeHeight.ToString),
+                Tuple.Create(Of String, String)("RetrofitAgeOfHome", _RetrofitAgeOfHome.ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                Tuple.Create(Of String, String)("CrawlspaceHeight", _CrawlspaceHeight.ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                Tuple.Create(Of String, String)("BasementHeight", _BasementHeight.ToString(System.Globalization.CultureInfo.InvariantCulture)),
+                Tuple.Create(Of String, String)("FoundationAboveGradeHeight", _FoundationAboveGradeHeight.ToString(System.Globalization.CultureInfo.InvariantCulture)),
                 Tuple.Create(Of String, String)("GeometryErrorID", _GeometryErrorID.ToString("d")),
                 Tuple.Create(Of String, String)("GeometryWarningID", _GeometryWarningID.ToString("d")),
                 Tuple.Create(Of String, String)("SpacesDrawn", SpacesDrawnRepresentation),
-                Tuple.Create(Of String, String)("PierBeamHeight", _PierbeamHeight.ToString),
+                Tuple.Create(Of String, String)("PierBeamHeight", _PierbeamHeight.ToString(System.Globalization.CultureInfo.InvariantCulture)),
                 Tuple.Create(Of String, String)("ZoomScale", _ZoomScale.ToString),
                 Tuple.Create(Of String, String)("ScrollVerticalPosition", _ScrollVerticalPosition.ToString),
                 Tuple.Create(Of String, String)("ScrollHorizontalPosition", _ScrollHorizontalPosition.ToString),

@@ -200,7 +200,7 @@ Public Class Story
         Dim values As New List(Of Tuple(Of String, String))
         ' ToString("d") writes enum numbers, so Hip is written as "1". Height and pitch go through
         ' Double.ToString in the current culture, so 8.5 can be written as "8,5".
-        values.AddRange(New Tuple(Of String, String)() {Tuple.Create("CaseID", csID.ToString()), Tuple.Create("GeometryStoryTypeID", Me._StoryType.ToString("d")), Tuple.Create("RoofTypeID", Me._RoofType.ToString("d")), Tuple.Create("StoryHeight", Me._StoryHeight.ToString()), Tuple.Create("RoofPitch", Me._RoofPitch.ToString()), Tuple.Create("RoofStructureID", Me._RoofStructure.ToString("d"))})
+        values.AddRange(New Tuple(Of String, String)() {Tuple.Create("CaseID", csID.ToString()), Tuple.Create("GeometryStoryTypeID", Me._StoryType.ToString("d")), Tuple.Create("RoofTypeID", Me._RoofType.ToString("d")), Tuple.Create("StoryHeight", Me._StoryHeight?.ToString(System.Globalization.CultureInfo.InvariantCulture)), Tuple.Create("RoofPitch", Me._RoofPitch?.ToString(System.Globalization.CultureInfo.InvariantCulture)), Tuple.Create("RoofStructureID", Me._RoofStructure.ToString("d"))})
         MyBase.Save(values, Nothing)
     End Sub
 

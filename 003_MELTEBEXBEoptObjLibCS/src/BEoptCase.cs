@@ -3176,22 +3176,22 @@ namespace MELTEBEX.BEopt.ObjLibCS
             if (show.Count != hide.Count)
                 MessageBox.Show("Unexpected number of categories in List.");
 
-            // This runs once for each design. After the first design, h and g disagree only for
-            // categories the first pass left alone.
+            // This runs once for each design. After the first design, isHidden and isShown disagree
+            // only for categories the first pass left alone.
             foreach( BEoptDesign design in Designs )
             {
                 foreach (CaseCategory cc in CaseCategories)
                 {
-                    bool h = hide[cc.Category.XmlName];
+                    bool isHidden = hide[cc.Category.XmlName];
                     // With no drawing geometry, every category is shown.
-                    bool g = (DwgGeo.DrawingGeometryXML == null) || show[cc.Category.XmlName];
+                    bool isShown = (DwgGeo.DrawingGeometryXML == null) || show[cc.Category.XmlName];
 
-                    if (h != g)
+                    if (isHidden != isShown)
                     {
-                        cc.IsCategoryVisible = g;
+                        cc.IsCategoryVisible = isShown;
                     }
                     // make sure that we can safely hide the category and assign the default is so
-                    if (h == true && g == false)
+                    if (isHidden == true && isShown == false)
                     {
                         if( cc.Category.OptionTypes.Cast<OptionType>().Where( ot => ot.Name.ToLower() == "none").Count() == 0 )
                         {
@@ -3214,9 +3214,9 @@ namespace MELTEBEX.BEopt.ObjLibCS
         /// </summary>
         public void ExtractJsonFile(string jsonFileName)
         {
-            string zipFolder = Path.Combine(ApplicationInfo.StartupPath, BEoptCommon.Properties.Settings.Default.OpenEIRatesDirectory, "openei_rates.zip");
+            string zipPath = Path.Combine(ApplicationInfo.StartupPath, BEoptCommon.Properties.Settings.Default.OpenEIRatesDirectory, "openei_rates.zip");
 
-            using (ZipArchive archive = ZipFile.OpenRead(zipFolder))
+            using (ZipArchive archive = ZipFile.OpenRead(zipPath))
             {
                 foreach (ZipArchiveEntry entry in archive.Entries)
                 {

@@ -855,18 +855,18 @@ namespace MELTEBEX.BEopt.ObjLibCS
         {
             // This joins the nodes with '|', which is the reverse of the Split in the static
             // constructor. Node names that contain '|' would not survive the round trip.
-            string tempxx = string.Empty;
+            string joinedNodes = string.Empty;
             foreach (string node in ExpandedNodes)
             {
-                if (string.IsNullOrEmpty(tempxx))
+                if (string.IsNullOrEmpty(joinedNodes))
                 {
-                    tempxx = node;
+                    joinedNodes = node;
                 }
                 else {
-                    tempxx = tempxx + "|" + node;
+                    joinedNodes = joinedNodes + "|" + node;
                 }
             }
-            Settings.Default.ExpandedNodeList = tempxx;
+            Settings.Default.ExpandedNodeList = joinedNodes;
             Settings.Default.Save();
         }
 
@@ -1827,7 +1827,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
             tempProjectDBCommand.CommandText = @"DELETE FROM BEoptCase WHERE CaseID = @ID;";
             foreach (var i in DeletedCases)
             {
-                tempProjectDBCommand.Parameters[0].Value = (int)i;
+                tempProjectDBCommand.Parameters[0].Value = i;
                 tempProjectDBCommand.ExecuteNonQuery();
             }
             DeletedCases.Clear();

@@ -120,8 +120,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
 					{
 						continue;
 					}
-					bool flag = true;
-					return flag;
+					return true;
 				}
 				return false;
 			}
@@ -137,8 +136,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
 					{
 						continue;
 					}
-					bool flag = true;
-					return flag;
+					return true;
 				}
 				return false;
 			}
@@ -154,8 +152,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
 					{
 						continue;
 					}
-					bool flag = true;
-					return flag;
+					return true;
 				}
 				return false;
 			}

@@ -4,7 +4,6 @@ using System.Linq;
 using System.IO;
 
 namespace MELTEBEX.BEopt.ObjLibCS {
-    using ObjLibVB = MELTEBEX.BEopt.ObjLibCS;
     /// <summary>
     /// Named group of chosen cost records, split by parent type: options in one dictionary,
     /// measures in the other. Both are keyed by the record's ID as a string.
@@ -13,15 +12,15 @@ namespace MELTEBEX.BEopt.ObjLibCS {
         #region Local fields
         private const string _tableName = "EconomicPropertySelectionGroup";
         private string _name;
-        private IDictionary<string, ObjLibVB.EconomicProperty> _selectedOptionEconomicProperties = new Dictionary<string, ObjLibVB.EconomicProperty>();
-        private IDictionary<string, ObjLibVB.EconomicProperty> _selectedMeasureEconomicProperties = new Dictionary<string, ObjLibVB.EconomicProperty>();
+        private IDictionary<string, EconomicProperty> _selectedOptionEconomicProperties = new Dictionary<string, EconomicProperty>();
+        private IDictionary<string, EconomicProperty> _selectedMeasureEconomicProperties = new Dictionary<string, EconomicProperty>();
         /// <summary>
         /// Snapshot of the selections as last saved. SaveSelections diffs against it when editing
         /// an existing group, so SaveOriginalSelections must run before that first edit is saved.
         /// If it has not, the Except calls get a null source and throw.
         /// </summary>
-        private IDictionary<string, ObjLibVB.EconomicProperty> _originalSelectedOptionEconomicProperties;
-        private IDictionary<string, ObjLibVB.EconomicProperty> _originalSelectedMeasureEconomicProperties;
+        private IDictionary<string, EconomicProperty> _originalSelectedOptionEconomicProperties;
+        private IDictionary<string, EconomicProperty> _originalSelectedMeasureEconomicProperties;
 
         /// <summary>
         /// Separate from IsDirty. This flag covers only the selection dictionaries; the group row
@@ -42,8 +41,8 @@ namespace MELTEBEX.BEopt.ObjLibCS {
         /// an update flag from a name change.
         /// </summary>
         public string Name { get { return _name; } set { if (!this.IsNew && !this.IsDeleted) { this.IsDirty = true; }; _name = value; } }
-        public IDictionary<string, ObjLibVB.EconomicProperty> SelectedOptionEconomicProperties { get { return this._selectedOptionEconomicProperties; } }
-        public IDictionary<string, ObjLibVB.EconomicProperty> SelectedMeasureEconomicProperties { get { return this._selectedMeasureEconomicProperties; } }
+        public IDictionary<string, EconomicProperty> SelectedOptionEconomicProperties { get { return this._selectedOptionEconomicProperties; } }
+        public IDictionary<string, EconomicProperty> SelectedMeasureEconomicProperties { get { return this._selectedMeasureEconomicProperties; } }
         public bool IsInCaseWithOutput {
             // Matches cases by reference to this exact instance, not by ID. A copy with the same
             // ID therefore does not count.
@@ -56,19 +55,19 @@ namespace MELTEBEX.BEopt.ObjLibCS {
         /// A record whose parent type is neither Option nor Measure changes nothing. Deselecting
         /// sets the dirty flag even when the record was not selected.
         /// </summary>
-        public void SelectEconomicProperty(ObjLibVB.EconomicProperty prop, bool DeSelect) {
+        public void SelectEconomicProperty(EconomicProperty prop, bool DeSelect) {
             if (DeSelect) {
-                if (prop.ParentPropType == ObjLibVB.ParentPropertyType.Option) { this.SelectedOptionEconomicProperties.Remove(prop.ID.ToString()); }
-                if (prop.ParentPropType == ObjLibVB.ParentPropertyType.Measure) { this.SelectedMeasureEconomicProperties.Remove(prop.ID.ToString()); }
+                if (prop.ParentPropType == ParentPropertyType.Option) { this.SelectedOptionEconomicProperties.Remove(prop.ID.ToString()); }
+                if (prop.ParentPropType == ParentPropertyType.Measure) { this.SelectedMeasureEconomicProperties.Remove(prop.ID.ToString()); }
                 this.AreSelectionsDirty = true;
             }
             else {
-                if (prop.ParentPropType == ObjLibVB.ParentPropertyType.Option) {
+                if (prop.ParentPropType == ParentPropertyType.Option) {
                     if (!this.SelectedOptionEconomicProperties.ContainsKey(prop.ID.ToString())) { this.SelectedOptionEconomicProperties.Add(prop.ID.ToString(), prop); this.AreSelectionsDirty = true; }
                     //No ELSE needed, as option may be selected.
                 }
 
-                if (prop.ParentPropType == ObjLibVB.ParentPropertyType.Measure) {
+                if (prop.ParentPropType == ParentPropertyType.Measure) {
                     if (!this.SelectedMeasureEconomicProperties.ContainsKey(prop.ID.ToString())) { this.SelectedMeasureEconomicProperties.Add(prop.ID.ToString(), prop); this.AreSelectionsDirty = true; }
                     //No ELSE needed, as measure may be selected.
                 }
@@ -80,8 +79,8 @@ namespace MELTEBEX.BEopt.ObjLibCS {
         /// </summary>
         public EconomicPropertySelectionGroup DeepCopy(string NewName) {
             var NewEPG = new EconomicPropertySelectionGroup(Guid.Empty, NewName);
-            foreach (KeyValuePair<string, ObjLibVB.EconomicProperty> kvp in this.SelectedOptionEconomicProperties) { NewEPG.SelectedOptionEconomicProperties.Add(kvp); }
-            foreach (KeyValuePair<string, ObjLibVB.EconomicProperty> kvp in this.SelectedMeasureEconomicProperties) { NewEPG.SelectedMeasureEconomicProperties.Add(kvp); }
+            foreach (KeyValuePair<string, EconomicProperty> kvp in this.SelectedOptionEconomicProperties) { NewEPG.SelectedOptionEconomicProperties.Add(kvp); }
+            foreach (KeyValuePair<string, EconomicProperty> kvp in this.SelectedMeasureEconomicProperties) { NewEPG.SelectedMeasureEconomicProperties.Add(kvp); }
             return NewEPG;
         }
         public void Save() {
@@ -107,8 +106,8 @@ namespace MELTEBEX.BEopt.ObjLibCS {
                 // becomes an insert.
                 if (this.IsNew) {
                     // Selections are new for new group - Select all selected properties
-                    foreach (KeyValuePair<string, ObjLibVB.EconomicProperty> p in this.SelectedOptionEconomicProperties) { NewOptionSelections.Add(new TempSelection(p.Value.ID, this.ID, p.Value.OptionId, p.Value.IsInLibrary, p.Value.IsInProject)); }
-                    foreach (KeyValuePair<string, ObjLibVB.EconomicProperty> p in this.SelectedMeasureEconomicProperties) { NewMeasureSelections.Add(new TempSelection(p.Value.ID, this.ID, p.Value.MeasureId, p.Value.IsInLibrary, p.Value.IsInProject)); }
+                    foreach (KeyValuePair<string, EconomicProperty> p in this.SelectedOptionEconomicProperties) { NewOptionSelections.Add(new TempSelection(p.Value.ID, this.ID, p.Value.OptionId, p.Value.IsInLibrary, p.Value.IsInProject)); }
+                    foreach (KeyValuePair<string, EconomicProperty> p in this.SelectedMeasureEconomicProperties) { NewMeasureSelections.Add(new TempSelection(p.Value.ID, this.ID, p.Value.MeasureId, p.Value.IsInLibrary, p.Value.IsInProject)); }
                 }
                 else {
                     //Editing - determine difference from original set of selections
@@ -120,21 +119,21 @@ namespace MELTEBEX.BEopt.ObjLibCS {
                         // ID string equals the key. For example, with 3 selected records and 1 new
                         // key, 3 pairs are built and 1 record survives.
                         var saved = this.SelectedOptionEconomicProperties.Values.SelectMany(sp => IDs, (sp, id) => new { sp = sp, id = id }).Where(a => a.sp.ID.ToString() == a.id).Select(a => a.sp).ToList();
-                        foreach (ObjLibVB.EconomicProperty p in saved) { NewOptionSelections.Add(new TempSelection(p.ID, this.ID, p.OptionId, p.IsInLibrary, p.IsInProject)); }
+                        foreach (EconomicProperty p in saved) { NewOptionSelections.Add(new TempSelection(p.ID, this.ID, p.OptionId, p.IsInLibrary, p.IsInProject)); }
                         //Find newly selected measures
                         IDs = this.SelectedMeasureEconomicProperties.Select(ep => ep.Key).Except(this._originalSelectedMeasureEconomicProperties.Select(sp => sp.Key)).ToList();
                         saved = this.SelectedMeasureEconomicProperties.Values.SelectMany(sp => IDs, (sp, id) => new { sp = sp, id = id }).Where(a => a.sp.ID.ToString() == a.id).Select(a => a.sp).ToList();
-                        foreach (ObjLibVB.EconomicProperty p in saved) { NewMeasureSelections.Add(new TempSelection(p.ID, this.ID, p.MeasureId, p.IsInLibrary, p.IsInProject)); }
+                        foreach (EconomicProperty p in saved) { NewMeasureSelections.Add(new TempSelection(p.ID, this.ID, p.MeasureId, p.IsInLibrary, p.IsInProject)); }
                         //Find deleted options
                         IDs = this._originalSelectedOptionEconomicProperties.Select(sp => sp.Key).Except(this.SelectedOptionEconomicProperties.Select(ep => ep.Key)).ToList();
                         // Deleted selections are looked up in the original snapshot, because the
                         // records are no longer in the current dictionary.
                         saved = this._originalSelectedOptionEconomicProperties.Values.SelectMany(sp => IDs, (sp, id) => new { sp = sp, id = id }).Where(a => a.sp.ID.ToString() == a.id).Select(a => a.sp).ToList();
-                        foreach (ObjLibVB.EconomicProperty p in saved) { DelOptionSelections.Add(new TempSelection(p.ID, this.ID, p.OptionId, p.IsInLibrary, p.IsInProject)); }
+                        foreach (EconomicProperty p in saved) { DelOptionSelections.Add(new TempSelection(p.ID, this.ID, p.OptionId, p.IsInLibrary, p.IsInProject)); }
                         //Find deleted measures
                         IDs = this._originalSelectedMeasureEconomicProperties.Select(sp => sp.Key).Except(this.SelectedMeasureEconomicProperties.Select(ep => ep.Key)).ToList();
                         saved = this._originalSelectedMeasureEconomicProperties.Values.SelectMany(sp => IDs, (sp, id) => new { sp = sp, id = id }).Where(a => a.sp.ID.ToString() == a.id).Select(a => a.sp).ToList();
-                        foreach (ObjLibVB.EconomicProperty p in saved) { DelMeasureSelections.Add(new TempSelection(p.ID, this.ID, p.MeasureId, p.IsInLibrary, p.IsInProject)); }
+                        foreach (EconomicProperty p in saved) { DelMeasureSelections.Add(new TempSelection(p.ID, this.ID, p.MeasureId, p.IsInLibrary, p.IsInProject)); }
                     }
                 }
 			}
@@ -183,7 +182,7 @@ namespace MELTEBEX.BEopt.ObjLibCS {
             Parameters.Add(new System.Data.SQLite.SQLiteParameter("@OptionID"));
             // These are records chosen before they were stored. After a successful insert the flag
             // is cleared, so the insert is not repeated on the next save.
-            foreach (ObjLibVB.EconomicProperty p in this.SelectedOptionEconomicProperties.Where(s => s.Value.SelectInLibraryDB).Select(s => s.Value).ToList()) {
+            foreach (EconomicProperty p in this.SelectedOptionEconomicProperties.Where(s => s.Value.SelectInLibraryDB).Select(s => s.Value).ToList()) {
                 // The positions here must match the order in which the parameters were added
                 // above: 1 = property, 2 = type, 3 = option.
                 Parameters[1].Value = p.ID;
@@ -192,7 +191,7 @@ namespace MELTEBEX.BEopt.ObjLibCS {
                 MELTEBEX.BEopt.BEoptCommon.DBManagement.SaveObject(MELTEBEX.BEopt.BEoptCommon.DBManagement.LocalLibraryDBCommand, Parameters, qry);
                 p.SelectInLibraryDB = false;
             }
-            foreach (ObjLibVB.EconomicProperty p in this.SelectedOptionEconomicProperties.Where(s => s.Value.SelectInProjectDB).Select(s => s.Value).ToList()) {
+            foreach (EconomicProperty p in this.SelectedOptionEconomicProperties.Where(s => s.Value.SelectInProjectDB).Select(s => s.Value).ToList()) {
                 Parameters[1].Value = p.ID;
                 Parameters[2].Value = p.EconomicPropertyTypeId;
                 Parameters[3].Value = p.OptionId;
@@ -207,14 +206,14 @@ namespace MELTEBEX.BEopt.ObjLibCS {
             Parameters.Add(new System.Data.SQLite.SQLiteParameter("@PropertyID"));
             Parameters.Add(new System.Data.SQLite.SQLiteParameter("@TypeID"));
             Parameters.Add(new System.Data.SQLite.SQLiteParameter("@MeasureID"));
-            foreach (ObjLibVB.EconomicProperty p in this.SelectedMeasureEconomicProperties.Where(s => s.Value.SelectInLibraryDB).Select(s => s.Value).ToList()) {
+            foreach (EconomicProperty p in this.SelectedMeasureEconomicProperties.Where(s => s.Value.SelectInLibraryDB).Select(s => s.Value).ToList()) {
                 Parameters[1].Value = p.ID;
                 Parameters[2].Value = p.EconomicPropertyTypeId;
                 Parameters[3].Value = p.MeasureId;
                 MELTEBEX.BEopt.BEoptCommon.DBManagement.SaveObject(MELTEBEX.BEopt.BEoptCommon.DBManagement.LocalLibraryDBCommand, Parameters, qry);
                 p.SelectInLibraryDB = false;
             }
-            foreach (ObjLibVB.EconomicProperty p in this.SelectedMeasureEconomicProperties.Where(s => s.Value.SelectInProjectDB).Select(s => s.Value).ToList()) {
+            foreach (EconomicProperty p in this.SelectedMeasureEconomicProperties.Where(s => s.Value.SelectInProjectDB).Select(s => s.Value).ToList()) {
                 Parameters[1].Value = p.ID;
                 Parameters[2].Value = p.EconomicPropertyTypeId;
                 Parameters[3].Value = p.MeasureId;
@@ -266,8 +265,8 @@ namespace MELTEBEX.BEopt.ObjLibCS {
         public void SaveOriginalSelections() {
             // These are shallow copies. The dictionaries are new, but the EconomicProperty objects
             // inside are shared with the current selections.
-            this._originalSelectedOptionEconomicProperties = new Dictionary<string, ObjLibVB.EconomicProperty>(this._selectedOptionEconomicProperties);
-            this._originalSelectedMeasureEconomicProperties = new Dictionary<string, ObjLibVB.EconomicProperty>(this._selectedMeasureEconomicProperties);
+            this._originalSelectedOptionEconomicProperties = new Dictionary<string, EconomicProperty>(this._selectedOptionEconomicProperties);
+            this._originalSelectedMeasureEconomicProperties = new Dictionary<string, EconomicProperty>(this._selectedMeasureEconomicProperties);
         }
         /// <summary>
         /// The selection dictionaries are replaced, not refilled. A reference obtained earlier from
@@ -275,8 +274,8 @@ namespace MELTEBEX.BEopt.ObjLibCS {
         /// the discarded dictionary. AreSelectionsDirty is left unchanged.
         /// </summary>
         public void RestoreOriginalSelections() {
-            this._selectedOptionEconomicProperties = new Dictionary<string, ObjLibVB.EconomicProperty>(this._originalSelectedOptionEconomicProperties);
-            this._selectedMeasureEconomicProperties = new Dictionary<string, ObjLibVB.EconomicProperty>(this._originalSelectedMeasureEconomicProperties);
+            this._selectedOptionEconomicProperties = new Dictionary<string, EconomicProperty>(this._originalSelectedOptionEconomicProperties);
+            this._selectedMeasureEconomicProperties = new Dictionary<string, EconomicProperty>(this._originalSelectedMeasureEconomicProperties);
         }
 #endregion
     }

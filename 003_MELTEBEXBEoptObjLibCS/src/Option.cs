@@ -1253,13 +1253,13 @@ namespace MELTEBEX.BEopt.ObjLibCS
                     }
 
                     // Next update BEopt1 measures based on Beopt2
-                    foreach (TempMeasure beopt2Meas in beopt1Measures)
+                    foreach (TempMeasure beopt1Meas in beopt1Measures)
                     {
                         otherIsProject = false;
                         foreach (Measure measure in AssociatedMeasures)
                         {
                             // Check other relationships
-                            if (beopt2Meas.ActionID == measure.ActionId && beopt2Meas.AfterOptionID == measure.AfterOptionId && beopt2Meas.BeforeOptionID == measure.BeforeOptionId)
+                            if (beopt1Meas.ActionID == measure.ActionId && beopt1Meas.AfterOptionID == measure.AfterOptionId && beopt1Meas.BeforeOptionID == measure.BeforeOptionId)
                             {
                                 otherIsProject = true;
                                 break;
@@ -1270,7 +1270,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
                             // The other option is whichever end of the measure is not this option.
                             // It is null when that end is not in the category, including
                             // Guid.Empty for a measure with no before option.
-                            otherOption = Category.Options.Where(o => o.ID == (beopt2Meas.BeforeOptionID == ID ? beopt2Meas.AfterOptionID : beopt2Meas.BeforeOptionID)).FirstOrDefault();
+                            otherOption = Category.Options.Where(o => o.ID == (beopt1Meas.BeforeOptionID == ID ? beopt1Meas.AfterOptionID : beopt1Meas.BeforeOptionID)).FirstOrDefault();
                             if (otherOption != null)
                             {
                                 // A new measure is kept in a store only when both ends are saved
@@ -1286,7 +1286,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
                             }
                             if (otherIsProject || otherIsLib)
                             {
-                                beopt2Measures.Add(new TempMeasure(beopt2Meas.BeforeOptionID, beopt2Meas.AfterOptionID, 0));
+                                beopt2Measures.Add(new TempMeasure(beopt1Meas.BeforeOptionID, beopt1Meas.AfterOptionID, 0));
                             }
                         }
                     }

@@ -58,8 +58,8 @@ namespace MELTEBEX.BEopt.ObjLibCS
             if (isGeneratingTimeseriesOutput || isGeneratingInputFiles) return;
             // The copy is needed because ProcessOutputPoint removes points from
             // _newCaseIterOutputPoints while this loop walks them.
-            List<OutputPoint> newCaseIterOutputPointsHack = _newCaseIterOutputPoints.ToList();
-            ProcessOutputPoints(CurrentCase, newCaseIterOutputPointsHack, false, isPostProcessing, xmlFileName);
+            List<OutputPoint> outputPointsSnapshot = _newCaseIterOutputPoints.ToList();
+            ProcessOutputPoints(CurrentCase, outputPointsSnapshot, false, isPostProcessing, xmlFileName);
         }
         /// <summary>
         /// The reference point must be processed before the others, because they are only processed

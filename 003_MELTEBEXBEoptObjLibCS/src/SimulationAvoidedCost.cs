@@ -47,7 +47,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
             get { return _value; }
             set
             {
-                _value = (float)Math.Round((float)value, 2);
+                _value = (float)Math.Round(value, 2);
                 IsDirty = true;
             }
         }

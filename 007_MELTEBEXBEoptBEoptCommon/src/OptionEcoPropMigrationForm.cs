@@ -600,8 +600,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
 
         private bool DeleteRow(DataGridViewRow r)
         {
-            bool result = false;
-            return result;
+            return false;
         }
 
         private bool IsOptionValid()

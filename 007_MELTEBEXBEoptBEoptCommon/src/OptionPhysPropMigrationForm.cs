@@ -240,7 +240,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 {
                     foreach (MigrationProperty prop in OptionList[_currentOptOrdinal].Props)
                     {
-                        if (prop.Name != r.Cells[0].Value.ToString()) { continue; }
+                        if (prop.Name != r.Cells[NAME_COL_ORD].Value.ToString()) { continue; }
 
                         foreach (MigrationSavedPropValue val in SavedPropValues)
                         {
@@ -249,7 +249,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
                                 // This runs before TypeID is changed below, so the typed value is
                                 // saved under the type being left. Moving it after the TypeID
                                 // assignment would file it under the new type and lose it.
-                                val.Value = (r.Cells[3].Value == null) ? String.Empty : r.Cells[3].Value.ToString();
+                                val.Value = (r.Cells[VALUE_COL_ORD].Value == null) ? String.Empty : r.Cells[VALUE_COL_ORD].Value.ToString();
                                 break;
                             }
                         }
@@ -341,13 +341,13 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 // first row has no previous row and falls through to the else.
                 if (_backTab && dgvProperties.CurrentCell.RowIndex > 0)
                 {
-                    this.dgvProperties.CurrentCell = this.dgvProperties.Rows[dgvProperties.CurrentCell.RowIndex - 1].Cells[3];
+                    this.dgvProperties.CurrentCell = this.dgvProperties.Rows[dgvProperties.CurrentCell.RowIndex - 1].Cells[VALUE_COL_ORD];
                 }
                 else
                 {
                     if (this.dgvProperties.CurrentCell.ColumnIndex != 3)
                     {
-                        this.dgvProperties.CurrentCell = this.dgvProperties.Rows[dgvProperties.CurrentCell.RowIndex].Cells[3];
+                        this.dgvProperties.CurrentCell = this.dgvProperties.Rows[dgvProperties.CurrentCell.RowIndex].Cells[VALUE_COL_ORD];
                     }
                 }
             }
@@ -560,9 +560,9 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 // ... and record entry to prevent data loss when switching back between option types
                 foreach (MigrationProperty property in this._option.Props)
                 {
-                    if (property.Name != row.Cells[0].Value.ToString()) { continue; }
+                    if (property.Name != row.Cells[NAME_COL_ORD].Value.ToString()) { continue; }
 
-                    property.SetValue((row.Cells[3].Value == null) ? string.Empty : row.Cells[3].Value.ToString());
+                    property.SetValue((row.Cells[VALUE_COL_ORD].Value == null) ? string.Empty : row.Cells[VALUE_COL_ORD].Value.ToString());
                     break;
                 }
             }
@@ -580,13 +580,13 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 {
                     dgvProperties.Rows.Add();
 
-                    dgvProperties.Rows[currentIndex].Cells[0].Value = prop.Name;
-                    dgvProperties.Rows[currentIndex].Cells[0].Style.ForeColor = SystemColors.WindowText;
-                    dgvProperties.Rows[currentIndex].Cells[0].Style.SelectionForeColor = SystemColors.WindowText;
+                    dgvProperties.Rows[currentIndex].Cells[NAME_COL_ORD].Value = prop.Name;
+                    dgvProperties.Rows[currentIndex].Cells[NAME_COL_ORD].Style.ForeColor = SystemColors.WindowText;
+                    dgvProperties.Rows[currentIndex].Cells[NAME_COL_ORD].Style.SelectionForeColor = SystemColors.WindowText;
 
-                    dgvProperties.Rows[currentIndex].Cells[1].Value = prop.Units;
-                    dgvProperties.Rows[currentIndex].Cells[1].Style.ForeColor = SystemColors.WindowText;
-                    dgvProperties.Rows[currentIndex].Cells[1].Style.SelectionForeColor = SystemColors.WindowText;
+                    dgvProperties.Rows[currentIndex].Cells[UNIT_COL_ORD].Value = prop.Units;
+                    dgvProperties.Rows[currentIndex].Cells[UNIT_COL_ORD].Style.ForeColor = SystemColors.WindowText;
+                    dgvProperties.Rows[currentIndex].Cells[UNIT_COL_ORD].Style.SelectionForeColor = SystemColors.WindowText;
 
                     value = prop.Value;
                     
@@ -641,7 +641,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 {
                     foreach (MigrationProperty prop in OptionList[_currentOptOrdinal].Props)
                     {
-                        if (prop.Name != row.Cells[0].Value.ToString()) { continue; }
+                        if (prop.Name != row.Cells[NAME_COL_ORD].Value.ToString()) { continue; }
 
                         foreach (MigrationSavedPropValue val in SavedPropValues)
                         {
@@ -682,7 +682,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
 
             // Rows are matched to properties by display name, so names must be unique within an
             // option. Returns null when no name matches.
-            return _option.Props.Where(p => p.Name == r.Cells[0].Value.ToString()).FirstOrDefault();
+            return _option.Props.Where(p => p.Name == r.Cells[NAME_COL_ORD].Value.ToString()).FirstOrDefault();
         }
 
         /// <summary>
@@ -899,7 +899,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 // Record current grid state to local list.
                 foreach (MigrationProperty prop in this._option.Props)
                 {
-                    if (prop.Name != row.Cells[0].Value.ToString()) { continue; }
+                    if (prop.Name != row.Cells[NAME_COL_ORD].Value.ToString()) { continue; }
 
                     prop.SetValue((row.Cells[VALUE_COL_ORD].Value == null) ? string.Empty : row.Cells[VALUE_COL_ORD].Value.ToString());
                     break;

@@ -95,7 +95,7 @@ namespace MELTEBEX.BEopt.UICS
             try
             {
                 UIEventLogger.LogUIEvent("sender: " + CommonMethods.ToBEoptString(sender));
-                IList<string> list = new List<string>();
+                IList<string> urls = new List<string>();
                 // Only the third level (region, then country, then location) carries a URL.
                 // Checked region and country nodes add nothing by themselves.
                 foreach (TreeNode node in this.tvEPW.Nodes)
@@ -106,130 +106,130 @@ namespace MELTEBEX.BEopt.UICS
                         {
                             if (node3.Checked)
                             {
-                                list.Add((string) node3.Tag);
+                                urls.Add((string) node3.Tag);
                             }
                         }
                     }
                 }
-                if (list.Count() == 0)
+                if (urls.Count() == 0)
                 {
                     MessageBox.Show(this, "No weather files have been checked for download.", "BEopt", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
                 }
                 else
                 {
                     // A single file downloads without asking. Two or more need confirmation.
-                    if (list.Count > 1)
+                    if (urls.Count > 1)
                     {
-                        if (MessageBox.Show("Are you sure you wish to download " + list.Count.ToString() + " weather files?", "EPWs", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1) == DialogResult.No)
+                        if (MessageBox.Show("Are you sure you wish to download " + urls.Count.ToString() + " weather files?", "EPWs", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1) == DialogResult.No)
                         {
                             return;
                         }
                     }
                     Cursor.Current = Cursors.WaitCursor;
                     WebClient client = new WebClient();
-                    int num = 0;
-                    int num2 = 0;
-                    string str = string.Empty;
+                    int downloadedCount = 0;
+                    int failedCount = 0;
+                    string firstError = string.Empty;
                     this.pbar.Minimum = 0;
-                    this.pbar.Maximum = list.Count;
+                    this.pbar.Maximum = urls.Count;
                     this.pbar.Value = 0;
                     // The progress bar is shown only for a batch of two or more files.
-                    if (list.Count > 1)
+                    if (urls.Count > 1)
                     {
                         this.pbar.Show();
                     }
                     string dstFile = string.Empty;
-                    foreach (string str3 in list)
+                    foreach (string url in urls)
                     {
                         try
                         {
-                            string fileName = Path.GetFileName(str3);
+                            string fileName = Path.GetFileName(url);
                             dstFile = Path.Combine(BEoptCommon.Properties.Settings.Default.EPWdir, fileName);
-                            client.DownloadFile(Uri.IsWellFormedUriString(str3, UriKind.Absolute) ? str3 : Path.Combine(ApplicationInfo.StartupPath, str3), dstFile);
-                            num++;
+                            client.DownloadFile(Uri.IsWellFormedUriString(url, UriKind.Absolute) ? url : Path.Combine(ApplicationInfo.StartupPath, url), dstFile);
+                            downloadedCount++;
                             LastDownloadedFiles.Add(fileName);
                         }
                         catch (HttpListenerException exception)
                         {
                             // Only the first error's text is kept for the summary, but every
-                            // failure is counted in num2.
-                            if (string.IsNullOrEmpty(str))
+                            // failure is counted in failedCount.
+                            if (string.IsNullOrEmpty(firstError))
                             {
-                                str = "Http error (is your internet connection working?):" + Environment.NewLine + Environment.NewLine + exception.Message;
+                                firstError = "Http error (is your internet connection working?):" + Environment.NewLine + Environment.NewLine + exception.Message;
                             }
-                            num2++;
+                            failedCount++;
                         }
                         catch (WebException exception2)
                         {
-                            if (string.IsNullOrEmpty(str))
+                            if (string.IsNullOrEmpty(firstError))
                             {
-                                str = "Web Error (is your internet connection working?):" + Environment.NewLine + Environment.NewLine + exception2.Message;
+                                firstError = "Web Error (is your internet connection working?):" + Environment.NewLine + Environment.NewLine + exception2.Message;
                             }
-                            num2++;
+                            failedCount++;
                         }
                         catch (ArgumentNullException exception3)
                         {
-                            if (string.IsNullOrEmpty(str))
+                            if (string.IsNullOrEmpty(firstError))
                             {
-                                str = "Missing url (" + str3 + ") or file path (" + dstFile + "):" + Environment.NewLine + Environment.NewLine + exception3.Message;
+                                firstError = "Missing url (" + url + ") or file path (" + dstFile + "):" + Environment.NewLine + Environment.NewLine + exception3.Message;
                             }
-                            num2++;
+                            failedCount++;
                         }
                         catch (ArgumentException exception4)
                         {
-                            if (string.IsNullOrEmpty(str))
+                            if (string.IsNullOrEmpty(firstError))
                             {
-                                str = "Invalid url (" + str3 + ") or file path (" + dstFile + "):" + Environment.NewLine + Environment.NewLine + exception4.Message;
+                                firstError = "Invalid url (" + url + ") or file path (" + dstFile + "):" + Environment.NewLine + Environment.NewLine + exception4.Message;
                             }
-                            num2++;
+                            failedCount++;
                         }
                         catch (DirectoryNotFoundException exception5)
                         {
-                            if (string.IsNullOrEmpty(str))
+                            if (string.IsNullOrEmpty(firstError))
                             {
-                                str = "Invalid url (" + str3 + ") or file path (" + dstFile + "):" + Environment.NewLine + Environment.NewLine + exception5.Message;
+                                firstError = "Invalid url (" + url + ") or file path (" + dstFile + "):" + Environment.NewLine + Environment.NewLine + exception5.Message;
                             }
-                            num2++;
+                            failedCount++;
                         }
                         catch (PathTooLongException exception6)
                         {
-                            if (string.IsNullOrEmpty(str))
+                            if (string.IsNullOrEmpty(firstError))
                             {
-                                str = "Specified url (" + str3 + ") or file path (" + dstFile + ") is too long:" + Environment.NewLine + Environment.NewLine + exception6.Message;
+                                firstError = "Specified url (" + url + ") or file path (" + dstFile + ") is too long:" + Environment.NewLine + Environment.NewLine + exception6.Message;
                             }
-                            num2++;
+                            failedCount++;
                         }
                         catch (IOException exception7)
                         {
-                            if (string.IsNullOrEmpty(str))
+                            if (string.IsNullOrEmpty(firstError))
                             {
-                                str = "A file with the same name and location (" + dstFile + ") exists or a directory in the file path is read-only or the file is being used by another process:" + Environment.NewLine + Environment.NewLine + exception7.Message;
+                                firstError = "A file with the same name and location (" + dstFile + ") exists or a directory in the file path is read-only or the file is being used by another process:" + Environment.NewLine + Environment.NewLine + exception7.Message;
                             }
-                            num2++;
+                            failedCount++;
                         }
                         catch (NotSupportedException exception8)
                         {
-                            if (string.IsNullOrEmpty(str))
+                            if (string.IsNullOrEmpty(firstError))
                             {
-                                str = "Invalid url (" + str3 + ") or file path (" + dstFile + ") format:" + Environment.NewLine + Environment.NewLine + exception8.Message;
+                                firstError = "Invalid url (" + url + ") or file path (" + dstFile + ") format:" + Environment.NewLine + Environment.NewLine + exception8.Message;
                             }
-                            num2++;
+                            failedCount++;
                         }
                         catch (SecurityException exception9)
                         {
-                            if (string.IsNullOrEmpty(str))
+                            if (string.IsNullOrEmpty(firstError))
                             {
-                                str = "The caller does not have permission to access the file (" + dstFile + "): " + Environment.NewLine + Environment.NewLine + exception9.Message;
+                                firstError = "The caller does not have permission to access the file (" + dstFile + "): " + Environment.NewLine + Environment.NewLine + exception9.Message;
                             }
-                            num2++;
+                            failedCount++;
                         }
                         catch (Exception exception10)
                         {
-                            if (string.IsNullOrEmpty(str))
+                            if (string.IsNullOrEmpty(firstError))
                             {
-                                str = exception10.Message;
+                                firstError = exception10.Message;
                             }
-                            num2++;
+                            failedCount++;
                         }
                         // This advances once per file, whether the download succeeded or failed,
                         // so it ends exactly at Maximum.
@@ -240,17 +240,17 @@ namespace MELTEBEX.BEopt.UICS
                     // The dialog closes before the summary appears. Every listed file counts as
                     // either a success or a failure, so one of the three messages always shows.
                     this.Close();
-                    if ((num2 == 0) && (num != 0))
+                    if ((failedCount == 0) && (downloadedCount != 0))
                     {
-                        MessageBox.Show(num.ToString() + " weather file" + ((num == 1) ? string.Empty : "s") + " successfully downloaded.", "EPWs", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                        MessageBox.Show(downloadedCount.ToString() + " weather file" + ((downloadedCount == 1) ? string.Empty : "s") + " successfully downloaded.", "EPWs", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                     }
-                    else if ((num2 != 0) && (num != 0))
+                    else if ((failedCount != 0) && (downloadedCount != 0))
                     {
-                        MessageBox.Show(num.ToString() + " weather file" + ((num == 1) ? string.Empty : "s") + " successfully downloaded, but " + num2.ToString() + " other download" + ((num2 == 1) ? " was" : "s were") + " unsuccessful due to the following error:" + Environment.NewLine + Environment.NewLine + str, "EPWs", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                        MessageBox.Show(downloadedCount.ToString() + " weather file" + ((downloadedCount == 1) ? string.Empty : "s") + " successfully downloaded, but " + failedCount.ToString() + " other download" + ((failedCount == 1) ? " was" : "s were") + " unsuccessful due to the following error:" + Environment.NewLine + Environment.NewLine + firstError, "EPWs", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                     }
-                    else if (num2 != 0)
+                    else if (failedCount != 0)
                     {
-                        MessageBox.Show("Unable to download the weather file" + ((num2 == 1) ? string.Empty : "s") + " due to the following error:" + Environment.NewLine + Environment.NewLine + str, "EPWs", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                        MessageBox.Show("Unable to download the weather file" + ((failedCount == 1) ? string.Empty : "s") + " due to the following error:" + Environment.NewLine + Environment.NewLine + firstError, "EPWs", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                     }
                 }
             }
@@ -334,9 +334,9 @@ namespace MELTEBEX.BEopt.UICS
             {
                 TreeNode node = null;
                 TreeNode node2 = null;
-                string b = "";
-                string str2 = "";
-                string str3 = "";
+                string prevRegion = "";
+                string prevCountry = "";
+                string prevLocation = "";
                 // With no weather folder the tree stays empty, and check boxes are not turned on.
                 if (!Directory.Exists(BEoptCommon.Properties.Settings.Default.EPWdir))
                 {
@@ -356,28 +356,28 @@ namespace MELTEBEX.BEopt.UICS
                     // country, location and the download URL. A shorter row throws here, and the
                     // catch below leaves the tree holding only the rows read before it.
                     string[] strArray3 = strArray2[i].Split(new char[] { ',' });
-                    string text = strArray3[0].Trim();
-                    string str5 = strArray3[1].Trim();
-                    string str6 = strArray3[2].Trim();
-                    string str7 = strArray3[3].Trim();
+                    string region = strArray3[0].Trim();
+                    string country = strArray3[1].Trim();
+                    string location = strArray3[2].Trim();
+                    string url = strArray3[3].Trim();
                     // Files already in the weather folder are matched by name without extension,
                     // so an existing file hides its row. The string comparison is case-sensitive.
-                    if (!fileNames.Contains<string>(Path.GetFileNameWithoutExtension(str7)))
+                    if (!fileNames.Contains<string>(Path.GetFileNameWithoutExtension(url)))
                     {
                         // Grouping only works if the CSV is sorted. A region, country or location
                         // gets a new node only when its text differs from the previous kept row,
                         // so a repeat that is not adjacent produces a second node with the same
                         // name.
-                        if (text != b)
+                        if (region != prevRegion)
                         {
-                            node = new TreeNode(text);
+                            node = new TreeNode(region);
                             this.tvEPW.Nodes.Add(node);
                         }
-                        if (str5 != str2)
+                        if (country != prevCountry)
                         {
-                            node2 = new TreeNode(str5);
+                            node2 = new TreeNode(country);
                             // The USA country node and its region start expanded.
-                            if (str5 == "USA")
+                            if (country == "USA")
                             {
                                 node2.Expand();
                                 if (node != null)
@@ -390,12 +390,12 @@ namespace MELTEBEX.BEopt.UICS
                                 node.Nodes.Add(node2);
                             }
                         }
-                        if (str6 != str3)
+                        if (location != prevLocation)
                         {
                             // The Tag holds the URL. DownloadBtn_Click reads it back only from
                             // third-level nodes.
-                            TreeNode node3 = new TreeNode(str6) {
-                                Tag = str7
+                            TreeNode node3 = new TreeNode(location) {
+                                Tag = url
                             };
                             if (node2 != null)
                             {
@@ -405,9 +405,9 @@ namespace MELTEBEX.BEopt.UICS
                         // These are updated only for rows that were kept. A row skipped because
                         // its file exists therefore does not break the grouping of the rows around
                         // it.
-                        b = text;
-                        str2 = str5;
-                        str3 = str6;
+                        prevRegion = region;
+                        prevCountry = country;
+                        prevLocation = location;
                     }
                 }
             }

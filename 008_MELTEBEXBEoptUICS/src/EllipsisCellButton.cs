@@ -86,9 +86,7 @@ namespace MELTEBEX.BEopt.UICS
 
             Size baseSize = base.OnQueryPrefferedClientSize(g, rowIndex, colIndex, style, GridQueryBounds);
 
-            int tt = (int)(renderer.GetButtonControl.iconsize);
-            Size newSize = new Size(baseSize.Width + tt, baseSize.Height);
-            return newSize;
+            return new Size(baseSize.Width + renderer.GetButtonControl.iconsize, baseSize.Height);
         }
     }
 

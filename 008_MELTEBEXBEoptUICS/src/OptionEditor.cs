@@ -172,24 +172,24 @@ namespace MELTEBEX.BEopt.UICS
                 }
                 PopulatePhysPropGrids(true);
                 //Configure Grids
-                dgvProperties.Columns[3].HeaderText = "Value";
-                dgvProperties.Columns[3].DefaultCellStyle.BackColor = SystemColors.Window;
-                dgvProperties.Columns[3].DefaultCellStyle.SelectionBackColor = SystemColors.Window;
-                dgvProperties.Columns[4].HeaderText = "Compare Value";
-                dgvProperties.Columns[4].DefaultCellStyle.BackColor = Color.Moccasin;
-                dgvProperties.Columns[4].DefaultCellStyle.SelectionBackColor = Color.Moccasin;
-                dgvOptEcoProps.Columns[3].HeaderText = "Value";
-                dgvOptEcoProps.Columns[3].DefaultCellStyle.BackColor = SystemColors.Window;
-                dgvOptEcoProps.Columns[3].DefaultCellStyle.SelectionBackColor = SystemColors.Window;
-                dgvOptEcoProps.Columns[4].HeaderText = "Compare Value";
-                dgvOptEcoProps.Columns[4].DefaultCellStyle.BackColor = Color.Moccasin;
-                dgvOptEcoProps.Columns[4].DefaultCellStyle.SelectionBackColor = Color.Moccasin;
-                dgvMeasureEcoProps.Columns[3].HeaderText = "Value";
-                dgvMeasureEcoProps.Columns[3].DefaultCellStyle.BackColor = SystemColors.Window;
-                dgvMeasureEcoProps.Columns[3].DefaultCellStyle.SelectionBackColor = SystemColors.Window;
-                dgvMeasureEcoProps.Columns[4].HeaderText = "Compare Value";
-                dgvMeasureEcoProps.Columns[4].DefaultCellStyle.BackColor = Color.Moccasin;
-                dgvMeasureEcoProps.Columns[4].DefaultCellStyle.SelectionBackColor = Color.Moccasin;
+                dgvProperties.Columns[VALUE_COL_ORD].HeaderText = "Value";
+                dgvProperties.Columns[VALUE_COL_ORD].DefaultCellStyle.BackColor = SystemColors.Window;
+                dgvProperties.Columns[VALUE_COL_ORD].DefaultCellStyle.SelectionBackColor = SystemColors.Window;
+                dgvProperties.Columns[COMP_VAL_COL_ORD].HeaderText = "Compare Value";
+                dgvProperties.Columns[COMP_VAL_COL_ORD].DefaultCellStyle.BackColor = Color.Moccasin;
+                dgvProperties.Columns[COMP_VAL_COL_ORD].DefaultCellStyle.SelectionBackColor = Color.Moccasin;
+                dgvOptEcoProps.Columns[VALUE_COL_ORD].HeaderText = "Value";
+                dgvOptEcoProps.Columns[VALUE_COL_ORD].DefaultCellStyle.BackColor = SystemColors.Window;
+                dgvOptEcoProps.Columns[VALUE_COL_ORD].DefaultCellStyle.SelectionBackColor = SystemColors.Window;
+                dgvOptEcoProps.Columns[COMP_VAL_COL_ORD].HeaderText = "Compare Value";
+                dgvOptEcoProps.Columns[COMP_VAL_COL_ORD].DefaultCellStyle.BackColor = Color.Moccasin;
+                dgvOptEcoProps.Columns[COMP_VAL_COL_ORD].DefaultCellStyle.SelectionBackColor = Color.Moccasin;
+                dgvMeasureEcoProps.Columns[VALUE_COL_ORD].HeaderText = "Value";
+                dgvMeasureEcoProps.Columns[VALUE_COL_ORD].DefaultCellStyle.BackColor = SystemColors.Window;
+                dgvMeasureEcoProps.Columns[VALUE_COL_ORD].DefaultCellStyle.SelectionBackColor = SystemColors.Window;
+                dgvMeasureEcoProps.Columns[COMP_VAL_COL_ORD].HeaderText = "Compare Value";
+                dgvMeasureEcoProps.Columns[COMP_VAL_COL_ORD].DefaultCellStyle.BackColor = Color.Moccasin;
+                dgvMeasureEcoProps.Columns[COMP_VAL_COL_ORD].DefaultCellStyle.SelectionBackColor = Color.Moccasin;
                 // The physical grid is read-only for system options and for options used in a case
                 // with output. CellEndEdit tests this flag.
                 IsGridReadOnly = !_option.IsUserDefined || _option.UsedInCaseWithOutput;
@@ -200,7 +200,7 @@ namespace MELTEBEX.BEopt.UICS
                 IsOptEcoPropGridReadOnly = _option.UsedInCaseWithOutput;
                 if (!IsOptEcoPropGridReadOnly && dgvProperties.Rows.Count > 0)
                 {
-                    dgvProperties.CurrentCell = dgvProperties.Rows[0].Cells[3];
+                    dgvProperties.CurrentCell = dgvProperties.Rows[0].Cells[VALUE_COL_ORD];
                 }
 
                 //Configure checkboxes
@@ -335,7 +335,7 @@ namespace MELTEBEX.BEopt.UICS
                             }
                             else
                             {
-                                dgvProperties.CurrentCell = dgvProperties.Rows[dgvProperties.CurrentCell.RowIndex - 1].Cells[3];
+                                dgvProperties.CurrentCell = dgvProperties.Rows[dgvProperties.CurrentCell.RowIndex - 1].Cells[VALUE_COL_ORD];
                             }
                         }
                     }
@@ -369,7 +369,7 @@ namespace MELTEBEX.BEopt.UICS
                             }
                             else
                             {
-                                dgvOptEcoProps.CurrentCell = dgvOptEcoProps.Rows[dgvOptEcoProps.CurrentCell.RowIndex - 1].Cells[3];
+                                dgvOptEcoProps.CurrentCell = dgvOptEcoProps.Rows[dgvOptEcoProps.CurrentCell.RowIndex - 1].Cells[VALUE_COL_ORD];
                             }
                         }
                     }
@@ -403,7 +403,7 @@ namespace MELTEBEX.BEopt.UICS
                             }
                             else
                             {
-                                dgvMeasureEcoProps.CurrentCell = dgvMeasureEcoProps.Rows[dgvMeasureEcoProps.CurrentCell.RowIndex - 1].Cells[3];
+                                dgvMeasureEcoProps.CurrentCell = dgvMeasureEcoProps.Rows[dgvMeasureEcoProps.CurrentCell.RowIndex - 1].Cells[VALUE_COL_ORD];
                             }
                         }
                     }
@@ -540,7 +540,7 @@ namespace MELTEBEX.BEopt.UICS
                                 {
                                     if (Svd.OptTypeID == _option.OptionType.OptionTypeId && Svd.PropTypeID == physpropType.PropertyTypeId)
                                     {
-                                        if (row.Cells[3].Value != null)
+                                        if (row.Cells[VALUE_COL_ORD].Value != null)
                                         {
                                             Svd.Value = row.Cells[VALUE_COL_ORD].Value.ToString();
                                         }
@@ -720,7 +720,7 @@ namespace MELTEBEX.BEopt.UICS
                                                     "' is missing a value.  You must assign it a valid value before proceeding.", "Property Validation Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
                                     dgvProperties.Focus();
                                     _supressPropValidationCheck = true;
-                                    row.Cells[3].Selected = true;
+                                    row.Cells[VALUE_COL_ORD].Selected = true;
                                     _supressPropValidationCheck = false;
                                     return;
                                 }
@@ -741,7 +741,7 @@ namespace MELTEBEX.BEopt.UICS
                                                     "Property Validation Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
                                 dgvProperties.Focus();
                                 _supressPropValidationCheck = true;
-                                row.Cells[3].Selected = true;
+                                row.Cells[VALUE_COL_ORD].Selected = true;
                                 _supressPropValidationCheck = false;
                                 return;
                             }
@@ -753,7 +753,7 @@ namespace MELTEBEX.BEopt.UICS
                                                     phProp.PropertyValidationErrors, "Property Validation Error", MessageBoxButtons.OK, MessageBoxIcon.Error);
                                 dgvProperties.Focus();
                                 _supressPropValidationCheck = true;
-                                row.Cells[3].Selected = true;
+                                row.Cells[VALUE_COL_ORD].Selected = true;
                                 _supressPropValidationCheck = false;
                                 return;
                             }
@@ -892,7 +892,7 @@ namespace MELTEBEX.BEopt.UICS
             ScheduleWizardForm createForm = new ScheduleWizardForm(
                 Font,
                 dgvProperties.CurrentCell.Value.ToString(),
-                dgvProperties.Rows[dgvProperties.CurrentCell.RowIndex].Cells[1].Value.ToString(),
+                dgvProperties.Rows[dgvProperties.CurrentCell.RowIndex].Cells[UNIT_COL_ORD].Value.ToString(),
                 type.DataType,
                 _option.Name,
                 type.Name,
@@ -929,7 +929,7 @@ namespace MELTEBEX.BEopt.UICS
                 UIEventLogger.LogUIEvent("sender: " + ToBEoptString(sender) + ToBEoptString(e));
                 // Columns 3 and 4 are the value and compare columns. Entering any other column
                 // schedules the focus correction.
-                if (e.ColumnIndex != 3 && e.ColumnIndex != 4)
+                if (e.ColumnIndex != VALUE_COL_ORD && e.ColumnIndex != COMP_VAL_COL_ORD)
                 {
                     tmrResetFocus.Start();
                 }
@@ -949,11 +949,11 @@ namespace MELTEBEX.BEopt.UICS
                 // 100 characters. For example, 300 characters give 15000 ms.
                 int dispTime = 5000;
                 int col2_rt = 0;
-                if (e.ColumnIndex == 2)
+                if (e.ColumnIndex == HELP_COL_ORD)
                 {
-                    if (dgvProperties.Rows[e.RowIndex].Cells[2].ToolTipText.Length > 100)
+                    if (dgvProperties.Rows[e.RowIndex].Cells[HELP_COL_ORD].ToolTipText.Length > 100)
                     {
-                        dispTime = dgvProperties.Rows[e.RowIndex].Cells[2].ToolTipText.Length * 50;
+                        dispTime = dgvProperties.Rows[e.RowIndex].Cells[HELP_COL_ORD].ToolTipText.Length * 50;
                     }
                     // x is the right edge of the help column, the sum of the widths of columns 0
                     // to 2.
@@ -965,7 +965,7 @@ namespace MELTEBEX.BEopt.UICS
                     // For example, row 5 with row 3 first displayed and 22 px rows gives
                     // (5-3+2)*22 = 88. The built-in cell tooltips are off, so this is the only
                     // tooltip shown.
-                    _gridTip.Show(dgvProperties.Rows[e.RowIndex].Cells[2].ToolTipText, this.dgvProperties, col2_rt, ((e.RowIndex - dgvProperties.FirstDisplayedScrollingRowIndex) + 2) * dgvProperties.Rows[0].Height, dispTime);
+                    _gridTip.Show(dgvProperties.Rows[e.RowIndex].Cells[HELP_COL_ORD].ToolTipText, this.dgvProperties, col2_rt, ((e.RowIndex - dgvProperties.FirstDisplayedScrollingRowIndex) + 2) * dgvProperties.Rows[0].Height, dispTime);
                 }
             }
             catch (Exception ex)
@@ -979,7 +979,7 @@ namespace MELTEBEX.BEopt.UICS
             try
             {
                 if (e.RowIndex < 0) return;
-                if (e.ColumnIndex == 2)
+                if (e.ColumnIndex == HELP_COL_ORD)
                 {
                     _gridTip.Hide(this);
                 }
@@ -1027,14 +1027,14 @@ namespace MELTEBEX.BEopt.UICS
                     {
                         Font F = cbx.Font;
                         Graphics G = cbx.CreateGraphics();
-                        float LW = 0;
+                        float maxItemWidth = 0;
                         foreach (var I in cbx.Items)
                         {
-                            var lW = (int)Math.Ceiling(G.MeasureString (I.ToString(), F).Width);
-                            if (lW > LW) LW = lW;
+                            var itemWidth = (int)Math.Ceiling(G.MeasureString (I.ToString(), F).Width);
+                            if (itemWidth > maxItemWidth) maxItemWidth = itemWidth;
                         }
-                        LW += SystemInformation.VerticalScrollBarWidth;
-                        if (LW > cbx.DropDownWidth) cbx.DropDownWidth = (int)LW;
+                        maxItemWidth += SystemInformation.VerticalScrollBarWidth;
+                        if (maxItemWidth > cbx.DropDownWidth) cbx.DropDownWidth = (int)maxItemWidth;
                     }
                 }
                 if (e.Control is TextBox)
@@ -1088,9 +1088,9 @@ namespace MELTEBEX.BEopt.UICS
                 phProp = GetPhysicalPropertyForRow(dgvProperties.Rows[e.RowIndex]);
                 // A null cell counts as an empty string. The property is assigned only when the
                 // text actually differs.
-                if (phProp.Value != (dgvProperties.Rows[e.RowIndex].Cells[VALUE_COL_ORD].Value == null ? string.Empty : dgvProperties.Rows[e.RowIndex].Cells[3].Value.ToString()))
+                if (phProp.Value != (dgvProperties.Rows[e.RowIndex].Cells[VALUE_COL_ORD].Value == null ? string.Empty : dgvProperties.Rows[e.RowIndex].Cells[VALUE_COL_ORD].Value.ToString()))
                 {
-                    phProp.Value = dgvProperties.Rows[e.RowIndex].Cells[VALUE_COL_ORD].Value == null ? string.Empty : dgvProperties.Rows[e.RowIndex].Cells[3].Value.ToString();
+                    phProp.Value = dgvProperties.Rows[e.RowIndex].Cells[VALUE_COL_ORD].Value == null ? string.Empty : dgvProperties.Rows[e.RowIndex].Cells[VALUE_COL_ORD].Value.ToString();
                 }
                 if (_supressPropValidationCheck) return;
                 if (phProp.IsEditable && phProp.Value.ToUpper() == "NA")
@@ -1139,7 +1139,7 @@ namespace MELTEBEX.BEopt.UICS
         {
             if (e.Value != null)
             {
-                if (e.ColumnIndex == 3 || e.ColumnIndex == 4)
+                if (e.ColumnIndex == VALUE_COL_ORD || e.ColumnIndex == COMP_VAL_COL_ORD)
                 {
                     try
                     {
@@ -1150,7 +1150,7 @@ namespace MELTEBEX.BEopt.UICS
                         if (sStr.Length > BEoptCommon.Properties.Settings.Default.MaxCharsToDisplayInTextboxes)
                             e.Value = sStr.Substring(0, BEoptCommon.Properties.Settings.Default.MaxCharsToDisplayInTextboxes) + "...";
                         else
-                            e.Value = sStr.ToString();
+                            e.Value = sStr;
                         e.FormattingApplied = true;
                     }
                     catch (System.FormatException)
@@ -1209,7 +1209,7 @@ namespace MELTEBEX.BEopt.UICS
             try
             {
                 UIEventLogger.LogUIEvent("sender: " + ToBEoptString(sender) + ToBEoptString(e));
-                if (e.ColumnIndex != 3 && e.ColumnIndex != 4)
+                if (e.ColumnIndex != VALUE_COL_ORD && e.ColumnIndex != COMP_VAL_COL_ORD)
                 {
                     tmrOptEcoPropResetFocus.Start();
                 }
@@ -1227,17 +1227,17 @@ namespace MELTEBEX.BEopt.UICS
             {
                 if (e.RowIndex < 0) return;
                 displayTime = 5000; col2Rt = 0;
-                if (e.ColumnIndex == 2)
+                if (e.ColumnIndex == HELP_COL_ORD)
                 {
-                    if (dgvOptEcoProps.Rows[e.RowIndex].Cells[2].ToolTipText.Length > 100)
+                    if (dgvOptEcoProps.Rows[e.RowIndex].Cells[HELP_COL_ORD].ToolTipText.Length > 100)
                     {
-                        displayTime = dgvOptEcoProps.Rows[e.RowIndex].Cells[2].ToolTipText.Length * 50;
+                        displayTime = dgvOptEcoProps.Rows[e.RowIndex].Cells[HELP_COL_ORD].ToolTipText.Length * 50;
                     }
                     for (int i = 0; i <= 2; i++)
                     {
                         col2Rt += dgvOptEcoProps.Columns[i].Width;
                     }
-                    _gridTip.Show(dgvOptEcoProps.Rows[e.RowIndex].Cells[2].ToolTipText, this.dgvOptEcoProps, col2Rt, ((e.RowIndex - dgvOptEcoProps.FirstDisplayedScrollingRowIndex) + 2) * dgvOptEcoProps.Rows[0].Height, displayTime);
+                    _gridTip.Show(dgvOptEcoProps.Rows[e.RowIndex].Cells[HELP_COL_ORD].ToolTipText, this.dgvOptEcoProps, col2Rt, ((e.RowIndex - dgvOptEcoProps.FirstDisplayedScrollingRowIndex) + 2) * dgvOptEcoProps.Rows[0].Height, displayTime);
                 }
             }
             catch (Exception ex)
@@ -1251,7 +1251,7 @@ namespace MELTEBEX.BEopt.UICS
             try
             {
                 if (e.RowIndex < 0) return;
-                if (e.ColumnIndex == 2)
+                if (e.ColumnIndex == HELP_COL_ORD)
                 {
                     _gridTip.Hide(this);
                 }
@@ -1395,7 +1395,7 @@ namespace MELTEBEX.BEopt.UICS
             try
             {
                 UIEventLogger.LogUIEvent("sender: " + ToBEoptString(sender) + ToBEoptString(e));
-                if (e.ColumnIndex != 3 && e.ColumnIndex != 4)
+                if (e.ColumnIndex != VALUE_COL_ORD && e.ColumnIndex != COMP_VAL_COL_ORD)
                 {
                     tmrMeasEcoPropResetFocus.Start();
                 }
@@ -1413,17 +1413,17 @@ namespace MELTEBEX.BEopt.UICS
             {
                 if (e.RowIndex < 0) return;
                 displayTime = 5000; col2Rt = 0;
-                if (e.ColumnIndex == 2)
+                if (e.ColumnIndex == HELP_COL_ORD)
                 {
-                    if (dgvMeasureEcoProps.Rows[e.RowIndex].Cells[2].ToolTipText.Length > 100)
+                    if (dgvMeasureEcoProps.Rows[e.RowIndex].Cells[HELP_COL_ORD].ToolTipText.Length > 100)
                     {
-                        displayTime = dgvMeasureEcoProps.Rows[e.RowIndex].Cells[2].ToolTipText.Length * 50;
+                        displayTime = dgvMeasureEcoProps.Rows[e.RowIndex].Cells[HELP_COL_ORD].ToolTipText.Length * 50;
                     }
                     for (int i = 0; i <= 2; i++)
                     {
                         col2Rt += dgvMeasureEcoProps.Columns[i].Width;
                     }
-                    _gridTip.Show(dgvMeasureEcoProps.Rows[e.RowIndex].Cells[2].ToolTipText, this.dgvMeasureEcoProps, col2Rt, ((e.RowIndex - dgvMeasureEcoProps.FirstDisplayedScrollingRowIndex) + 2) * dgvMeasureEcoProps.Rows[0].Height, displayTime);
+                    _gridTip.Show(dgvMeasureEcoProps.Rows[e.RowIndex].Cells[HELP_COL_ORD].ToolTipText, this.dgvMeasureEcoProps, col2Rt, ((e.RowIndex - dgvMeasureEcoProps.FirstDisplayedScrollingRowIndex) + 2) * dgvMeasureEcoProps.Rows[0].Height, displayTime);
                 }
             }
             catch (Exception ex)
@@ -1437,7 +1437,7 @@ namespace MELTEBEX.BEopt.UICS
             try
             {
                 if (e.RowIndex < 0) return;
-                if (e.ColumnIndex == 2)
+                if (e.ColumnIndex == HELP_COL_ORD)
                 {
                     _gridTip.Hide(this);
                 }
@@ -1644,7 +1644,7 @@ namespace MELTEBEX.BEopt.UICS
                     }
                 }
             }
-            dgvProperties.Columns[4].Visible = (_compareOption != null);
+            dgvProperties.Columns[COMP_VAL_COL_ORD].Visible = (_compareOption != null);
             // dgvRow counts only added rows, because Rows.Add appends and hidden properties add
             // none.
             dgvRow = 0;
@@ -1672,7 +1672,7 @@ namespace MELTEBEX.BEopt.UICS
                             cCell.Value = prop.Type.PossibleDropdownValues[0];
                             prop.Value = prop.Type.PossibleDropdownValues[0];
                         }
-                        dgvProperties.Rows[dgvRow].Cells[3] = cCell;
+                        dgvProperties.Rows[dgvRow].Cells[VALUE_COL_ORD] = cCell;
                     }
                     else
                     {
@@ -1683,23 +1683,23 @@ namespace MELTEBEX.BEopt.UICS
                         }
                         // An "NA" placeholder shows as blank when the type marks the property
                         // editable, so the user must enter a value.
-                        dgvProperties.Rows[dgvRow].Cells[3].Value = prop.Value.ToUpper() == "NA" && _option.OptionType.PhysicalPropertyTypeIsEditable[prop.Type.PropertyTypeId] ? string.Empty : prop.Value;
+                        dgvProperties.Rows[dgvRow].Cells[VALUE_COL_ORD].Value = prop.Value.ToUpper() == "NA" && _option.OptionType.PhysicalPropertyTypeIsEditable[prop.Type.PropertyTypeId] ? string.Empty : prop.Value;
                     }
-                    dgvProperties.Rows[dgvRow].Cells[3].Style.ForeColor = (_option.IsUserDefined && !_option.UsedInCaseWithOutput && prop.IsEditable ? SystemColors.WindowText : SystemColors.GrayText);
-                    dgvProperties.Rows[dgvRow].Cells[3].Style.SelectionForeColor = (_option.IsUserDefined && !_option.UsedInCaseWithOutput && prop.IsEditable ? SystemColors.WindowText : SystemColors.GrayText);
-                    dgvProperties.Rows[dgvRow].Cells[3].Style.BackColor = SystemColors.Window;
-                    dgvProperties.Rows[dgvRow].Cells[3].Style.SelectionBackColor = SystemColors.Window;
+                    dgvProperties.Rows[dgvRow].Cells[VALUE_COL_ORD].Style.ForeColor = (_option.IsUserDefined && !_option.UsedInCaseWithOutput && prop.IsEditable ? SystemColors.WindowText : SystemColors.GrayText);
+                    dgvProperties.Rows[dgvRow].Cells[VALUE_COL_ORD].Style.SelectionForeColor = (_option.IsUserDefined && !_option.UsedInCaseWithOutput && prop.IsEditable ? SystemColors.WindowText : SystemColors.GrayText);
+                    dgvProperties.Rows[dgvRow].Cells[VALUE_COL_ORD].Style.BackColor = SystemColors.Window;
+                    dgvProperties.Rows[dgvRow].Cells[VALUE_COL_ORD].Style.SelectionBackColor = SystemColors.Window;
 
-                    dgvProperties.Rows[dgvRow].Cells[4].Value = prop.CompareValue;  // Comparison Value
-                    dgvProperties.Rows[dgvRow].Cells[4].Style.ForeColor = SystemColors.GrayText;
-                    dgvProperties.Rows[dgvRow].Cells[4].Style.SelectionForeColor = SystemColors.GrayText;
-                    dgvProperties.Rows[dgvRow].Cells[4].Style.BackColor = Color.Moccasin;
-                    dgvProperties.Rows[dgvRow].Cells[4].Style.SelectionBackColor = Color.Moccasin;
-                    dgvProperties.Rows[dgvRow].Cells[0].ToolTipText = string.Empty;
+                    dgvProperties.Rows[dgvRow].Cells[COMP_VAL_COL_ORD].Value = prop.CompareValue;  // Comparison Value
+                    dgvProperties.Rows[dgvRow].Cells[COMP_VAL_COL_ORD].Style.ForeColor = SystemColors.GrayText;
+                    dgvProperties.Rows[dgvRow].Cells[COMP_VAL_COL_ORD].Style.SelectionForeColor = SystemColors.GrayText;
+                    dgvProperties.Rows[dgvRow].Cells[COMP_VAL_COL_ORD].Style.BackColor = Color.Moccasin;
+                    dgvProperties.Rows[dgvRow].Cells[COMP_VAL_COL_ORD].Style.SelectionBackColor = Color.Moccasin;
+                    dgvProperties.Rows[dgvRow].Cells[NAME_COL_ORD].ToolTipText = string.Empty;
                     dgvProperties.Rows[dgvRow].Cells[UNIT_COL_ORD].ToolTipText = string.Empty;
                     dgvProperties.Rows[dgvRow].Cells[HELP_COL_ORD].ToolTipText = SetToolTipTextWidth(prop.Type.Definition.Replace("\\n", Environment.NewLine), 100);
-                    dgvProperties.Rows[dgvRow].Cells[3].ToolTipText = string.Empty;
-                    dgvProperties.Rows[dgvRow].Cells[4].ToolTipText = string.Empty;
+                    dgvProperties.Rows[dgvRow].Cells[VALUE_COL_ORD].ToolTipText = string.Empty;
+                    dgvProperties.Rows[dgvRow].Cells[COMP_VAL_COL_ORD].ToolTipText = string.Empty;
                     dgvRow++;
                 }
                 else
@@ -1713,11 +1713,11 @@ namespace MELTEBEX.BEopt.UICS
             // the slots are empty, so nothing changes.
             foreach (DataGridViewRow r in dgvProperties.Rows)
             {
-                if (r.Cells[3].Value == null || string.IsNullOrEmpty(r.Cells[3].Value.ToString()))
+                if (r.Cells[VALUE_COL_ORD].Value == null || string.IsNullOrEmpty(r.Cells[VALUE_COL_ORD].Value.ToString()))
                 {
                     foreach (var prop in _option.Properties)
                     {
-                        if (prop.PhysicalPropertyType.Name == r.Cells[0].Value.ToString())
+                        if (prop.PhysicalPropertyType.Name == r.Cells[NAME_COL_ORD].Value.ToString())
                         {
                             foreach (var Svd in SavedPropValues)
                             {
@@ -2043,7 +2043,7 @@ namespace MELTEBEX.BEopt.UICS
                 // The current row is skipped because its value is still in the editor.
                 if (!ReferenceEquals(row, dgvProperties.CurrentRow))
                 {
-                    if (row.Cells[VALUE_COL_ORD].Value == null || String.IsNullOrEmpty(row.Cells[3].Value.ToString()))
+                    if (row.Cells[VALUE_COL_ORD].Value == null || String.IsNullOrEmpty(row.Cells[VALUE_COL_ORD].Value.ToString()))
                     {
                         return false;
                     }
@@ -2054,7 +2054,7 @@ namespace MELTEBEX.BEopt.UICS
 
         private bool IsScheduleCell(int ColumnIndex, int RowIndex)
         {
-            if (ColumnIndex == 3 || ColumnIndex == 4)
+            if (ColumnIndex == VALUE_COL_ORD || ColumnIndex == COMP_VAL_COL_ORD)
             {
                 if (RowIndex > -1 && RowIndex != dgvProperties.NewRowIndex)
                 {

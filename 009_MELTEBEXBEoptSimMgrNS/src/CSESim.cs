@@ -215,8 +215,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
                     {
                         // When " - " is absent, IndexOf returns -1 and the substring starts at
                         // index 2. Only the first matching line is returned.
-                        string temp = s.Substring(s.IndexOf(" - ") + " - ".Length);
-                        return temp.Trim();
+                        return s.Substring(s.IndexOf(" - ") + " - ".Length).Trim();
                     }
                 }
 

@@ -30,7 +30,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
         private static string _evkey = string.Empty;
 
         /// <summary>
-        /// the fully qualified Windows path to the configconf file that contains the AWS credentials.
+        /// the fully qualified Windows path to the Boto config file that contains the AWS credentials.
         /// </summary>
         private static string _evval = string.Empty;
 

@@ -86,7 +86,7 @@ Partial Public Class DrawingGeometry
         Dim j As Integer
         Dim Offset As Single
         Dim FoundLine As Boolean
-        Dim XislArge As Boolean
+        Dim edgeAlongX As Boolean
         Dim TempPt As Tessellation.Vertex
         Dim SignChange As Int16
 
@@ -97,9 +97,9 @@ Partial Public Class DrawingGeometry
             ' Only axis-aligned edges are tried, compared exactly without rounding. An edge from
             ' (0,0) to (10,0) tests (5,0.1), then (5,-0.1).
             If Vertices(i).x = Vertices(j).x Then
-                XislArge = False
+                edgeAlongX = False
             ElseIf Vertices(i).y = Vertices(j).y Then
-                XislArge = True
+                edgeAlongX = True
             Else
                 FoundLine = False
             End If
@@ -115,7 +115,7 @@ Partial Public Class DrawingGeometry
                         Offset = -0.1
                     End If
 
-                    If XislArge = True Then
+                    If edgeAlongX = True Then
                         TempPt.y += Offset
                     Else
                         TempPt.x += Offset

@@ -588,8 +588,8 @@ Partial Public Class DrawingGeometry
 
     Public Function SpaceDims(ByVal MaxCell As Point, ByVal MinCell As Point) As String
         'Called by DrawEndPanForm to add length and width dims of an item being drawn
-        Dim SpaceLength As Single = (MaxCell.X - MinCell.X + 1) / NumGridCells.X * 200
-        Dim SpaceWidth As Single = (MaxCell.Y - MinCell.Y + 1) / NumGridCells.Y * 200
+        Dim SpaceLength As Single = (MaxCell.X - MinCell.X + 1) / NumGridCells.X * DrawingAreaSize
+        Dim SpaceWidth As Single = (MaxCell.Y - MinCell.Y + 1) / NumGridCells.Y * DrawingAreaSize
         Dim SpaceArea As Single = SpaceLength * SpaceWidth
 
         ' A 10 by 10 selection yields "100 sqft   (10 x 10)".

@@ -355,8 +355,8 @@ Partial Public Class DrawingGeometry
             ' -99999 is the no-intersection value passed in and tested next, so a crossing at x =
             ' -99999 would be read as none. If sides 1–4 and 2–3 cross, the eave becomes the
             ' triangle of the crossing point, 3 and 4.
-            PointOnLine = MathRoutines.MATH_GetIntersectionPointOfTwoLines(EaveVertices(1), EaveVertices(4), EaveVertices(2), EaveVertices(3), -99999, True, True)
-            If PointOnLine.x <> -99999 Then
+            PointOnLine = MathRoutines.MATH_GetIntersectionPointOfTwoLines(EaveVertices(1), EaveVertices(4), EaveVertices(2), EaveVertices(3), NoData, True, True)
+            If PointOnLine.x <> NoData Then
                 PointOfIntersectionExists = True
                 Length1 = MathRoutines.MATH_GetLengthOfLine(EaveVertices(1).x, EaveVertices(1).y, PointOnLine.x, PointOnLine.y)
                 Length2 = MathRoutines.MATH_GetLengthOfLine(EaveVertices(1).x, EaveVertices(1).y, EaveVertices(4).x, EaveVertices(4).y)

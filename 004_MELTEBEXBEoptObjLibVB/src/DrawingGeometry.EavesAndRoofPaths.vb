@@ -341,7 +341,7 @@ Partial Public Class DrawingGeometry
         Dim SurfaceAzimuth As Surface.WallAz
         Dim PathFound As Boolean
         Dim EPolyVert As Int16
-        Dim TempInt16 As Integer
+        Dim belowSpaceNum As Integer
 
         StartEdge = -1
         For EdgeCount = 0 To UBound(Edges)
@@ -443,15 +443,15 @@ Partial Public Class DrawingGeometry
                     RoofPolyVertexPoints(VertexCount) = DrawingRendering.RoofPointToVertex(Edges(ReturnEdgesPath(EdgeCount))(EPolyVert))
                 Next
                 RoofPolyVertexPoints(UBound(ReturnEdgesPath)) = DrawingRendering.RoofPointToVertex(Edges(StartEdge)(StartEdgeVertexHasStartV))
-                TempInt16 = RoofPoly.SpaceAbove
+                belowSpaceNum = RoofPoly.SpaceAbove
 
                 ' For a multi-space above, the space is looked up from the roof polygon's first
                 ' horizontal grid cell.
-                If spaces(TempInt16).IsMultiSpace Then
-                    TempInt16 = GetMultiSpaceBelow(RoofPoly.SurfaceLevel, RoofPoly.HorizGridCells(0).X, RoofPoly.HorizGridCells(0).y)
+                If spaces(belowSpaceNum).IsMultiSpace Then
+                    belowSpaceNum = GetMultiSpaceBelow(RoofPoly.SurfaceLevel, RoofPoly.HorizGridCells(0).X, RoofPoly.HorizGridCells(0).y)
                 End If
 
-                RenderObject_AddRoofSurface(RoofPolyVertexPoints, RoofPoly.SurfaceLevel, TempInt16, SurfaceAzimuth, stories(RoofPoly.SurfaceLevel).RoofPitch.Value, RoofSurfacesHaveNoEaves)
+                RenderObject_AddRoofSurface(RoofPolyVertexPoints, RoofPoly.SurfaceLevel, belowSpaceNum, SurfaceAzimuth, stories(RoofPoly.SurfaceLevel).RoofPitch.Value, RoofSurfacesHaveNoEaves)
 
 
                 ' ReDim Preserve can only grow the last dimension, so each recorded pair is a

@@ -351,8 +351,8 @@ Partial Public Class DrawingGeometry
 110:                    If z > .NumVertices - 1 Then Exit For
 120:                    a = (z - 1 + .NumVertices) Mod .NumVertices
 
-130:                    CutoffPoint = MathRoutines.MATH_GetIntersectionPointOfTwoLines(.Vertices(z), .Vertices(a), DrawingRendering.RoofPointToVertex(AdjacentWallEdges(x).Item(0)), DrawingRendering.RoofPointToVertex(AdjacentWallEdges(x).Item(1)), -99999.0F, True, True)
-140:                    If CutoffPoint.x <> -99999.0R And Not MathRoutines.MATH_PointsEqual(CutoffPoint, .Vertices(z), False) And Not MathRoutines.MATH_PointsEqual(CutoffPoint, .Vertices(a), False) Then
+130:                    CutoffPoint = MathRoutines.MATH_GetIntersectionPointOfTwoLines(.Vertices(z), .Vertices(a), DrawingRendering.RoofPointToVertex(AdjacentWallEdges(x).Item(0)), DrawingRendering.RoofPointToVertex(AdjacentWallEdges(x).Item(1)), NoData, True, True)
+140:                    If CutoffPoint.x <> NoData And Not MathRoutines.MATH_PointsEqual(CutoffPoint, .Vertices(z), False) And Not MathRoutines.MATH_PointsEqual(CutoffPoint, .Vertices(a), False) Then
 150:                        DistP1 = MathRoutines.MATH_GetLengthOfLine(.Vertices(z).x, .Vertices(z).y, CutoffPoint.x, CutoffPoint.y)
 160:                        DistP2 = MathRoutines.MATH_GetLengthOfLine(.Vertices(z).x, .Vertices(z).y, .Vertices(a).x, .Vertices(a).y)
 170:                        CutoffPoint.z = Math.Round(.Vertices(z).z + DistP1 / DistP2 * (.Vertices(a).z - .Vertices(z).z), 3)

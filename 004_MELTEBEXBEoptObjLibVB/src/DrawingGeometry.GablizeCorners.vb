@@ -369,8 +369,7 @@ Partial Public Class DrawingGeometry
 
         ' Check surface num
         If SurfaceNum = -1 Then
-            ReturnVar = False
-            Return ReturnVar
+            Return False
         End If
 
         ' Check to see if it fits
@@ -383,15 +382,13 @@ Partial Public Class DrawingGeometry
                 ' The comparison is exact, with no rounding tolerance.
                 If Math.Abs(ShortAngleEdgeExtensionToPerimeter.y - SecondaryRidgeVertex.y) <> Length OrElse _
                    Math.Abs(LongFwdAngleEdgeExtensionToPerimeter.y - SecondaryRidgeVertex.y) <> Length Then
-                    ReturnVar = False
-                    Return ReturnVar
+                    Return False
                 End If
             Else
                 Length = CSng(Math.Abs(BackAngleVertex.x - SecondaryRidgeVertex.x))
                 If Math.Abs(ShortAngleEdgeExtensionToPerimeter.x - SecondaryRidgeVertex.x) <> Length OrElse _
                    Math.Abs(LongFwdAngleEdgeExtensionToPerimeter.x - SecondaryRidgeVertex.x) <> Length Then
-                    ReturnVar = False
-                    Return ReturnVar
+                    Return False
                 End If
             End If
         End With
@@ -440,7 +437,7 @@ Partial Public Class DrawingGeometry
         Dim Dist As Single, MinDist As Single
 
         MinDist = 99999.0F
-        CloseVertex.x = -99999.0#
+        CloseVertex.x = NoData
 
         If MathRoutines.MATH_PointsEqual(DrawingRendering.RoofPointToVertex(AngleEdge(0)), CommonVertex, True) Then
             SourceAngleEdgeVerticeIndex = 1
@@ -460,10 +457,10 @@ Partial Public Class DrawingGeometry
             ' k wraps to 0, so the closing edge from the last vertex back to the first is tested
             ' too.
             k = (J + 1) Mod (UBound(RoofVertices) + 1)
-            IntersectionPoint = MathRoutines.MATH_GetIntersectionPointOfTwoLines(DrawingRendering.RoofPointToVertex(ExtendAngleEdge(0)), DrawingRendering.RoofPointToVertex(ExtendAngleEdge(1)), RoofVertices(J), RoofVertices(k), -99999.0F, True, True)
+            IntersectionPoint = MathRoutines.MATH_GetIntersectionPointOfTwoLines(DrawingRendering.RoofPointToVertex(ExtendAngleEdge(0)), DrawingRendering.RoofPointToVertex(ExtendAngleEdge(1)), RoofVertices(J), RoofVertices(k), NoData, True, True)
 
             ' -99999 is the no-hit value handed to the intersection routine above.
-            If IntersectionPoint.x <> -99999.0# Then
+            If IntersectionPoint.x <> NoData Then
                 Dist = CSng(MathRoutines.MATH_GetLengthOfLine(CommonVertex.x, CommonVertex.y, IntersectionPoint.x, IntersectionPoint.y))
                 If Dist < MinDist Then
                     CloseVertex = IntersectionPoint

@@ -194,7 +194,7 @@ Partial Public Class DrawingGeometry
         Else
             ' The grid spans 200 units on each axis. Example: with 100 by 100 cells each cell is 2
             ' by 2, so 25 cells give an area of 100.
-            ReturnSpaceArea = CSng(Surfaces(SurfaceIndex).HorizGridCells.Count * (200 / NumGridCells.X) * (200 / NumGridCells.Y))
+            ReturnSpaceArea = CSng(Surfaces(SurfaceIndex).HorizGridCells.Count * (DrawingAreaSize / NumGridCells.X) * (DrawingAreaSize / NumGridCells.Y))
             If ReturnSpaceArea > 0 Then
                 ReturnSpaceWidth = -1
                 ReturnSpaceDepth = -1
@@ -217,8 +217,8 @@ Partial Public Class DrawingGeometry
                 ' Example: a 3 by 4 box holding 12 cells gives 12 / 3 = 4 and passes; 11 cells
                 ' give 11 / 3, which fails, so width and depth stay -1.
                 If Surfaces(SurfaceIndex).HorizGridCells.Count / dX = dY Then
-                    ReturnSpaceWidth = CSng((MaxCell.X - MinCell.X + 1) / NumGridCells.X * 200)
-                    ReturnSpaceDepth = CSng((MaxCell.Y - MinCell.Y + 1) / NumGridCells.Y * 200)
+                    ReturnSpaceWidth = CSng((MaxCell.X - MinCell.X + 1) / NumGridCells.X * DrawingAreaSize)
+                    ReturnSpaceDepth = CSng((MaxCell.Y - MinCell.Y + 1) / NumGridCells.Y * DrawingAreaSize)
                 End If
             End If
         End If
@@ -251,7 +251,7 @@ Partial Public Class DrawingGeometry
 
     End Sub
     Public Sub GetSpaceAreasByLevel(ByRef SpaceAreaByLevelAggregate As Single(,), ByRef SpaceAreaByLevelDisaggregate As Single(,))
-        Dim cellArea = CSng(200 / NumGridCells.X * (200 / NumGridCells.Y))
+        Dim cellArea = CSng(DrawingAreaSize / NumGridCells.X * (DrawingAreaSize / NumGridCells.Y))
         ReDim SpaceAreaByLevelAggregate(6, NumSpaces)
         ReDim SpaceAreaByLevelDisaggregate(6, NumSpaces)
         ' Only levels 1 to 5 are tallied; the result arrays are indexed directly by space number,

@@ -190,7 +190,7 @@ Private Sub RenderObject_AddFloorSurface(ByRef FloorVertices() As BEoptCommon.Te
         Next
         ' VB "/" divides as floating point, so cell sizes are not truncated. Example: a 100 by
         ' 100 grid gives 2 × 2 cells, and 10 cells give an area of 40.
-        .Surfaces(.NumSurfaces).SurfaceArea = CSng(FloorGridCells.Count * (200 / .NumGridCells.X) * (200 / .NumGridCells.Y))
+        .Surfaces(.NumSurfaces).SurfaceArea = CSng(FloorGridCells.Count * (DrawingAreaSize / .NumGridCells.X) * (DrawingAreaSize / .NumGridCells.Y))
         .Surfaces(.NumSurfaces).SurfaceType = FloorType
         ' Only the first grid cell is used to look up the real spaces, so FloorGridCells must
         ' not be empty.
@@ -518,8 +518,7 @@ Private Sub RenderObject_RoofEnsureSpaceBelowSet()
             With .Surfaces(i)
                 If .SurfaceType = Surface.SurfaceTypeEnum.Roof Then
                     If spaces(.SpaceBelow).SpaceType = Space.SpaceTypeEnum.MultipleSpaces Then
-                        Dim SpaceNumTemp As UInt16 = RenderObject_RoofGetBelowSpaceNum(.Vertices, .SurfaceLevel)
-                        .SpaceBelow = SpaceNumTemp
+                        .SpaceBelow = RenderObject_RoofGetBelowSpaceNum(.Vertices, .SurfaceLevel)
                     End If
                 End If
             End With

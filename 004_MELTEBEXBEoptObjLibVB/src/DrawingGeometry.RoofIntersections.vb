@@ -120,10 +120,10 @@ Partial Public Class DrawingGeometry
                                                                                                                          LocalPolygon(index).Vertices(0), _
                                                                                                                          LocalPolygon(index).Vertices(1), _
                                                                                                                          LocalPolygon(index).Vertices(2), _
-                                                                                                                         -99999)
+                                                                                                                         NoData)
                                     'If there was an intersection then add the wall point 
 
-                                    If IntersectionPoint.x <> -99999 Then
+                                    If IntersectionPoint.x <> NoData Then
                                         'There was an intersection point, add it to the polygon
                                         UpperLevel = Surfaces(RoofSurface).SurfaceLevel
                                         UpperSurfaceNum = RoofSurface
@@ -211,9 +211,9 @@ Partial Public Class DrawingGeometry
             'Add the point that intersects with the roof
             RoofEdges(UBound(RoofEdges)).WallEdge(0) = DrawingRendering.VertexToRoofPoint(IntersectionPoint)
             'de-activate the second edge
-            RoofEdges(UBound(RoofEdges)).WallEdge(1).X = -99999
-            RoofEdges(UBound(RoofEdges)).WallEdge(1).Y = -99999
-            RoofEdges(UBound(RoofEdges)).WallEdge(1).Z = -99999
+            RoofEdges(UBound(RoofEdges)).WallEdge(1).X = NoData
+            RoofEdges(UBound(RoofEdges)).WallEdge(1).Y = NoData
+            RoofEdges(UBound(RoofEdges)).WallEdge(1).Z = NoData
         Else
             RoofEdges(WallPos).WallEdge(1) = DrawingRendering.VertexToRoofPoint(IntersectionPoint)
         End If

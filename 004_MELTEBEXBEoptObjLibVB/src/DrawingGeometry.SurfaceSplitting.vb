@@ -398,8 +398,8 @@ Partial Public Class DrawingGeometry
             j = (i + 1) Mod (UBound(OutterVertices) + 1)
             IntersectionPoint1 = MathRoutines.MATH_GetIntersectionPointOfTwoLines(IslandMostLeftPoint, Point1, _
                              OutterVertices(i), OutterVertices(j), _
-                             -99999, True, True)
-            If IntersectionPoint1.x <> -99999 Then
+                             NoData, True, True)
+            If IntersectionPoint1.x <> NoData Then
                 line2ExtendLength = MathRoutines.MATH_GetLengthOfLine( _
                      IntersectionPoint1.x, IntersectionPoint1.y, _
                      IslandMostLeftPoint.x, IslandMostLeftPoint.y)
@@ -418,8 +418,8 @@ Partial Public Class DrawingGeometry
             j = (i + 1) Mod (UBound(OutterVertices) + 1)
             IntersectionPoint1 = MathRoutines.MATH_GetIntersectionPointOfTwoLines(IslandMostUpperPoint, Point1, _
                              OutterVertices(i), OutterVertices(j), _
-                             -99999, True, True)
-            If IntersectionPoint1.x <> -99999 Then
+                             NoData, True, True)
+            If IntersectionPoint1.x <> NoData Then
                 line2ExtendLength = MathRoutines.MATH_GetLengthOfLine( _
                      IntersectionPoint1.x, IntersectionPoint1.y, _
                      IslandMostLeftPoint.x, IslandMostLeftPoint.y)

@@ -410,7 +410,7 @@ Partial Public Class DrawingGeometry
                 'NOTE: Assume that the ReturnWallPositions array goes from left --> right on the plan view.
 
                 ReturnWallPositionsUBound = -1
-                BreakPoint.x = -99999
+                BreakPoint.x = NoData
                 WallHeightUBound = 0
                 Dim StartCoord As Single = MinXInWall
                 Dim EndCoord As Single = MaxXInWall
@@ -420,8 +420,8 @@ Partial Public Class DrawingGeometry
                 ' more than 0.01 apart. A sample with no such pair keeps the 0 that ReDim gave
                 ' it.
                 For CurrentCoord As Single = StartCoord To EndCoord Step Increment
-                    LineCrossingPoint.x = -99999
-                    TempRightPoint.x = -99999
+                    LineCrossingPoint.x = NoData
+                    TempRightPoint.x = NoData
                     For TempLeftSurfaceNum = 0 To .NumVertices - 1
                         TempRightSurfaceNum = (TempLeftSurfaceNum + 1) Mod .NumVertices
                         'draw the wall "to scale", basically...
@@ -453,13 +453,13 @@ Partial Public Class DrawingGeometry
                         End If
 
                         'get the point of intercept of the two lines to determine "side of the house" location
-                        LineCrossingPoint = MATH_GetIntersectionPointOfTwoLines(RoofPointToVertex(TestLine(0)), RoofPointToVertex(TestLine(1)), RoofPointToVertex(TestIntercept(0)), RoofPointToVertex(TestIntercept(1)), -99999, True, True)
+                        LineCrossingPoint = MATH_GetIntersectionPointOfTwoLines(RoofPointToVertex(TestLine(0)), RoofPointToVertex(TestLine(1)), RoofPointToVertex(TestIntercept(0)), RoofPointToVertex(TestIntercept(1)), NoData, True, True)
 
                         ' An x of -99999 is what this code treats as no crossing, and
                         ' BreakPoint and TempRightPoint use the same marker.
-                        If LineCrossingPoint.x <> -99999 Then
+                        If LineCrossingPoint.x <> NoData Then
                             'determine if the new vertical line needs to be created or added onto the current one
-                            If TempRightPoint.x <> -99999 Then
+                            If TempRightPoint.x <> NoData Then
                                 If LineIsHorizontal Then
                                     Ulength = CSng(Abs(LineCrossingPoint.y - TempRightPoint.y))
                                     ' On a gable, a pair of crossings whose lower point is
@@ -467,13 +467,13 @@ Partial Public Class DrawingGeometry
                                     ' counts as zero height and ends the current section.
                                     If WallSurface.IsGable AndAlso CSng(Min(LineCrossingPoint.y, TempRightPoint.y)) > SurfaceZ Then
                                         Ulength = 0.0
-                                        BreakPoint.x = -99999
+                                        BreakPoint.x = NoData
                                     End If
                                 Else
                                     Ulength = CSng(Abs(LineCrossingPoint.x - TempRightPoint.x))
                                     If WallSurface.IsGable AndAlso CSng(Min(LineCrossingPoint.x, TempRightPoint.x)) > SurfaceZ Then
                                         Ulength = 0.0
-                                        BreakPoint.x = -99999
+                                        BreakPoint.x = NoData
                                     End If
                                 End If
                                 If Ulength > 0.01 Then
@@ -484,7 +484,7 @@ Partial Public Class DrawingGeometry
                                         ' section. E.g. with a 6 ft minimum and 8 ft heights
                                         ' at 2.0, 2.5 and 3.0, BreakPoint is 2.0, a section
                                         ' 2.0-2.5 is made, then it is extended to 3.0.
-                                        If BreakPoint.x <> -99999 Then
+                                        If BreakPoint.x <> NoData Then
                                             'add the new "section" to the 
                                             Dim NewSection As Boolean = True
                                             If ReturnWallPositionsUBound > -1 Then
@@ -515,7 +515,7 @@ Partial Public Class DrawingGeometry
                                         ' A sample below the minimum height breaks the run,
                                         ' and the next qualifying sample starts from a new
                                         ' BreakPoint.
-                                        BreakPoint.x = -99999
+                                        BreakPoint.x = NoData
                                     End If
 
                                     WallHeightsFt(WallHeightUBound) = Ulength

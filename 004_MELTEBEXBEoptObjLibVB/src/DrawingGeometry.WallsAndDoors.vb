@@ -115,7 +115,6 @@ Partial Public Class DrawingGeometry
        End If
    End Sub
 
-   'No issue found in the following routine
    Private Sub RenderObject_AddWallSurfaceNonRect(ByRef Vertices() As Geom.Vertex, ByVal LevelNum As Short, ByVal ExteriorSpace As Integer, ByVal InteriorSpace As Integer, ByRef WallAzimuth As Surface.WallAz)
        'This routine takes a group of vertices defining a polygon, and adds the implied walls (vertex to vertex)
        Dim i As Integer

@@ -17,7 +17,7 @@ Partial Public Class DrawingGeometry
         Beyond(1) = New RoofPoint(2 * Beyond(0).X - RidgeEdge(1).X, 2 * Beyond(0).Y - RidgeEdge(1).Y, Beyond(0).Z)
         Dim Ext As Vertex = RenderObject_RoofGetVertexExtension(RoofPoly.Vertices, Beyond, CommonVertex)
         Ext.z = AngleEdge1(1).Z
-        IsHipEnd = Ext.x <> -99999.0# AndAlso MATH_PointBetween(Ext, RoofPointToVertex(AngleEdge1(1)), RoofPointToVertex(AngleEdge2(1)))
+        IsHipEnd = Ext.x <> NoData AndAlso MATH_PointBetween(Ext, RoofPointToVertex(AngleEdge1(1)), RoofPointToVertex(AngleEdge2(1)))
         Ext.z = CommonVertex.z
         Return Ext
     End Function
@@ -32,7 +32,7 @@ Partial Public Class DrawingGeometry
         RenderObject_RoofGetGableLogicRidgeTwoAngles(StartingRoofNum, RoofPoly, AnglesShouldBeOppositeRidge, NumEnds, Ridges, Angles, Commons)
         For n As Integer = 1 To NumEnds
             Dim NewLocation As Vertex = RenderObject_RoofRidgeEndExtension(RoofPoly, Ridges(n), Commons(n), Angles(1, n), Angles(2, n), IsHipEnd)
-            If NewLocation.x = -99999.0# Then
+            If NewLocation.x = NoData Then
                 RenderObject_RoofAddPointsToFixedQueue(RetFixedPointsQueue, Commons(n), Commons(n))
             ElseIf IsHipEnd Then
                 RenderObject_RoofAddPointToMoveQueue(RetMovePointsQueue, Commons(n), NewLocation)

@@ -72,13 +72,11 @@ Public Module MathRoutines
         'RETURNS:       True -- InString can be evaluated as a number
         '               False -- InString cannot be evaluated as a number
         '---------------------------------------------------------------------------
-        Dim MyString As String
         Dim MyNum As Double = Nothing
 
-        MyString = InString
         ' Double.TryParse follows the current culture, so separators such as a decimal comma
         ' depend on machine settings. Nothing or an empty string gives False.
-        If Double.TryParse(MyString, MyNum) Then Return True
+        If Double.TryParse(InString, MyNum) Then Return True
 
         Return False
 

@@ -43,10 +43,10 @@ Partial Public Class AboutDialog
     Private Sub Changelog_button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Changelog_button.Click
         Try
             UIEventLogger.LogUIEvent("sender: " & CommonMethods.ToBEoptString(sender))
-            Dim A1 As String = System.IO.Path.Combine(ApplicationInfo.StartupPath(), MELTEBEX.BEopt.BEoptCommon.Properties.Settings.Default.Changelog)
+            Dim changelogPath As String = System.IO.Path.Combine(ApplicationInfo.StartupPath(), MELTEBEX.BEopt.BEoptCommon.Properties.Settings.Default.Changelog)
             ' In a modal dialog this button also closes the dialog, because the designer gives
             ' it DialogResult.Cancel.
-            CommonMethods.OpenWithShell(A1)
+            CommonMethods.OpenWithShell(changelogPath)
         Catch ex As Exception
             Call ErrorDisplayForm.ShowError(ex)
         End Try

@@ -431,18 +431,18 @@ Partial Public Class BEopt_MainForm
     Private Function PrettyElapsedTime(ByVal elapsedTime As String) As String
         If String.IsNullOrEmpty(elapsedTime) Then Return String.Empty
 
-        Dim tmp As String = "Previous runtime: "
+        Dim prefix As String = "Previous runtime: "
 
         Dim tspn As TimeSpan = TimeSpan.Parse(elapsedTime)
 
         If tspn.Days > 0 Then
-            Return tmp & tspn.ToString("d'd 'h'h 'm'm 's's'")
+            Return prefix & tspn.ToString("d'd 'h'h 'm'm 's's'")
         ElseIf tspn.Hours > 0 Then
-            Return tmp & tspn.ToString("h'h 'm'm 's's'")
+            Return prefix & tspn.ToString("h'h 'm'm 's's'")
         ElseIf tspn.Minutes > 0 Then
-            Return tmp & tspn.ToString("m'm 's's'")
+            Return prefix & tspn.ToString("m'm 's's'")
         Else
-            Return tmp & tspn.ToString("s's'")
+            Return prefix & tspn.ToString("s's'")
         End If
     End Function
 

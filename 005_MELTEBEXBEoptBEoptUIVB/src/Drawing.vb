@@ -251,7 +251,7 @@ Public Class Drawing
         'Update floor sensitivity
         DwgGeo.UpdateFloorSensitivity()
 
-        'Draw 3D using Tiro renderer.
+        'Draw 3D using OpenGL renderer.
         DwgGeo.RenderObject_Create(True, True)
         'Make sure at least walls are retained in drawing.
         If DwgGeo.NumSurfaces = 0 Then
@@ -538,12 +538,11 @@ Public Class Drawing
                 End If
                 _pen.Color = myColor
                 _pen.Width = dashWidth
-                ' These are horizontal extents despite the names. They run from the left edge
-                ' of the first visible column to the left edge of the column after the last
-                ' visible one.
-                Dim y1 As Integer = CInt(DwgGeo.CellPos.LeftGS(VisibleCellMin.X) + DwgGeo.CellPos.LeftOffset(VisibleCellMin.X))
-                Dim y2 As Integer = CInt(DwgGeo.CellPos.LeftGS(VisibleCellMax.X + 1) + DwgGeo.CellPos.LeftOffset(VisibleCellMax.X + 1))
-                formGraphics.DrawLine(_pen, y1, y, y2, y)
+                ' The horizontal extents run from the left edge of the first visible column to
+                ' the left edge of the column after the last visible one.
+                Dim x1 As Integer = CInt(DwgGeo.CellPos.LeftGS(VisibleCellMin.X) + DwgGeo.CellPos.LeftOffset(VisibleCellMin.X))
+                Dim x2 As Integer = CInt(DwgGeo.CellPos.LeftGS(VisibleCellMax.X + 1) + DwgGeo.CellPos.LeftOffset(VisibleCellMax.X + 1))
+                formGraphics.DrawLine(_pen, x1, y, x2, y)
             End If
         Next
     End Sub
@@ -553,7 +552,7 @@ Public Class Drawing
         If Len(size) > 0 AndAlso Not size.Contains("(1 x 1)") Then
             Dim rectX As Single = X + 15
             Dim rectY As Single = Y + 15
-            Dim textCentralize As SizeF = formGraphics.MeasureString(size, m_font)
+            Dim labelSize As SizeF = formGraphics.MeasureString(size, m_font)
             Dim minOffFromEdge As Integer = 15
             Dim otherOffFromEdge As Integer = 35
             ' The label is kept inside the parent's viewport. Left and Top go negative as the
@@ -566,13 +565,13 @@ Public Class Drawing
             If rectY + Me.Top < minOffFromEdge Then
                 rectY = -Me.Top + minOffFromEdge
             End If
-            If rectX + textCentralize.Width + Me.Left + otherOffFromEdge > Me.Parent.Width Then
-                rectX = Me.Parent.Width - textCentralize.Width - Me.Left - otherOffFromEdge
+            If rectX + labelSize.Width + Me.Left + otherOffFromEdge > Me.Parent.Width Then
+                rectX = Me.Parent.Width - labelSize.Width - Me.Left - otherOffFromEdge
             End If
-            If rectY + textCentralize.Height + Me.Top + otherOffFromEdge > Me.Parent.Height Then
-                rectY = Me.Parent.Height - textCentralize.Height - Me.Top - otherOffFromEdge
+            If rectY + labelSize.Height + Me.Top + otherOffFromEdge > Me.Parent.Height Then
+                rectY = Me.Parent.Height - labelSize.Height - Me.Top - otherOffFromEdge
             End If
-            formGraphics.FillRectangle(Brushes.White, rectX, rectY, textCentralize.Width, textCentralize.Height)
+            formGraphics.FillRectangle(Brushes.White, rectX, rectY, labelSize.Width, labelSize.Height)
             formGraphics.DrawString(size, m_font, Brushes.Black, rectX, rectY)
         End If
         lastToolTipText = size
@@ -971,7 +970,7 @@ Public Class Drawing
             'Draw space
             DrawSpaces(DwgGeo.GridSpaceNumNew)
 
-            'Draw 3D using Tiro renderer.
+            'Draw 3D using OpenGL renderer.
             DwgGeo.RenderObject_Create(True, True)
             'Make sure at least walls are retained in drawing.
             If DwgGeo.NumSurfaces = 0 Then

@@ -75,15 +75,15 @@ Partial Public Class GeometryControl
     ''' <summary>
     ''' On leaving the age box, the entered age is validated and stored. For low-rise cases, any
     ''' retrofit existing-option age above the new age is capped to it, after the user confirms.
-    ''' Text that doesn't parse leaves veiw at 0, which passes the check below.
+    ''' Text that doesn't parse leaves homeAge at 0, which passes the check below.
     ''' </summary>
     Private Sub Txt_AgeOfHome_LostFocus(sender As Object, e As EventArgs) Handles txt_AgeOfHome.LostFocus
         Try
             UIEventLogger.LogUIEvent("sender: " & CommonMethods.ToBEoptString(sender))
             Dim dg As ObjLibVB.DrawingGeometry = Me.PlanViewFrame.PlanView.DwgGeo
-            Dim veiw As Single
-            Single.TryParse(Me.txt_AgeOfHome.Text, veiw)
-            If veiw >= 0 Then
+            Dim homeAge As Single
+            Single.TryParse(Me.txt_AgeOfHome.Text, homeAge)
+            If homeAge >= 0 Then
                 ' Only low-rise applications cap option ages; for other types the age is stored
                 ' unchanged.
                 If parentCase.ApplicationType = ObjLibCS.BEoptCase.ApplicationTypeEnum.LowRise Then
@@ -100,7 +100,7 @@ Partial Public Class GeometryControl
                                     ' whatever the home age. For example, with an age of 20, an
                                     ' option age of 30 becomes 20, while 15 and the infinite value
                                     ' are left alone.
-                                    If (ropt.Value > veiw) AndAlso (ropt.Value <> ObjLibCS.EconomicProperty.InfiniteLifetimeValue) Then
+                                    If (ropt.Value > homeAge) AndAlso (ropt.Value <> ObjLibCS.EconomicProperty.InfiniteLifetimeValue) Then
                                         Changed = True
                                     End If
                                 Next
@@ -111,7 +111,7 @@ Partial Public Class GeometryControl
                         ' On Cancel the box reverts to the stored age and the method returns
                         ' before RetrofitAgeOfHome is set, so neither the geometry nor any option
                         ' age changes.
-                        If MessageBox.Show("Age of home set to " & veiw & " years but existing home options found with ages larger than that; their ages will be reduced to " & veiw & ".", "Option Ages", MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.Cancel Then
+                        If MessageBox.Show("Age of home set to " & homeAge & " years but existing home options found with ages larger than that; their ages will be reduced to " & homeAge & ".", "Option Ages", MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation, MessageBoxDefaultButton.Button1) = Windows.Forms.DialogResult.Cancel Then
                             Me.txt_AgeOfHome.Text = dg.RetrofitAgeOfHome.ToString()
                             Me.txt_AgeOfHome.Focus()
                             Me.txt_AgeOfHome.SelectAll()
@@ -123,8 +123,8 @@ Partial Public Class GeometryControl
                             If d.DesignType = ObjLibCS.BEoptDesign.DesignTypeEnum.Retrofit Then
                                 For Each dopt As ObjLibCS.DesignOption In d.DesignOptions
                                     For Each ropt As ObjLibCS.DesignOptionAge In dopt.RetrofitExistingAges
-                                        If (ropt.Value > veiw) AndAlso (ropt.Value <> ObjLibCS.EconomicProperty.InfiniteLifetimeValue) Then
-                                            ropt.Value = veiw
+                                        If (ropt.Value > homeAge) AndAlso (ropt.Value <> ObjLibCS.EconomicProperty.InfiniteLifetimeValue) Then
+                                            ropt.Value = homeAge
                                         End If
                                     Next
                                 Next
@@ -134,7 +134,7 @@ Partial Public Class GeometryControl
                 End If
                 ' The age is stored only after any capping has been confirmed, so it never
                 ' disagrees with the option ages it limits.
-                dg.RetrofitAgeOfHome = veiw
+                dg.RetrofitAgeOfHome = homeAge
             Else
                 ' A negative age is rejected, focus returns to the box for correction, and the
                 ' geometry keeps its previous age.

@@ -247,10 +247,10 @@ Public Class RunDlgRow
             UIEventLogger.LogUIEvent("sender: " + CommonMethods.ToBEoptString(sender))
 
             ' This is captured before ConfigStopAtCtrl clears the items.
-            Dim selyconst As Object = _stopAtCmbBox.SelectedItem
+            Dim previousStopAt As Object = _stopAtCmbBox.SelectedItem
             ConfigStopAtCtrl(_optimizeXCmbBox.Text)
-            If (selyconst IsNot Nothing) AndAlso (_stopAtCmbBox.Items.Contains(selyconst)) Then
-                _stopAtCmbBox.SelectedItem = selyconst
+            If (previousStopAt IsNot Nothing) AndAlso (_stopAtCmbBox.Items.Contains(previousStopAt)) Then
+                _stopAtCmbBox.SelectedItem = previousStopAt
             Else
                 ' If no item starts with the default string, FindString returns -1 and the
                 ' selection is cleared.

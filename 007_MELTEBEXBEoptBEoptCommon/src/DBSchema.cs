@@ -34,7 +34,6 @@ namespace MELTEBEX.BEopt.BEoptCommon
             int i, uk, fk, ck;
             string createTable = string.Empty;
             string tableConstraints = string.Empty;
-            IDictionary<string, string> triggers = new Dictionary<string, string>();
             IDictionary<string, string> tableConstraintDefns = new Dictionary<string, string>();
             IDictionary<string, string> columnDefinitions = new Dictionary<string, string>();
 
@@ -177,7 +176,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
                     // The offset 8 is the length of ",UNIQUE(".
                     tableConstraints = createTable.Substring(uk + 8);
                     tableConstraints = tableConstraints.Substring(0, tableConstraints.LastIndexOf(")"));
-                    tableConstraintDefns["UNIQUE"] = tableConstraintDefns.ContainsKey("UNIQUE") ? tableConstraintDefns["UNIQUE"] + "," + tableConstraints : tableConstraints;
+                    AddTableConstraint(tableConstraintDefns, "UNIQUE", tableConstraints);
                     createTable = createTable.Substring(0, uk);
                     i = createTable.ToUpper().LastIndexOf(",PRIMARY KEY(");
                     uk = createTable.ToUpper().LastIndexOf(",UNIQUE(");
@@ -188,7 +187,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 {
                     tableConstraints = createTable.Substring(fk + 13);
                     tableConstraints = tableConstraints.Substring(0, tableConstraints.LastIndexOf(")"));
-                    tableConstraintDefns["FOREIGN KEY"] = tableConstraintDefns.ContainsKey("FOREIGN KEY") ? tableConstraintDefns["FOREIGN KEY"] + "," + tableConstraints : tableConstraints;
+                    AddTableConstraint(tableConstraintDefns, "FOREIGN KEY", tableConstraints);
                     createTable = createTable.Substring(0, fk);
                     i = createTable.ToUpper().LastIndexOf(",PRIMARY KEY(");
                     uk = createTable.ToUpper().LastIndexOf(",UNIQUE(");
@@ -200,7 +199,7 @@ namespace MELTEBEX.BEopt.BEoptCommon
                     // The offset 7 is the length of ",CHECK(".
                     tableConstraints = createTable.Substring(ck + 7);
                     tableConstraints = tableConstraints.Substring(0, tableConstraints.LastIndexOf(")"));
-                    tableConstraintDefns["CHECK"] = tableConstraintDefns.ContainsKey("CHECK") ? tableConstraintDefns["CHECK"] + "," + tableConstraints : tableConstraints;
+                    AddTableConstraint(tableConstraintDefns, "CHECK", tableConstraints);
                     createTable = createTable.Substring(0, ck);
                     i = createTable.ToUpper().LastIndexOf(",PRIMARY KEY(");
                     uk = createTable.ToUpper().LastIndexOf(",UNIQUE(");
@@ -373,6 +372,11 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 }
             }
             return stmt;
+        }
+
+        private static void AddTableConstraint(IDictionary<string, string> tableConstraintDefns, string kind, string columns)
+        {
+            tableConstraintDefns[kind] = tableConstraintDefns.ContainsKey(kind) ? tableConstraintDefns[kind] + "," + columns : columns;
         }
 
         private static IList<string> SplitColumnDefinitions(string text)

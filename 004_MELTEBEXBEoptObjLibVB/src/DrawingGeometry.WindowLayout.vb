@@ -75,8 +75,8 @@ Partial Public Class DrawingGeometry
 
         HighestZcoord = GetSurfaceHighestZcoord(Surfaces(SurfaceNum).Vertices)
         ' Keeps the window top at least WindowGapY below the wall's highest point.
-        If (WindowZcenter + WallLevelBottomZcoord > (HighestZcoord - WindowGapY)) Then
-            WindowZcenter = HighestZcoord - WallLevelBottomZcoord - WindowGapY
+        If (WindowZcenter + LowestZcoord > (HighestZcoord - WindowGapY)) Then
+            WindowZcenter = HighestZcoord - LowestZcoord - WindowGapY
         End If
 
         'Get the minimum wall length for windows
@@ -644,6 +644,8 @@ WindowZcoordDone:
             ' Seeds the previous exterior space with the starting cell so the first step has
             ' something to compare against.
             RenderObject_GetExteriorSpace(CurrentGridCellNumInt, LevelNum, CurrentXgridCellNum, CurrentYgridCellNum, WalkDirection, BelowExteriorNeedsOffset, IsNextToCathedral)
+            BelowExteriorNeedsOffsetPrevious = BelowExteriorNeedsOffset
+            IsNextToCathedralPrevious = IsNextToCathedral
 
             MaxY = Math.Max(y1, y2)
             ' The ends are expected to differ by whole units. The last run is only emitted when
@@ -678,6 +680,8 @@ WindowZcoordDone:
             If GetMultiSpaceBelow(LevelNum, CurrentXgridCellNum, CurrentYgridCellNum) <> InteriorSpaceNum Then CurrentYgridCellNum = CurrentYgridCellNum - 1
 
             RenderObject_GetExteriorSpace(CurrentGridCellNumInt, LevelNum, CurrentXgridCellNum, CurrentYgridCellNum, WalkDirection, BelowExteriorNeedsOffset, IsNextToCathedral)
+            BelowExteriorNeedsOffsetPrevious = BelowExteriorNeedsOffset
+            IsNextToCathedralPrevious = IsNextToCathedral
 
             'Add the wall segments
             MaxX = Math.Max(x1, x2)

@@ -466,8 +466,8 @@ Partial Public Class DrawingGeometry
                     Next intVertexa
                     ReDim Preserve FloorVertices(0 To UBound(FloorVertices) - 1)
                 Next intVertex2
-                ' Resumes just past the kept copy, since all later vertices have shifted down.
-                intVertex = intFoundVertex + 1
+                ' Next then resumes just past the kept copy, since all later vertices have shifted down.
+                intVertex = intFoundVertex
             End If
         Next intVertex
 

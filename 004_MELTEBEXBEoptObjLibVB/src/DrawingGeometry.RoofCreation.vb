@@ -34,6 +34,7 @@ Private Sub RenderObject_UpdateMFOtherSurfaces()
                     spaces(Surfaces(i).SpaceInterior).SpaceType = Space.SpaceTypeEnum.Slab)) OrElse
                 spaces(Surfaces(i).SpaceInterior).IsMFSpace AndAlso spaces(Surfaces(i).SpaceExterior).IsMFSpace Then
                 RemoveSurface(i)
+                Continue For
             End If
             ' Same rule for horizontal surfaces, using the spaces above and below with ground
             ' or outside.
@@ -112,7 +113,7 @@ Private Sub RenderObject_CeilingAddRoofSpaceNum(ByRef DrawnCellsBounds As DrawnC
                     AboveSpace = GridSpaceNumStored(k + 1, i, j)
                     If CType(spaces(AboveSpace).SpaceType, Space.SpaceTypeEnum) = Space.SpaceTypeEnum.Undefined Then
                         'Assign the above cell to be a roof space
-                        GridSpaceNumStored(k + 1, i, j) = CType(spaces(21).SpaceType, UShort)
+                        GridSpaceNumStored(k + 1, i, j) = 21
                     End If
                 End If
             Next

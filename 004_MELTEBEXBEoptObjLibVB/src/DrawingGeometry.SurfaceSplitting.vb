@@ -16,6 +16,7 @@ Partial Public Class DrawingGeometry
             'Remove top inset deck roof
             If Surfaces(SurfaceNum).SurfaceType = Surface.SurfaceTypeEnum.Roof AndAlso spaces(Surfaces(SurfaceNum).SpaceBelow).IsFloorOnly Then
                 RemoveSurface(SurfaceNum)
+                Continue For
             End If
             'Remove side wall of inset deck
             If Surfaces(SurfaceNum).SurfaceType = Surface.SurfaceTypeEnum.Wall AndAlso Surfaces(SurfaceNum).IsGable AndAlso spaces(Surfaces(SurfaceNum).SpaceInterior).IsFloorOnly Then
@@ -151,7 +152,7 @@ Partial Public Class DrawingGeometry
                     ' Removing the original shifts later surfaces down one slot, so the next pass
                     ' restarts just before this index and cannot skip the surface that moved into
                     ' it.
-                    UpdatedIndexNum = SurfaceNum - 1
+                    UpdatedIndexNum = Max(0, SurfaceNum - 1)
                     RemoveSurface(SurfaceNum)
                     ToggleObjectDraw = True
                     ' Surfaces changed, so this pass stops here. The Do loop keeps rescanning

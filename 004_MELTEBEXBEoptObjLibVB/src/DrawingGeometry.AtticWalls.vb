@@ -402,9 +402,12 @@ Partial Public Class DrawingGeometry
             End If
         Next i
 
-        ' The result is written over the start of the existing array, so NumVertices, not the
-        ' array length, gives the count. If no vertex is at or below the height, NumVertices
-        ' becomes 0.
+        ' The result is written over the start of the existing array (grown first when it is too
+        ' short), so NumVertices, not the array length, gives the count. If no vertex is at or
+        ' below the height, NumVertices becomes 0.
+        If TempPoints.Length > WallSurface.Vertices.Length Then
+            ReDim Preserve WallSurface.Vertices(TempPoints.Length - 1)
+        End If
         Array.Copy(TempPoints, WallSurface.Vertices, TempPoints.Length)
         WallSurface.NumVertices = VertexNum + 1
     End Sub

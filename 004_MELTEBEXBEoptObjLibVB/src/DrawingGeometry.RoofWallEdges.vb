@@ -109,6 +109,13 @@ Partial Public Class DrawingGeometry
                         TempRoofWallEdges(UBound(TempRoofWallEdges)).Vertex(1) = DrawingRendering.VertexToRoofPoint(SplitPoint)
                     End If
                     Exit For
+                ElseIf MathRoutines.MATH_PointBetweenInclusive(DrawingRendering.RoofPointToVertex(TempRoofWallEdges(j).Vertex(0)), DrawingRendering.RoofPointToVertex(WallEdges(i).Vertex(0)), DrawingRendering.RoofPointToVertex(WallEdges(i).Vertex(1))) And MathRoutines.MATH_PointBetweenInclusive(DrawingRendering.RoofPointToVertex(TempRoofWallEdges(j).Vertex(1)), DrawingRendering.RoofPointToVertex(WallEdges(i).Vertex(0)), DrawingRendering.RoofPointToVertex(WallEdges(i).Vertex(1))) Then
+                    'The wall edge covers the whole roof edge piece.
+                    For k = j To UBound(TempRoofWallEdges) - 1
+                        TempRoofWallEdges(k) = TempRoofWallEdges(k + 1)
+                    Next
+                    ReDim Preserve TempRoofWallEdges(UBound(TempRoofWallEdges) - 1)
+                    Exit For
                 End If
             Next j
         Next i
@@ -399,7 +406,6 @@ Partial Public Class DrawingGeometry
                                 ' and 270 both give 90.
                                 If Surfaces(i).SurfaceAzimuth Mod 180 = Surfaces(WallNum).SurfaceAzimuth Mod 180 Then
 
-                                    WallEdgeUsed(i) = True
                                     With Surfaces(i)
 
                                         If MathRoutines.MATH_PointsEqual(.Vertices(0), newVertex1, False) Then
@@ -417,6 +423,7 @@ Partial Public Class DrawingGeometry
                                         End If
 
                                         If WallFound Then
+                                            WallEdgeUsed(i) = True
                                             LenOfAdjWall = CSng(LenOfAdjWall + MathRoutines.MATH_GetLengthOfLine(.Vertices(0).x, .Vertices(0).y, .Vertices(1).x, .Vertices(1).y))
                                         End If
 
@@ -580,8 +587,9 @@ Partial Public Class DrawingGeometry
                 If RoofPoly.Vertices(VertexNum1).x = RoofPoly.Vertices(VertexNum2).x And RoofPoly.Vertices(VertexNum1).x = AdjacentWallEdges(i).Vertex(0).X And RoofPoly.Vertices(VertexNum1).x = AdjacentWallEdges(i).Vertex(1).X Then
                     'wall is already in adjacent edge array. Just change the Y values
                     'so that they encompass both.
-                    AdjacentWallEdges(i).Vertex(0).Y = CSng(Min(Min(Min(AdjacentWallEdges(i).Vertex(0).Y, AdjacentWallEdges(i).Vertex(1).Y), RoofPoly.Vertices(VertexNum1).y), RoofPoly.Vertices(VertexNum2).y))
+                    Dim MergedMinY As Single = CSng(Min(Min(Min(AdjacentWallEdges(i).Vertex(0).Y, AdjacentWallEdges(i).Vertex(1).Y), RoofPoly.Vertices(VertexNum1).y), RoofPoly.Vertices(VertexNum2).y))
                     AdjacentWallEdges(i).Vertex(1).Y = CSng(Max(Max(Max(AdjacentWallEdges(i).Vertex(0).Y, AdjacentWallEdges(i).Vertex(1).Y), RoofPoly.Vertices(VertexNum1).y), RoofPoly.Vertices(VertexNum2).y))
+                    AdjacentWallEdges(i).Vertex(0).Y = MergedMinY
                     Exit Sub
                 End If
 
@@ -591,8 +599,9 @@ Partial Public Class DrawingGeometry
                 If RoofPoly.Vertices(VertexNum1).y = RoofPoly.Vertices(VertexNum2).y And RoofPoly.Vertices(VertexNum1).y = AdjacentWallEdges(i).Vertex(0).Y And RoofPoly.Vertices(VertexNum1).y = AdjacentWallEdges(i).Vertex(1).Y Then
                     'wall is already in adjacent edge array.  Just change the X values
                     'so that they encompass both.
-                    AdjacentWallEdges(i).Vertex(0).X = CSng(Min(Min(Min(AdjacentWallEdges(i).Vertex(0).X, AdjacentWallEdges(i).Vertex(1).X), RoofPoly.Vertices(VertexNum1).x), RoofPoly.Vertices(VertexNum2).x))
+                    Dim MergedMinX As Single = CSng(Min(Min(Min(AdjacentWallEdges(i).Vertex(0).X, AdjacentWallEdges(i).Vertex(1).X), RoofPoly.Vertices(VertexNum1).x), RoofPoly.Vertices(VertexNum2).x))
                     AdjacentWallEdges(i).Vertex(1).X = CSng(Max(Max(Max(AdjacentWallEdges(i).Vertex(0).X, AdjacentWallEdges(i).Vertex(1).X), RoofPoly.Vertices(VertexNum1).x), RoofPoly.Vertices(VertexNum2).x))
+                    AdjacentWallEdges(i).Vertex(0).X = MergedMinX
                     Exit Sub
                 End If
 

@@ -431,6 +431,7 @@ Partial Public Class DrawingGeometry
                         AddSurfacesQueue(k) = AddSurfacesQueue(k + 1)
                     Next
                     ReDim Preserve AddSurfacesQueue(UBound(AddSurfacesQueue) - 1)
+                    j = j - 1
                 End If
             Next
         Next

@@ -31,6 +31,7 @@ Partial Public Class DrawingGeometry
         CityLocationFromFile = String.Empty
         Timestep = 0
         objReader = New System.IO.StreamReader(PathAndFileName)
+        Try
         ' Defaults are set before reading so that keys missing from the file keep them, while
         ' keys in the file overwrite them.
         dwgGeo.InitializeVars()
@@ -117,7 +118,9 @@ Partial Public Class DrawingGeometry
             End If
         Loop
 
-        objReader.Close()
+        Finally
+            objReader.Close()
+        End Try
 
         ' Runs only after every level is loaded, since it works on the complete drawing.
         dwgGeo.SetDrawingArraysAndRecenter()

@@ -66,7 +66,7 @@ Partial Public Class DrawingGeometry
 90:                 WallEndPoints(0) = SurfaceLine1(0)
 100:                WallEndPoints(1) = SurfaceLine2(0)
 110:                LargerEndNum = Math.Max(WallEndPoints(0), WallEndPoints(1))
-120:                If Math.Min(WallEndPoints(0), WallEndPoints(1)) = 0 Then
+120:                If Math.Min(WallEndPoints(0), WallEndPoints(1)) = 0 AndAlso LargerEndNum = Me.Surfaces(Surfaces(x)).NumVertices - 1 Then
 130:                    WhereToInsertPoint = LargerEndNum + 1
 140:                Else
 150:                    WhereToInsertPoint = LargerEndNum
@@ -491,7 +491,7 @@ NextSurfaceInY:
 
 230:                    If y < x Then x -= 1
 
-240:                    RemoveSurface(y)
+240:                    RemoveSurface(CInt(y))
 250:                    y -= 1
 
 260:                End If

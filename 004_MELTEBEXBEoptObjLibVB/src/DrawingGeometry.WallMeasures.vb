@@ -313,6 +313,9 @@ Partial Public Class DrawingGeometry
             End If
             BreakHeight = WallHeightsFt(x)
         Next x
+        If LocalWallWidth < MinWindowWidth Then
+            WallArea -= WindowWidth
+        End If
 
         'Account for doors
         If SubtractDoorWidth AndAlso WallSurface.WallHasDoor Then

@@ -12,7 +12,7 @@ Partial Public Class DrawingGeometry
     ''' Sums wall length, in 0.5 ft steps, where both neighbouring height samples reach
     ''' MinWallHeightFt. With MinWindowWidth &gt; 0, any run shorter than it is taken back out. For
     ''' example, heights 8,8,8,2,8,8 with a minimum of 7 give a 1.0 ft run; with MinWindowWidth 2
-    ''' that run is removed, and the later 0.5 ft run counts, for a result of 0.5.
+    ''' that run is removed, and the later 0.5 ft run is also short and removed, for a result of 0.
     ''' </summary>
     Private Function GetWallWidthForWindows(ByRef WallSurface As Surface, ByRef MinWallHeightFt As Double, ByRef SubtractDoorWidth As Boolean, ByRef FrontDoorGapX As Single, ByRef MinWindowWidth As Single) As Single
         Dim heights() As Single
@@ -38,6 +38,9 @@ Partial Public Class DrawingGeometry
             End If
             prevHeight = heights(j)
         Next
+        If MinWindowWidth > 0 AndAlso runWidth < MinWindowWidth Then
+            width -= runWidth
+        End If
 
         If SubtractDoorWidth AndAlso WallSurface.WallHasDoor Then
             ' Door entries are read from index 1 up.

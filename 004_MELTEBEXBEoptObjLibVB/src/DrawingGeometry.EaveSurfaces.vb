@@ -410,7 +410,13 @@ Partial Public Class DrawingGeometry
             Surfaces(NumSurfaces).SurfaceType = Surface.SurfaceTypeEnum.Soffit
             With Surfaces(NumSurfaces)
                 For VertCtr = 1 To Surfaces(NumSurfaces - 1).NumVertices
-                    Surfaces(NumSurfaces).Vertices(Surfaces(NumSurfaces - 1).NumVertices - VertCtr) = EaveVertices(VertCtr)
+                    If Not PointOfIntersectionExists Then
+                        Surfaces(NumSurfaces).Vertices(Surfaces(NumSurfaces - 1).NumVertices - VertCtr) = EaveVertices(VertCtr)
+                    ElseIf VertCtr = 1 Then
+                        Surfaces(NumSurfaces).Vertices(Surfaces(NumSurfaces - 1).NumVertices - VertCtr) = PointOnLine
+                    Else
+                        Surfaces(NumSurfaces).Vertices(Surfaces(NumSurfaces - 1).NumVertices - VertCtr) = EaveVertices(VertCtr + 1)
+                    End If
                     Surfaces(NumSurfaces).Vertices(Surfaces(NumSurfaces - 1).NumVertices - VertCtr).z = EaveVertices(1).z
                 Next
 

@@ -622,7 +622,11 @@ Partial Public Class DrawingGeometry
                    End If
            End Select
            'Eliminate decimals
-           If WindowAreasTotalRequired(facade) <= Math.Floor(WindowAreasTotalRequired(facade)) + 0.01 OrElse WindowAreasTotalRequired(facade) >= Math.Ceiling(WindowAreasTotalRequired(facade)) - 0.01 Then WindowAreasTotalRequired(facade) = Int(WindowAreasTotalRequired(facade))
+           If WindowAreasTotalRequired(facade) <= Math.Floor(WindowAreasTotalRequired(facade)) + 0.01 Then
+               WindowAreasTotalRequired(facade) = Int(WindowAreasTotalRequired(facade))
+           ElseIf WindowAreasTotalRequired(facade) >= Math.Ceiling(WindowAreasTotalRequired(facade)) - 0.01 Then
+               WindowAreasTotalRequired(facade) = CSng(Math.Ceiling(WindowAreasTotalRequired(facade)))
+           End If
        Next
 
        ' If the front target exceeds what the front walls offer, the door is dropped from front

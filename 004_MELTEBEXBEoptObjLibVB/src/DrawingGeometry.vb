@@ -344,7 +344,7 @@ Public Partial Class DrawingGeometry
             Return _NumOccupants
         End Get
         Set(ByVal value As Integer?)
-            If value <> _NumOccupants Then
+            If Not Nullable.Equals(value, _NumOccupants) Then
                 Me.IsDirty = True
             End If
             _NumOccupants = value
@@ -555,11 +555,13 @@ Public Partial Class DrawingGeometry
         Else
             dg.DwgRenderer = Nothing
         End If
-        ' Reads from the source renderer in both branches, so Me.DwgRenderer must be set even
-        ' when newRenderer is False.
-        dg.RenderingRotateAngleVertical = Me.DwgRenderer.RotateAngleVertical
-        dg.RenderingRotateAngleZ = Me.DwgRenderer.RotateAngleZ
-        dg.RenderingZoomFactor = Me.DwgRenderer.zoomFactor
+        ' Reads from the source renderer in both branches when it is set; otherwise the
+        ' cloned view fields are kept.
+        If Me.DwgRenderer IsNot Nothing Then
+            dg.RenderingRotateAngleVertical = Me.DwgRenderer.RotateAngleVertical
+            dg.RenderingRotateAngleZ = Me.DwgRenderer.RotateAngleZ
+            dg.RenderingZoomFactor = Me.DwgRenderer.zoomFactor
+        End If
 
         'Make a deep copy
         'spaces
@@ -752,7 +754,7 @@ Public Partial Class DrawingGeometry
             End If
 
             'Set the values inside
-            For ix As Integer = 1 To UBound(ShapeString)
+            For ix As Integer = 1 To UBound(ShapeString) + 1
 
                 'This procedure replaces the character string with the appropriate space num for each cell
                 SetLevelFromString(iZ, ix, ShapeString(ix - 1), Me.NumSpaces, Me.spaces,

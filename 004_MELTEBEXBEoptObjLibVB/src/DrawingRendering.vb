@@ -56,12 +56,11 @@ Public Class DrawingRendering
     Private ShiftZ As Single
 
     ''' <summary>
-    ''' These flags are Shared, so they change every DrawingRendering at once, but only this
-    ''' instance rebuilds its lists.
+    ''' These flags belong to each DrawingRendering, and each instance rebuilds its own lists.
     ''' </summary>
-    Private Shared _showNorthArrow As Boolean
-    Private Shared _hideNeighbors As Boolean
-    Private Shared _showGroundPlane As Boolean
+    Private _showNorthArrow As Boolean
+    Private _hideNeighbors As Boolean
+    Private _showGroundPlane As Boolean
     Private _showRoof As Boolean
     Private _showSurfaceSplit As Boolean
 
@@ -1427,6 +1426,7 @@ Public Class DrawingRendering
         RotateAngleZ = 45
         RotateAngleVertical = 45
         zoomFactor = 1
+        CreateRenderingListForNorthLine()
         REN_Render()
 
     End Sub

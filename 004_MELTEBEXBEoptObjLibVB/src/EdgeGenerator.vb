@@ -253,8 +253,8 @@ Friend Class EdgeGenerator
 
 
         For vertexIndexNext As Integer = 0 To currPoly.NumVertices - 1
-            vertexIndexMid = ((vertexIndexNext + 1) Mod (currPoly.NumVertices - 1))
-            vertexIndexFar = ((vertexIndexNext + 2) Mod (currPoly.NumVertices - 1))
+            vertexIndexMid = ((vertexIndexNext + 1) Mod currPoly.NumVertices)
+            vertexIndexFar = ((vertexIndexNext + 2) Mod currPoly.NumVertices)
 
             Dim crossProduct As Double
             crossProduct = (currPoly.Vertices(vertexIndexMid).X - currPoly.Vertices(vertexIndexNext).X) * _

@@ -22,9 +22,9 @@ Public Class Space
 #Region "Methods"
 
     ''' <summary>
-    ''' MemberwiseClone shares array fields, and only EnabledOnLevel is re-created below. The copy
-    ''' and the original therefore share one IsDefaultSpace array, and a change through either shows
-    ''' in both.
+    ''' MemberwiseClone shares array fields, so EnabledOnLevel and IsDefaultSpace are re-created
+    ''' below. The copy and the original therefore share neither array, and a change through one
+    ''' does not show in the other.
     ''' </summary>
     Public Function DeepCopy(ByVal IsTempObject As Boolean) As Space
         Dim copy As Space = Me.MemberwiseClone()
@@ -38,6 +38,7 @@ Public Class Space
             ' An empty EnabledOnLevel comes back as a one-entry array holding False.
             copy.EnabledOnLevel = New Boolean(0) {}
         End If
+        copy.IsDefaultSpace = CType(IsDefaultSpace.Clone(), Boolean())
         
         Return copy
     End Function
@@ -341,7 +342,7 @@ SkipSubroutine:
             If PolyPoints(i).x < minX Then minX = PolyPoints(i).x
             If PolyPoints(i).x > maxX Then maxX = PolyPoints(i).x
         Next i
-        For j As Short = 1 To UBound(PolyPointsHoles) - 1
+        For j As Short = 1 To UBound(PolyPointsHoles)
             For i = 0 To UBound(PolyPointsHoles(j).Vertices)
                 If PolyPointsHoles(j).Vertices(i).x < minX OrElse PolyPointsHoles(j).Vertices(i).x > maxX Then
                     WindowOffWall = True

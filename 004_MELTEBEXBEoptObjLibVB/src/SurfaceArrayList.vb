@@ -18,6 +18,7 @@ Public Class SurfaceArrayList
     End Function
     Public Sub Resize(ByVal newSize As Integer, ByVal preserve As Boolean)
         If Not preserve Then
+            Me.Clear()
             For j = 1 To newSize
                 Dim tempSurface As New Surface
                 Me.Add(tempSurface)

@@ -173,7 +173,7 @@ Friend Class clsBEopt_DrawingTesselation
             If PolyPoints(CounterLocal).x > max_x Then max_x = PolyPoints(CounterLocal).x
         Next
 
-        For CounterLocal2 = 1 To UBound(PolyPointsHoles) - 1
+        For CounterLocal2 = 1 To UBound(PolyPointsHoles)
             For CounterLocal = 0 To UBound(PolyPointsHoles(CounterLocal2).Vertices)
                 If PolyPointsHoles(CounterLocal2).Vertices(CounterLocal).x < min_x OrElse PolyPointsHoles(CounterLocal2).Vertices(CounterLocal).x > max_x Then
                     WindowOffWall = True

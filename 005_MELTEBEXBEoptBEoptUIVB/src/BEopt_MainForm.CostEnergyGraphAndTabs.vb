@@ -325,8 +325,9 @@ Partial Public Class BEopt_MainForm
             ' 0 once it is used. Because 0 means nothing is pending, the first tab can never be a
             ' pending target.
             If _caseTabNumToSelect > 0 Then
-                tbCases.SelectTab(_caseTabNumToSelect)
+                Dim tabNumToSelect As Integer = _caseTabNumToSelect
                 _caseTabNumToSelect = 0
+                tbCases.SelectTab(tabNumToSelect)
             End If
 
             ' The OpenGL context of the incoming tab's geometry view is made current on the UI

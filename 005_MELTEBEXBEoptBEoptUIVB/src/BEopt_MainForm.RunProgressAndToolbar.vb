@@ -449,7 +449,7 @@ Partial Public Class BEopt_MainForm
 
             'Update reference building lookup data
             If SelectedCase.RefBldgChanged Then
-                RunMgr.StartPostProcessingReference(SelectedCase, _selectedTab.Parent.TabIndex)
+                RunMgr.StartPostProcessingReference(SelectedCase, tbCases.SelectedIndex)
                 SelectedCase.RefBldgChanged = False
 
             End If

@@ -181,7 +181,7 @@ Partial Public Class BEopt_MainForm
                 Dim CaseList As New List(Of BEoptCase)
                 Dim TabNumListToRun As New List(Of Integer)
 
-                Dim runDlg As New RunDialog(Me, Me.Font)
+                Using runDlg As New RunDialog(Me, Me.Font)
                 ' An invalid weather-file folder opens the settings dialog and abandons this
                 ' click. The user must press Run again.
                 If Not RunMgr.PromptUserIfEPWdirIsntValid(Properties.Settings.Default.EPWdir, True) Then
@@ -360,7 +360,7 @@ Partial Public Class BEopt_MainForm
                             dcControls.Add(rad1)
                             Dim rad2 As New RadioButton With {.Text = "New filename", .AutoSize = True}
                             dcControls.Add(rad2)
-                            Dim dcForm As New DynamicControlsForm("Auto-Save", "Auto-save is enabled in the BEopt settings. Save project to:", dcControls, Me.Font, False, "OK", 400, False)
+                            Using dcForm As New DynamicControlsForm("Auto-Save", "Auto-save is enabled in the BEopt settings. Save project to:", dcControls, Me.Font, False, "OK", 400, False)
                             Dim dlgResult As DialogResult = dcForm.ShowDialog(Me)
                             ' Any result other than Cancel counts as accepting.
                             If dlgResult <> DialogResult.Cancel Then
@@ -377,11 +377,13 @@ Partial Public Class BEopt_MainForm
                                     End If
                                 End If
                             End If
+                            End Using
                         End If
                     End If
                     ' Reached even if no row was checked; the lists may then be empty.
                     RunMgr.StartCaseRuns(CaseList, TabNumListToRun, resetTimer)
                 End If
+                End Using
             End If
 
         Catch ex As Exception

@@ -16,6 +16,8 @@ Imports NLog
 Partial Public Class BEopt_MainForm
     Inherits System.Windows.Forms.Form
 
+    Private _unzipError As Exception
+
 #Region "Adding Tabs"
 
 #End Region
@@ -175,6 +177,7 @@ Partial Public Class BEopt_MainForm
     Private Sub UnzipFiles(ByVal OpenFile As String)
         Me.Enabled = False
         _unzipFinished = False
+        _unzipError = Nothing
         Dim bw As New System.ComponentModel.BackgroundWorker()
         AddHandler bw.DoWork, New System.ComponentModel.DoWorkEventHandler(AddressOf BgWorker_UnzipFiles)
         AddHandler bw.RunWorkerCompleted, New System.ComponentModel.RunWorkerCompletedEventHandler(AddressOf BgWorker_RunWorkerCompleted)
@@ -196,7 +199,9 @@ Partial Public Class BEopt_MainForm
 
         Dim aTempDir As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName)
         MkDirIfNotExists(aTempDir, 5, 1000, _logger)
-        IO.Compression.ZipFileExtensions.ExtractToDirectory(IO.Compression.ZipFile.OpenRead(e.Argument.ToString()), aTempDir)
+        Using aZip = IO.Compression.ZipFile.OpenRead(e.Argument.ToString())
+            IO.Compression.ZipFileExtensions.ExtractToDirectory(aZip, aTempDir)
+        End Using
 
         ' One fresh GUID per open. It becomes DBManagement.TempDBName and names both extracted
         ' databases, so UnzipFiles has to finish before InitializeProject reads the project.
@@ -243,6 +248,7 @@ Partial Public Class BEopt_MainForm
     End Sub
 
     Private Sub BgWorker_RunWorkerCompleted(ByVal sender As Object, ByVal e As RunWorkerCompletedEventArgs)
+        _unzipError = e.Error
         _unzipFinished = True
         Cursor.Current = Cursors.WaitCursor
     End Sub
@@ -529,6 +535,16 @@ Partial Public Class BEopt_MainForm
         Cursor.Current = Cursors.WaitCursor
         Me.Refresh()
         UnzipFiles(FileNameToOpen)
+        If _unzipError IsNot Nothing Then
+            MessageBox.Show(Me, "The project file could not be extracted: " & _unzipError.Message, "Error Opening Project", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            SetControlStatesForProjectOpenAndClose(True)
+            UpdateTitlebar()
+            sbr_progress.Enabled = True
+            tspb_progress.Visible = False
+            sbr_progress.Visible = False
+            Cursor.Current = Cursors.Default
+            Exit Sub
+        End If
 
         Cursor.Current = Cursors.WaitCursor
         Const MainFormCountProgressBar = 3

@@ -98,6 +98,7 @@ Partial Public Class BEopt_MainForm
                     chkPurgeOutputChecked = True
                 End If
             End If
+            dialog.Dispose()
         Else
             ' A forced abort skips the dialog and always purges output.
             AbortConfirmed = True
@@ -365,6 +366,7 @@ Partial Public Class BEopt_MainForm
 
         Dim dlg As New SettingsDlg(Me.Font)
         dlg.ShowDialog(Me)
+        dlg.Dispose()
 
         ' Weather dropdowns are refreshed whatever the dialog result.
         UpdateAllWeatherDropdowns(Nothing, Nothing)

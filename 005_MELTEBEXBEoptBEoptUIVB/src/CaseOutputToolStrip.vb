@@ -136,13 +136,13 @@ Public Class CaseOutputToolStrip
                     Dim minXoptimalPoint As OutputPoint = _beoptCase.MinXOptimalPoint(_currentXaxisMetric)
                     ' If any of these points is missing, the method returns and leaves the combo
                     ' items unchanged.
-                    If minXoptimalPoint Is Nothing Then Return
+                    If minXoptimalPoint Is Nothing Then _suppressOutputPointsChangedEvent = False : Return
 
                     Dim maxXoptimalPoint As OutputPoint = _beoptCase.MaxXOptimalPoint(_currentXaxisMetric)
-                    If maxXoptimalPoint Is Nothing Then Return
+                    If maxXoptimalPoint Is Nothing Then _suppressOutputPointsChangedEvent = False : Return
 
                     Dim bestYoutputPoint As OutputPoint = _beoptCase.BestYOutputPoint(_currentYaxisMetric)
-                    If bestYoutputPoint Is Nothing Then Return
+                    If bestYoutputPoint Is Nothing Then _suppressOutputPointsChangedEvent = False : Return
 
                     ' The PV points may be Nothing. NaN marks them as absent, and the IsNaN checks
                     ' keep them out of the list.
@@ -306,8 +306,8 @@ Public Class CaseOutputToolStrip
                 ElseIf selectStringIndex <> -1 Then
                     tscbSelect.SelectedIndex = selectStringIndex
                 End If
-                _suppressOutputPointsChangedEvent = False
             End If
+            _suppressOutputPointsChangedEvent = False
         End If
     End Sub
 

@@ -330,7 +330,9 @@ Partial Public Class CaseTabPage
                                                               linktextnew))
                 ' The label is sized to its measured text so LayoutControls can centre it in the
                 ' panel.
-                CaseHasOutputLbl.Width = CInt(CreateGraphics().MeasureString(CaseHasOutputLbl.Text, CaseHasOutputLbl.Font).Width)
+                Using g As Graphics = CreateGraphics()
+                    CaseHasOutputLbl.Width = CInt(g.MeasureString(CaseHasOutputLbl.Text, CaseHasOutputLbl.Font).Width)
+                End Using
                 CaseHasOutputCtrl.Height = CaseHasOutputLbl.Height
                 CaseHasOutputCtrl.Visible = True
                 CaseHasOutputLbl.Visible = True
@@ -921,7 +923,8 @@ Partial Public Class CaseTabPage
         'This method lives in the CaseTabPage object, since it refers to
         'the ParentCase object and so that the new case tab object can use this function for localized layout.
         'In the next phase of code refactoring, most of the code in the main form can be moved to the Case Tab page.
-        Dim CaseHasOutputVisible As Integer = _ParentCase.HasOutput
+        ' A page that is not shown reads every child as hidden, so there the case's output decides.
+        Dim CaseHasOutputVisible As Integer = CaseHasOutputCtrl.Visible OrElse (Not Visible AndAlso _ParentCase.HasOutput)
 
         Dim topHeight As Integer
         If CaseHasOutputVisible Then

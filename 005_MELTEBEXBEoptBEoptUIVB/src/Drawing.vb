@@ -726,8 +726,9 @@ Public Class Drawing
         End If
         ' The buffer is shown and then disposed. The next DrawGrid or DrawSpaces recreates it
         ' through the HasBeenCreated check.
-        Dim g As Graphics = CreateGraphics()
-        DisplayBuffer.Render(g)
+        Using g As Graphics = CreateGraphics()
+            DisplayBuffer.Render(g)
+        End Using
         DisplayBuffer.Dispose()
     End Sub
     Private Sub DrawLine(ByVal x1 As Single, ByVal y1 As Single, ByVal x2 As Single, ByVal y2 As Single, ByRef formGraphics As Graphics, ByRef aPen As Pen)
@@ -1063,6 +1064,7 @@ Public Class Drawing
                 Next
             End With
         Next
+        roofPen.Dispose()
     End Sub
 
 #Region "Event handlers"

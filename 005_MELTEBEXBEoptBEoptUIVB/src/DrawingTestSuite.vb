@@ -95,6 +95,7 @@ Class DrawingTestSuite
         ' Short.
         Dim TestNum As Short 'test num from file may be less than the table number if a test table number is muted/removed
         Dim SuiteFailed() As Boolean
+        Dim FailedTests As String = ""
 
         CommonMethods.MkDirIfNotExists(TestGeometryDirectory, 5, 1000, Nothing)
         TestCount = GetNumTests()
@@ -111,11 +112,13 @@ Class DrawingTestSuite
             ' number.
             If SingleTestNum = -1 Or TestNum = SingleTestNum Then
                 SuiteFailed(TableCount) = Not ValidateDrawing(TestNum, True)
+                If SuiteFailed(TableCount) Then FailedTests = FailedTests & CurrentTestNumber & " "
                 ' Lets the UI repaint and process input between tests.
                 System.Windows.Forms.Application.DoEvents()
             End If
         Next
         _IsRunningTestSuite = False
+        If FailedTests <> "" Then MsgBox("Failed tests: " & FailedTests)
     End Sub
 
     Private Sub CreateTestOutputFile(ByRef VarText As String, ByRef OutputFileName As String)
@@ -192,13 +195,13 @@ Class DrawingTestSuite
             ReferenceFileText = Left(ReferenceFileText, Len(ReferenceFileText) - Len(Environment.NewLine))
         End If
         FileClose(FileNum)
-        ' On a mismatch the reference is overwritten with the new output, so an immediate rerun
-        ' compares against that output.
+        ' On a mismatch the reference is kept and the new output is written beside it with a
+        ' .failed suffix.
         If (xmlStr <> ReferenceFileText) Then
-            'If a test results do not match rename the test output
-            'file to show that the test failed and create a
-            'new test output file with the failed results
-            CreateTestOutputFile(xmlStr, OutputFileName)
+            'If a test results do not match keep the test output
+            'file and create a separate file with the failed
+            'results to show that the test failed
+            CreateTestOutputFile(xmlStr, OutputFileName & ".failed")
             Return False
         End If
         Return True

@@ -608,7 +608,7 @@ Partial Public Class GeometryControl
             Dim val As String
 
             'Get and set geometry
-            If roofPitchComboBox.Visible Then
+            If roofPitchComboBox.Visible AndAlso roofPitchComboBox.Text.Length > 0 Then
                 val = roofPitchComboBox.Text
                 Dim vals() As String = Split(val, ":")
                 ' A pitch such as "6:12" becomes 6 / 12 = 0.5, the ratio the story stores.

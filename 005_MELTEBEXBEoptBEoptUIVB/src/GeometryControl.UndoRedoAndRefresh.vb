@@ -350,6 +350,14 @@ Partial Public Class GeometryControl
 
     Private Sub LoadSettings()
 
+        RemoveHandler HideNeighborsToolStripMenuItem.CheckedChanged, AddressOf Me.HideNeighborsToolStripMenuItem_CheckedChanged
+        RemoveHandler ShowOutlineAboveToolStripMenuItem.CheckedChanged, AddressOf Me.ShowOutlineAboveToolStripMenuItem_CheckedChanged
+        RemoveHandler ShowOutlineBelowToolStripMenuItem.CheckedChanged, AddressOf Me.ShowOutlineBelowToolStripMenuItem_CheckedChanged
+        RemoveHandler ShowGroundPlaneToolStripMenuItem.CheckedChanged, AddressOf Me.ShowGroundPlaneToolStripMenuItem_CheckedChanged
+        RemoveHandler ShowNorthArrowToolStripMenuItem.CheckedChanged, AddressOf Me.ShowNorthArrowToolStripMenuItem_CheckedChanged
+        RemoveHandler ShowRoofToolStripMenuItem.CheckedChanged, AddressOf Me.ShowRoofToolStripMenuItem_CheckedChanged
+        RemoveHandler ShowSplitSurfacesToolStripMenuItem.CheckedChanged, AddressOf Me.ShowSplitSurfacesToolStripMenuItem_CheckedChanged
+
         ' Each menu item is set from its stored setting before its handler is attached below, so
         ' on the first call restoring the checks does not save the settings back.
         HideNeighborsToolStripMenuItem.Checked = BEoptCommon.Properties.Settings.Default.HideNeighbors

@@ -240,7 +240,7 @@ Public Class RunDialog
         'Adjust the height of the runListLayoutPanel
         Dim cumRowHeight As Integer = 0
         For i As Integer = 0 To runListLayoutPanel.RowCount - 1
-            cumRowHeight += runListLayoutPanel.RowStyles(runListLayoutPanel.RowCount - 1).Height
+            cumRowHeight += runListLayoutPanel.RowStyles(i).Height
         Next
         runListLayoutPanel.Height = cumRowHeight
 

@@ -356,7 +356,7 @@ Public Class SimulationTestSuite
         run_cases.Add(CurrentCase)
         run_frames.Add(0)
         ' The bldgdesc-only path returns with its files already written; no results are saved
-        ' here, and the next test starts directly. Otherwise the run is asynchronous, and
+        ' here, and the next test is queued on the form's thread. Otherwise the run is asynchronous, and
         ' HandleRunMgrStateChanged starts the next test once the run manager stops.
         If SelectedAddons(CreateBldgdescXMLonly) Then
             Dim runDirectory As String = RunMgr.StartCaseRuns(run_cases, run_frames, SelectedAddons(TestHourlyOutput), True)
@@ -370,7 +370,7 @@ Public Class SimulationTestSuite
                 CommonMethods.FileMove(f, f2, Nothing, 5, 1000, Nothing)
                 SevenZipManagement.CompressToFile(f2, SaveBldgdescXMLzipFile)
             Next
-            RunNextTest()
+            BEopt_MainForm.BeginInvoke(New RunNextTestDelegate(AddressOf RunNextTest))
         Else
             RunMgr.StartCaseRuns(run_cases, run_frames, SelectedAddons(TestHourlyOutput), False)
         End If
@@ -590,6 +590,7 @@ Public Class SimulationTestSuite
         Dim sr As StreamReader = New StreamReader(DefaultOptionsFile)
         Dim line As String = sr.ReadLine
         Dim currBuilding As BaseBuilding = Nothing
+        Try
         While line IsNot Nothing
             line = line.Trim
             ' A "Name=" line starts a new building. Lines before the first one are ignored, and
@@ -619,7 +620,9 @@ Public Class SimulationTestSuite
             End If
             line = sr.ReadLine
         End While
-        sr.Close()
+        Finally
+            sr.Close()
+        End Try
 
         ReDim BaseBuildingEnabled(0 To NumBaseBuildings)
         For i As Integer = 0 To NumBaseBuildings - 1

@@ -277,9 +277,9 @@ Partial Public Class SiteControl
             Dim openstudioExe As String = Settings.Default.OpenStudioExe
             Dim calcUtilityTariffRb As String = Settings.Default.CalcUtilityTariffRb
             ' The argument order is: electric state, fixed charge, marginal rate, gas state, fixed
-            ' charge, marginal rate, oil state, propane state. Only the state strings go through
-            ' QuoteCmdArg.
-            Dim cmd_str As String = "/C " & openstudioExe & " " & calcUtilityTariffRb & " " & QuoteCmdArg(electric_state) & " " & electric_fixed_charge.ToString & " " & electric_marginal_rate.ToString & " " & QuoteCmdArg(gas_state) & " " & gas_fixed_charge.ToString & " " & gas_marginal_rate.ToString & " " & QuoteCmdArg(oil_state) & " " & QuoteCmdArg(propane_state)
+            ' charge, marginal rate, oil state, propane state. The paths and state strings go
+            ' through QuoteCmdArg, and the whole command is wrapped in one more pair of quotes.
+            Dim cmd_str As String = "/C """ & QuoteCmdArg(openstudioExe) & " " & QuoteCmdArg(calcUtilityTariffRb) & " " & QuoteCmdArg(electric_state) & " " & electric_fixed_charge.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & electric_marginal_rate.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & QuoteCmdArg(gas_state) & " " & gas_fixed_charge.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & gas_marginal_rate.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & QuoteCmdArg(oil_state) & " " & QuoteCmdArg(propane_state) & """"
 
             Dim results As String = ScriptRunner.RunSingleOutputScript(ApplicationInfo.StartupPath, "cmd", cmd_str, True, False)
             ' Each result line is "<fuel> <marginal> <average>". For example, "electricity 0.12
@@ -296,40 +296,40 @@ Partial Public Class SiteControl
                     Dim values() As String = line.Split(New Char() {" "c})
                     ' Values are only assigned when they differ, so an unchanged rate does not go
                     ' through the property setter again.
-                    If _BEoptCase.CaseFuelElectricity.AvgRate <> CSng(values(1)) Then
-                        _BEoptCase.CaseFuelElectricity.AvgRate = CSng(values(1))
+                    If _BEoptCase.CaseFuelElectricity.AvgRate <> Single.Parse(values(1), System.Globalization.CultureInfo.InvariantCulture) Then
+                        _BEoptCase.CaseFuelElectricity.AvgRate = Single.Parse(values(1), System.Globalization.CultureInfo.InvariantCulture)
                     End If
                     ' A rate type with value 0 keeps the user's own marginal rate. All other types
                     ' take the script's marginal value.
-                    If _BEoptCase.CaseFuelElectricity.MarginalRateType <> 0 AndAlso _BEoptCase.CaseFuelElectricity.MarginalRate <> CSng(values(0)) Then 'This allows us to differentiate between the EC's marginal rate and fixed ones
-                        _BEoptCase.CaseFuelElectricity.MarginalRate = CSng(values(0))
+                    If _BEoptCase.CaseFuelElectricity.MarginalRateType <> 0 AndAlso _BEoptCase.CaseFuelElectricity.MarginalRate <> Single.Parse(values(0), System.Globalization.CultureInfo.InvariantCulture) Then 'This allows us to differentiate between the EC's marginal rate and fixed ones
+                        _BEoptCase.CaseFuelElectricity.MarginalRate = Single.Parse(values(0), System.Globalization.CultureInfo.InvariantCulture)
                     End If
                 ElseIf line.StartsWith("natural gas") Then
                     line = line.Replace("natural gas", "").Trim
                     Dim values() As String = line.Split(New Char() {" "c})
-                    If _BEoptCase.CaseFuelNaturalGas.AvgRate <> CSng(values(1)) Then
-                        _BEoptCase.CaseFuelNaturalGas.AvgRate = CSng(values(1))
+                    If _BEoptCase.CaseFuelNaturalGas.AvgRate <> Single.Parse(values(1), System.Globalization.CultureInfo.InvariantCulture) Then
+                        _BEoptCase.CaseFuelNaturalGas.AvgRate = Single.Parse(values(1), System.Globalization.CultureInfo.InvariantCulture)
                     End If
-                    If _BEoptCase.CaseFuelNaturalGas.MarginalRateType <> 0 AndAlso _BEoptCase.CaseFuelNaturalGas.MarginalRate <> CSng(values(0)) Then
-                        _BEoptCase.CaseFuelNaturalGas.MarginalRate = CSng(values(0))
+                    If _BEoptCase.CaseFuelNaturalGas.MarginalRateType <> 0 AndAlso _BEoptCase.CaseFuelNaturalGas.MarginalRate <> Single.Parse(values(0), System.Globalization.CultureInfo.InvariantCulture) Then
+                        _BEoptCase.CaseFuelNaturalGas.MarginalRate = Single.Parse(values(0), System.Globalization.CultureInfo.InvariantCulture)
                     End If
                 ElseIf line.StartsWith("fuel oil") Then
                     line = line.Replace("fuel oil", "").Trim
                     Dim values() As String = line.Split(New Char() {" "c})
-                    If _BEoptCase.CaseFuelOil.AvgRate <> CSng(values(1)) Then
-                        _BEoptCase.CaseFuelOil.AvgRate = CSng(values(1))
+                    If _BEoptCase.CaseFuelOil.AvgRate <> Single.Parse(values(1), System.Globalization.CultureInfo.InvariantCulture) Then
+                        _BEoptCase.CaseFuelOil.AvgRate = Single.Parse(values(1), System.Globalization.CultureInfo.InvariantCulture)
                     End If
-                    If _BEoptCase.CaseFuelOil.MarginalRateType <> 0 AndAlso _BEoptCase.CaseFuelOil.MarginalRate <> CSng(values(0)) Then
-                        _BEoptCase.CaseFuelOil.MarginalRate = CSng(values(0))
+                    If _BEoptCase.CaseFuelOil.MarginalRateType <> 0 AndAlso _BEoptCase.CaseFuelOil.MarginalRate <> Single.Parse(values(0), System.Globalization.CultureInfo.InvariantCulture) Then
+                        _BEoptCase.CaseFuelOil.MarginalRate = Single.Parse(values(0), System.Globalization.CultureInfo.InvariantCulture)
                     End If
                 ElseIf line.StartsWith("propane") Then
                     line = line.Replace("propane", "").Trim
                     Dim values() As String = line.Split(New Char() {" "c})
-                    If _BEoptCase.CaseFuelPropane.AvgRate <> CSng(values(1)) Then
-                        _BEoptCase.CaseFuelPropane.AvgRate = CSng(values(1))
+                    If _BEoptCase.CaseFuelPropane.AvgRate <> Single.Parse(values(1), System.Globalization.CultureInfo.InvariantCulture) Then
+                        _BEoptCase.CaseFuelPropane.AvgRate = Single.Parse(values(1), System.Globalization.CultureInfo.InvariantCulture)
                     End If
-                    If _BEoptCase.CaseFuelPropane.MarginalRateType <> 0 AndAlso _BEoptCase.CaseFuelPropane.MarginalRate <> CSng(values(0)) Then
-                        _BEoptCase.CaseFuelPropane.MarginalRate = CSng(values(0))
+                    If _BEoptCase.CaseFuelPropane.MarginalRateType <> 0 AndAlso _BEoptCase.CaseFuelPropane.MarginalRate <> Single.Parse(values(0), System.Globalization.CultureInfo.InvariantCulture) Then
+                        _BEoptCase.CaseFuelPropane.MarginalRate = Single.Parse(values(0), System.Globalization.CultureInfo.InvariantCulture)
                     End If
                 End If
             Next

@@ -19,7 +19,12 @@ namespace MELTEBEX.BEopt.BEoptCommon
                 if (CommonMethods.RunningOnUnix && procName == "cmd" && procArgs.StartsWith("/C "))
                 {
                     procName = "sh";
-                    procArgs = "-c '" + procArgs.Substring(3).Replace("'", "'\\''") + "'";
+                    string line = procArgs.Substring(3);
+                    // As cmd does, a line that starts with a quote loses that quote and its last one.
+                    int lastQuote = line.LastIndexOf('"');
+                    if (line.StartsWith("\"") && lastQuote > 0)
+                        line = line.Substring(1, lastQuote - 1) + line.Substring(lastQuote + 1);
+                    procArgs = "-c '" + line.Replace("'", "'\\''") + "'";
                 }
                 StartInfo.WorkingDirectory = workingDir;
                 StartInfo.FileName = procName;

@@ -29,17 +29,21 @@ Partial Public Class SiteControl
                         cnt.Top -= delta
                     End If
                 Next
+
+                gbBuilding.Height += 10
+                gbEconomics.Top += 10
+                gbEconomics.Height -= 10
             End If
         Else
             'Retrofit
 
-            gbBuilding.Height -= 10
-            ' gbEconomics moves up by the same 10 that gbBuilding loses and grows by 10, so its
-            ' bottom edge stays where it was.
-            gbEconomics.Top -= 10
-            gbEconomics.Height += 10
-
             If gbLoan.Text <> "Payment" Then
+                gbBuilding.Height -= 10
+                ' gbEconomics moves up by the same 10 that gbBuilding loses and grows by 10, so its
+                ' bottom edge stays where it was.
+                gbEconomics.Top -= 10
+                gbEconomics.Height += 10
+
                 gbLoan.Text = "Payment"
                 lblLoanPeriod.Text = "Loan Period"
                 If defaultLoanPeriod Then _Economics.LoanPd = ObjLibCS.Economics.RetrofitLoanPd
@@ -320,7 +324,7 @@ Partial Public Class SiteControl
             BEoptCommon.UIEventLogger.LogUIEvent("sender: " & BEoptCommon.CommonMethods.ToBEoptString(sender))
 
             'Suppress LeaveEvent
-            RemoveHandler txtProjectPeriod.Leave, AddressOf TxtProjectPeriod_Leave
+            RemoveHandler txtGroundConductivity.Leave, AddressOf TxtGroundConductivity_Leave
 
             Dim ValidationSuccess As Tuple(Of Boolean, Single) = BEoptCommon.CommonMethods.ValidateTextInputFloat(txtGroundConductivity, "Ground Conductivity", False, True)
             If ValidationSuccess.Item1 Then
@@ -330,7 +334,7 @@ Partial Public Class SiteControl
             End If
 
             'Restore LeaveEvent
-            AddHandler txtProjectPeriod.Leave, AddressOf TxtProjectPeriod_Leave
+            AddHandler txtGroundConductivity.Leave, AddressOf TxtGroundConductivity_Leave
 
         Catch ex As Exception
             BEoptCommon.ErrorDisplayForm.ShowError(ex)

@@ -169,8 +169,9 @@ Partial Public Class SiteControl
             Dim filename As String = Path.Combine(ApplicationInfo.GetTempPath(""), CaseFuel.GetFuel(_BEoptCase.Fuels, "Electricity").OpenEIfilename)
             _BEoptCase.ExtractJsonFile(filename)
             Dim currentRate As OpenEIUtilityRate = New OpenEIUtilityRate(filename)
-            Dim frm As New CustomRateEditor(currentRate, New List(Of String), Me.Font, False, False, True, False)
-            frm.ShowDialog()
+            Using frm As New CustomRateEditor(currentRate, New List(Of String), Me.Font, False, False, True, False)
+                frm.ShowDialog()
+            End Using
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
         End Try

@@ -276,7 +276,7 @@ Partial Public Class SiteControl
             ' from.
             myRate.Rate.items(0).label = Guid.NewGuid().ToString()
             myRate.Rate.items(0).name = rateName
-            Dim f As New UICS.CustomRateEditor(myRate, rateNames, Font, False, False, False, False)
+            Using f As New UICS.CustomRateEditor(myRate, rateNames, Font, False, False, False, False)
             ' The copy is only needed to load the rate into memory, so it is removed at once. If
             ' the dialog is cancelled, nothing is left in the directory.
             CommonMethods.FileDeleteIfExists(filePath, 0, 1000, Nothing)
@@ -292,6 +292,7 @@ Partial Public Class SiteControl
                 End If
                 RaiseEvent CustomRateUpdated()
             End If
+            End Using
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
             ' This removes the temporary copy if the failure happened before it was deleted above.
@@ -321,7 +322,7 @@ Partial Public Class SiteControl
             Dim customRatesDirectory As String = IO.Path.Combine(MELTEBEX.BEopt.BEoptCommon.ApplicationInfo.GetTempInputDir(""), MELTEBEX.BEopt.BEoptCommon.Properties.Settings.Default.DataDirectory, "CustomRates")
             Dim rate As New OpenEIUtilityRate(IO.Path.Combine(customRatesDirectory, CaseFuel.GetFuel(_BEoptCase.Fuels, "Electricity").CustomRateFilename))
             ' The editor receives the sample and output flags, and an empty name list.
-            Dim f As New UICS.CustomRateEditor(rate, New List(Of String), Font, isSample, hasOutput, False, False)
+            Using f As New UICS.CustomRateEditor(rate, New List(Of String), Font, isSample, hasOutput, False, False)
             If f.ShowDialog() = DialogResult.OK Then
                 ' The old file is deleted before the new one is written. If the name is unchanged,
                 ' both paths are the same, so deleting afterwards would remove the file just
@@ -332,6 +333,7 @@ Partial Public Class SiteControl
                 CaseFuel.GetFuel(_BEoptCase.Fuels, "Electricity").CustomRateFilename = rateFilename
                 RaiseEvent CustomRateUpdated()
             End If
+            End Using
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
         End Try

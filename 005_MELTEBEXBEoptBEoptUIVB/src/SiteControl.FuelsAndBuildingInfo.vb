@@ -97,13 +97,16 @@ Partial Public Class SiteControl
             ' while validation runs does not re-enter it. The handler is re-attached at the end so
             ' the next focus loss is handled again.
             RemoveHandler txtMarginalRateNatGas.Leave, AddressOf TxtMarginalRateNatGas_Leave
+            Try
             Dim okay_recalcrates As Tuple(Of Boolean, Single) = CommonMethods.ValidateTextInputFloat(txtMarginalRateNatGas, "Marginal rate", True, False)
             ' Item2 is stored whether Item1 is True or not. Item1 only decides whether rates are
             ' recalculated.
             CaseFuel.GetFuel(_BEoptCase.Fuels, "Natural gas").MarginalRate = okay_recalcrates.Item2
             ' Recalculation follows the store, so ReCalcAllRates sees the new MarginalRate.
             If okay_recalcrates.Item1 Then ReCalcAllRates()
-            AddHandler txtMarginalRateNatGas.Leave, AddressOf TxtMarginalRateNatGas_Leave
+            Finally
+                AddHandler txtMarginalRateNatGas.Leave, AddressOf TxtMarginalRateNatGas_Leave
+            End Try
 
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
@@ -116,12 +119,15 @@ Partial Public Class SiteControl
             'Validate/update variable
             If _Economics Is Nothing Then Return
             RemoveHandler txtFixedRateNatGas.Leave, AddressOf TxtFixedRateNatGas_Leave
+            Try
             ' The fixed charge follows the same rule as the marginal rate: store Item2 always, and
             ' recalculate only when Item1 is True.
             Dim okay_recalcrates As Tuple(Of Boolean, Single) = CommonMethods.ValidateTextInputFloat(txtFixedRateNatGas, "Monthly fixed charge", True, False)
             CaseFuel.GetFuel(_BEoptCase.Fuels, "Natural gas").MonthlyFixedCharge = okay_recalcrates.Item2
             If okay_recalcrates.Item1 Then ReCalcAllRates()
-            AddHandler txtFixedRateNatGas.Leave, AddressOf TxtFixedRateNatGas_Leave
+            Finally
+                AddHandler txtFixedRateNatGas.Leave, AddressOf TxtFixedRateNatGas_Leave
+            End Try
 
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
@@ -134,12 +140,15 @@ Partial Public Class SiteControl
             'Validate/update variable
             If _Economics Is Nothing Then Return
             RemoveHandler txtlFuelEscalationNatGas.Leave, AddressOf TxtlFuelEscalationNatGas_Leave
+            Try
             ' The current RealEscalationRate is read and passed to the validator before the next
             ' line overwrites it, so the validator sees the previous value.
             Dim okay_recalcrates As Tuple(Of Boolean, Single) = CommonMethods.ValidatePercentInput(CaseFuel.GetFuel(_BEoptCase.Fuels, "Natural gas").RealEscalationRate, txtlFuelEscalationNatGas, "Escalation rate", False, False, False)
             CaseFuel.GetFuel(_BEoptCase.Fuels, "Natural gas").RealEscalationRate = okay_recalcrates.Item2
             If okay_recalcrates.Item1 Then ReCalcAllRates()
-            AddHandler txtlFuelEscalationNatGas.Leave, AddressOf TxtlFuelEscalationNatGas_Leave
+            Finally
+                AddHandler txtlFuelEscalationNatGas.Leave, AddressOf TxtlFuelEscalationNatGas_Leave
+            End Try
 
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
@@ -152,12 +161,15 @@ Partial Public Class SiteControl
             'Validate/update variable
             If _Economics Is Nothing Then Return
             RemoveHandler txtEFNatGasSiteRatio.Leave, AddressOf TxtEFNatGasSiteRatio_Leave
+            Try
             ' The source-to-site ratio is written to the fuel even when Item1 is False. Only the
             ' recalculation is skipped.
             Dim okay_recalcrates As Tuple(Of Boolean, Single) = CommonMethods.ValidateTextInputFloat(txtEFNatGasSiteRatio, "Source to site ratio", True, False)
             CaseFuel.GetFuel(_BEoptCase.Fuels, "Natural gas").SourceToSiteRatio = okay_recalcrates.Item2
             If okay_recalcrates.Item1 Then ReCalcAllRates()
-            AddHandler txtEFNatGasSiteRatio.Leave, AddressOf TxtEFNatGasSiteRatio_Leave
+            Finally
+                AddHandler txtEFNatGasSiteRatio.Leave, AddressOf TxtEFNatGasSiteRatio_Leave
+            End Try
 
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
@@ -170,10 +182,13 @@ Partial Public Class SiteControl
             'Validate/update variable
             If _Economics Is Nothing Then Return
             RemoveHandler txtEFNatGasCO2eFactor.Leave, AddressOf TxtEFNatGasCO2eFactor_Leave
+            Try
             Dim okay_recalcrates As Tuple(Of Boolean, Single) = CommonMethods.ValidateTextInputFloat(txtEFNatGasCO2eFactor, "CO2e factor", True, False)
             CaseFuel.GetFuel(_BEoptCase.Fuels, "Natural gas").CO2eFactor = okay_recalcrates.Item2
             If okay_recalcrates.Item1 Then ReCalcAllRates()
-            AddHandler txtEFNatGasCO2eFactor.Leave, AddressOf TxtEFNatGasCO2eFactor_Leave
+            Finally
+                AddHandler txtEFNatGasCO2eFactor.Leave, AddressOf TxtEFNatGasCO2eFactor_Leave
+            End Try
 
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
@@ -215,11 +230,14 @@ Partial Public Class SiteControl
             'Validate/update variable
             If _Economics Is Nothing Then Return
             RemoveHandler txtMarginalRateOil.Leave, AddressOf TxtMarginalRateOil_Leave
+            Try
             Dim okay_recalcrates As Tuple(Of Boolean, Single) = CommonMethods.ValidateTextInputFloat(txtMarginalRateOil, "Marginal rate", True, False)
             ' "Oil" must match the fuel name in _BEoptCase.Fuels for the lookup to find it.
             CaseFuel.GetFuel(_BEoptCase.Fuels, "Oil").MarginalRate = okay_recalcrates.Item2
             If okay_recalcrates.Item1 Then ReCalcAllRates()
-            AddHandler txtMarginalRateOil.Leave, AddressOf TxtMarginalRateOil_Leave
+            Finally
+                AddHandler txtMarginalRateOil.Leave, AddressOf TxtMarginalRateOil_Leave
+            End Try
 
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
@@ -232,10 +250,13 @@ Partial Public Class SiteControl
             'Validate/update variable
             If _Economics Is Nothing Then Return
             RemoveHandler txtEFOilSiteRatio.Leave, AddressOf TxtEFOilSiteRatio_Leave
+            Try
             Dim okay_recalcrates As Tuple(Of Boolean, Single) = CommonMethods.ValidateTextInputFloat(txtEFOilSiteRatio, "Source to site ratio", True, False)
             CaseFuel.GetFuel(_BEoptCase.Fuels, "Oil").SourceToSiteRatio = okay_recalcrates.Item2
             If okay_recalcrates.Item1 Then ReCalcAllRates()
-            AddHandler txtEFOilSiteRatio.Leave, AddressOf TxtEFOilSiteRatio_Leave
+            Finally
+                AddHandler txtEFOilSiteRatio.Leave, AddressOf TxtEFOilSiteRatio_Leave
+            End Try
 
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
@@ -248,10 +269,13 @@ Partial Public Class SiteControl
             'Validate/update variable
             If _Economics Is Nothing Then Return
             RemoveHandler txtEFOilCO2eFactor.Leave, AddressOf TxtEFOilCO2eFactor_Leave
+            Try
             Dim okay_recalcrates As Tuple(Of Boolean, Single) = CommonMethods.ValidateTextInputFloat(txtEFOilCO2eFactor, "CO2e factor", True, False)
             CaseFuel.GetFuel(_BEoptCase.Fuels, "Oil").CO2eFactor = okay_recalcrates.Item2
             If okay_recalcrates.Item1 Then ReCalcAllRates()
-            AddHandler txtEFOilCO2eFactor.Leave, AddressOf TxtEFOilCO2eFactor_Leave
+            Finally
+                AddHandler txtEFOilCO2eFactor.Leave, AddressOf TxtEFOilCO2eFactor_Leave
+            End Try
 
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
@@ -264,12 +288,15 @@ Partial Public Class SiteControl
             'Validate/update variable
             If _Economics Is Nothing Then Return
             RemoveHandler txtlFuelEscalationOil.Leave, AddressOf TxtlFuelEscalationOil_Leave
+            Try
             ' As with natural gas, the stored oil escalation rate is passed to the validator
             ' before being replaced by Item2.
             Dim okay_recalcrates As Tuple(Of Boolean, Single) = CommonMethods.ValidatePercentInput(CaseFuel.GetFuel(_BEoptCase.Fuels, "Oil").RealEscalationRate, txtlFuelEscalationOil, "Escalation rate", False, False, False)
             CaseFuel.GetFuel(_BEoptCase.Fuels, "Oil").RealEscalationRate = okay_recalcrates.Item2
             If okay_recalcrates.Item1 Then ReCalcAllRates()
-            AddHandler txtlFuelEscalationOil.Leave, AddressOf TxtlFuelEscalationOil_Leave
+            Finally
+                AddHandler txtlFuelEscalationOil.Leave, AddressOf TxtlFuelEscalationOil_Leave
+            End Try
 
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
@@ -307,10 +334,13 @@ Partial Public Class SiteControl
             'Validate/update variable
             If _Economics Is Nothing Then Return
             RemoveHandler txtMarginalRatePropane.Leave, AddressOf TxtMarginalRatePropane_Leave
+            Try
             Dim okay_recalcrates As Tuple(Of Boolean, Single) = CommonMethods.ValidateTextInputFloat(txtMarginalRatePropane, "Marginal rate", True, False)
             CaseFuel.GetFuel(_BEoptCase.Fuels, "Propane").MarginalRate = okay_recalcrates.Item2
             If okay_recalcrates.Item1 Then ReCalcAllRates()
-            AddHandler txtMarginalRatePropane.Leave, AddressOf TxtMarginalRatePropane_Leave
+            Finally
+                AddHandler txtMarginalRatePropane.Leave, AddressOf TxtMarginalRatePropane_Leave
+            End Try
 
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
@@ -323,11 +353,14 @@ Partial Public Class SiteControl
             'Validate/update variable
             If _Economics Is Nothing Then Return
             RemoveHandler txtlFuelEscalationPropane.Leave, AddressOf TxtlFuelEscalationPropane_Leave
+            Try
             ' The stored propane escalation rate is read before the next line overwrites it.
             Dim okay_recalcrates As Tuple(Of Boolean, Single) = CommonMethods.ValidatePercentInput(CaseFuel.GetFuel(_BEoptCase.Fuels, "Propane").RealEscalationRate, txtlFuelEscalationPropane, "Escalation rate", False, False, False)
             CaseFuel.GetFuel(_BEoptCase.Fuels, "Propane").RealEscalationRate = okay_recalcrates.Item2
             If okay_recalcrates.Item1 Then ReCalcAllRates()
-            AddHandler txtlFuelEscalationPropane.Leave, AddressOf TxtlFuelEscalationPropane_Leave
+            Finally
+                AddHandler txtlFuelEscalationPropane.Leave, AddressOf TxtlFuelEscalationPropane_Leave
+            End Try
 
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
@@ -340,10 +373,13 @@ Partial Public Class SiteControl
             'Validate/update variable
             If _Economics Is Nothing Then Return
             RemoveHandler txtEFPropaneSiteRatio.Leave, AddressOf TxtEFPropaneSiteRatio_Leave
+            Try
             Dim okay_recalcrates As Tuple(Of Boolean, Single) = CommonMethods.ValidateTextInputFloat(txtEFPropaneSiteRatio, "Source to site ratio", True, False)
             CaseFuel.GetFuel(_BEoptCase.Fuels, "Propane").SourceToSiteRatio = okay_recalcrates.Item2
             If okay_recalcrates.Item1 Then ReCalcAllRates()
-            AddHandler txtEFPropaneSiteRatio.Leave, AddressOf TxtEFPropaneSiteRatio_Leave
+            Finally
+                AddHandler txtEFPropaneSiteRatio.Leave, AddressOf TxtEFPropaneSiteRatio_Leave
+            End Try
 
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)
@@ -356,10 +392,13 @@ Partial Public Class SiteControl
             'Validate/update variable
             If _Economics Is Nothing Then Return
             RemoveHandler txtEFPropaneCO2eFactor.Leave, AddressOf TxtEFPropaneCO2eFactor_Leave
+            Try
             Dim okay_recalcrates As Tuple(Of Boolean, Single) = CommonMethods.ValidateTextInputFloat(txtEFPropaneCO2eFactor, "CO2e factor", True, False)
             CaseFuel.GetFuel(_BEoptCase.Fuels, "Propane").CO2eFactor = okay_recalcrates.Item2
             If okay_recalcrates.Item1 Then ReCalcAllRates()
-            AddHandler txtEFPropaneCO2eFactor.Leave, AddressOf TxtEFPropaneCO2eFactor_Leave
+            Finally
+                AddHandler txtEFPropaneCO2eFactor.Leave, AddressOf TxtEFPropaneCO2eFactor_Leave
+            End Try
 
         Catch ex As Exception
             ErrorDisplayForm.ShowError(ex)

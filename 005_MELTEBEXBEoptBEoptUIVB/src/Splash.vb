@@ -39,7 +39,10 @@ Public Class Splash
     End Sub
 
     Public Sub CloseForm()
-        ' Marshals Close to the thread that owns the form's handle.
+        ' Waits for the splash thread to create the handle, then marshals Close to that thread.
+        Do While Not Me.IsHandleCreated AndAlso _thread IsNot Nothing AndAlso _thread.IsAlive
+            Thread.Sleep(10)
+        Loop
         Me.Invoke(New CommonDelegate(AddressOf Me.Close))
         _thread = Nothing
         ' Raised on the caller's thread once the form is closed.

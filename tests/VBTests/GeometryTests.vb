@@ -3,16 +3,19 @@ Imports MELTEBEX.BEopt.ObjLibVB
 
 Public Class GeometryTests
     ' An L-shaped one-story house on a slab with an unfinished attic, saved as a case stores it:
-    ' levels joined by "^", rows by "|", one space character per 1 ft cell.
-    Private Shared Function LShapedHouse() As String
-        Dim level = Function(c As Char) String.Concat(Enumerable.Range(1, 40).Select(Function(y) New String(c, If(y <= 20, 40, 20)) & "|"))
+    ' levels joined by "^", rows by "|" (with or without one after the last row), one space
+    ' character per 1 ft cell.
+    Private Shared Function LShapedHouse(lastRowEnd As String) As String
+        Dim level = Function(c As Char) String.Join("|", Enumerable.Range(1, 40).Select(Function(y) New String(c, If(y <= 20, 40, 20)))) & lastRowEnd
         Return "0|^" & level("S"c) & "^" & level("L"c) & "^" & level("A"c)
     End Function
 
-    <Fact>
-    Public Sub SavedDrawing_GivesTheBuildingDescriptionOfItsSurfaces()
+    <Theory>
+    <InlineData("|")>
+    <InlineData("")>
+    Public Sub SavedDrawing_GivesTheBuildingDescriptionOfItsSurfaces(lastRowEnd As String)
         ' Loaded as the project loads a case, with stories 0 to 6 and pitch 0.5 roofs.
-        Dim geo As New DrawingGeometry(1, 50, 4, 8, 1, 0, 0, 3, LShapedHouse(), 1, 0, 0, 0, 0, 1, 3, 2, Nothing)
+        Dim geo As New DrawingGeometry(1, 50, 4, 8, 1, 0, 0, 3, LShapedHouse(lastRowEnd), 1, 0, 0, 0, 0, 1, 3, 2, Nothing)
         For lvl As Short = 0 To 6
             geo.stories.Add(New Story(lvl, If(lvl >= 2 AndAlso lvl <= 5, 8.0, CType(Nothing, Double?)), Story.RoofTypeNum.Gable,
                                       Story.RoofStructureType.TrussCantilever, If(lvl >= 3 AndAlso lvl <= 5, 0.5, CType(Nothing, Double?)), CType(lvl, Story.StoryTypeEnum)))

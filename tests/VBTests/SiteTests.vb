@@ -31,4 +31,25 @@ Public Class SiteTests
 
         Assert.Equal(Path.Combine(data, "USA_CO_Golden.epw"), aCase.WeatherFileName)
     End Sub
+
+    <Fact>
+    Public Sub ANewCaseGetsItsRatesFromTheTariffScriptInAFolderWithASpace()
+        Dim dir As String = Path.GetDirectoryName(GetType(SiteTests).Assembly.Location)
+        GetType(ApplicationInfo).GetField("_startuppath", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, dir)
+        Dim tool As String = Settings.Default.OpenStudioExe
+        Dim copy As String = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Path.GetRandomFileName(), "open studio")).FullName, "openstudio")
+        File.Copy(Path.Combine(dir, tool), copy)
+        Settings.Default.OpenStudioExe = copy
+        Try
+            BEoptProject.InitializeProject(String.Empty)
+            Dim aCase As BEoptCase = BEoptProject.CreateCase(Settings.Default.DefaultWeatherFile)
+            aCase.CaseFuelOil.AvgRate = 0
+            Using site As New SiteControl(aCase, SystemFonts.DefaultFont)
+            End Using
+            ' The script's typical fuel oil rate, with no fixed charge.
+            Assert.Equal(3.0F, aCase.CaseFuelOil.AvgRate)
+        Finally
+            Settings.Default.OpenStudioExe = tool
+        End Try
+    End Sub
 End Class

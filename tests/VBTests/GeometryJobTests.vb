@@ -29,6 +29,12 @@ Public Class GeometryJobTests
             Assert.Equal("3", xml.<geometry>.@num_bedrooms)
             ' The file's time step becomes the case's.
             Assert.Equal(60, BEoptProject.Cases(0).Timestep)
+
+            ' A two-story wing beside a one-story part with 1.25 ft eaves: the lower roof cuts the
+            ' wing's side wall between two height samples.
+            xml = XElement.Parse(BEoptXML.CreateXMLFromGeometry(BEoptProject.Cases(0), BEoptProject.Cases(0).DwgGeo, False, Path.Combine(Path.GetDirectoryName(HouseFile), "00002_two_story_wing.inp"), "3.0.0"))
+            Assert.Equal({1200.0F, 300, 0, 0}, areas("Living"))
+            Assert.Equal({0.0F, 900, 300, 0}, areas("UnfinishedAttic"))
             ' The next main form's new project would ask to save this one.
             ApplicationInfo.IsProjectDirty = False
             form.Close()

@@ -129,10 +129,10 @@ Partial Public Class DrawingGeometry
     Private Sub GetSpaceAreas(ByRef SpaceAreaDisaggregate() As Single)
         ' These (0, 0) arrays are only starting values passed by reference. They must be sized
         ' to level 5 and NumSpaces before the next call reads them.
+        Dim SpaceAreaAggregateByLevel(0, 0) As Single
         Dim SpaceAreaDisaggregateByLevel(0, 0) As Single
-        Dim SpaceAreaByLevel(0, 0) As Single
-        GetSpaceAreasByLevel(SpaceAreaDisaggregateByLevel, SpaceAreaByLevel)
-        GetSpaceAreas(SpaceAreaDisaggregate, SpaceAreaByLevel)
+        GetSpaceAreasByLevel(SpaceAreaAggregateByLevel, SpaceAreaDisaggregateByLevel)
+        GetSpaceAreas(SpaceAreaDisaggregate, SpaceAreaDisaggregateByLevel)
     End Sub
 
     'This function determines the exterior foundation perimeter for each floor surface, 

@@ -77,7 +77,8 @@ Partial Public Class DrawingGeometry
                     Case "PierbeamHeight" : dwgGeo.PierbeamHeight = CSng(objDataLine)
                     Case "BasementHeight" : dwgGeo.BasementHeight = CSng(objDataLine)
                     Case "FoundationAboveGradeHeight" : dwgGeo.FoundationAboveGradeHeight = CSng(objDataLine)
-                    ' StoryHeight1 maps to stories(2), one lower than the roof keys' offset.
+                    ' StoryHeightN goes to stories(N + 1), the roof keys' offset: StoryHeight1 is the
+                    ' first story, stories(2).
                     Case "StoryHeight1" : dwgGeo.stories(2).StoryHeight = CSng(objDataLine)
                     Case "StoryHeight2" : dwgGeo.stories(3).StoryHeight = CSng(objDataLine)
                     Case "StoryHeight3" : dwgGeo.stories(4).StoryHeight = CSng(objDataLine)

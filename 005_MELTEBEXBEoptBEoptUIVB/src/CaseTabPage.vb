@@ -922,7 +922,6 @@ Partial Public Class CaseTabPage
 
         'This method lives in the CaseTabPage object, since it refers to
         'the ParentCase object and so that the new case tab object can use this function for localized layout.
-        'In the next phase of code refactoring, most of the code in the main form can be moved to the Case Tab page.
         ' A page that is not shown reads every child as hidden, so there the case's output decides.
         Dim CaseHasOutputVisible As Integer = CaseHasOutputCtrl.Visible OrElse (Not Visible AndAlso _ParentCase.HasOutput)
 

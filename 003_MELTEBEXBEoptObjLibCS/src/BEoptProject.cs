@@ -725,8 +725,8 @@ namespace MELTEBEX.BEopt.ObjLibCS
             bgWorker.DoWork += new DoWorkEventHandler(BgWorker_ZipFiles);
             bgWorker.RunWorkerAsync(SaveFile); // actual resulting file is projectName.beopt (on the .zip extension)
             // The calling thread blocks in 100 ms steps until the worker sets _zipFinished, so
-            // ZipFiles behaves synchronously. Both the early return and the normal end of the
-            // worker set the flag. An exception thrown inside the zip leaves it false.
+            // ZipFiles behaves synchronously. The early return, the normal end of the worker and
+            // a failed zip all set the flag.
             while (!_zipFinished)
             {
                 System.Threading.Thread.Sleep(100);
@@ -776,14 +776,21 @@ namespace MELTEBEX.BEopt.ObjLibCS
             // can be read in full and unlocked.
             DBManagement.CloseProjectConnection();
             DBManagement.CloseOutputTempConnection();
-            using (ZipArchive zipOut = ZipFile.Open(SaveFile, ZipArchiveMode.Create))
+            try
             {
-                foreach (string file in FilesToZip)
+                using (ZipArchive zipOut = ZipFile.Open(SaveFile, ZipArchiveMode.Create))
                 {
-                    // Entries are stored by file name only, so two files with the same name from
-                    // different folders would clash.
-                    zipOut.CreateEntryFromFile(file, Path.GetFileName(file));
+                    foreach (string file in FilesToZip)
+                    {
+                        // Entries are stored by file name only, so two files with the same name from
+                        // different folders would clash.
+                        zipOut.CreateEntryFromFile(file, Path.GetFileName(file));
+                    }
                 }
+            }
+            catch (Exception ex)
+            {
+                MessageBox.Show("Unable to save project file. " + ex.Message, "BEopt Save", MessageBoxButtons.OK, MessageBoxIcon.Exclamation);
             }
             _zipFinished = true;
         }

@@ -130,6 +130,17 @@ Public Class ProjectTests
     End Sub
 
     <Fact>
+    Public Sub ASaveThatCannotWriteItsFileSaysSoAndTheWindowGoesOn()
+        ' The window waits while a worker writes the archive, so the worker's message is answered from another thread.
+        Using closer As New Threading.Timer(Sub(state) Application.OpenForms.Cast(Of Form)().Where(Function(o) o.GetType().Name = "MessageBoxForm").ToList().
+                                                ForEach(Sub(f) f.Invoke(New MethodInvoker(Sub() Answer(Nothing, EventArgs.Empty)))), Nothing, 100, 100)
+            Assert.True(Run("SaveProject", Path.Combine(_dir, "no such folder", "lost.BEopt")))
+        End Using
+
+        Assert.Equal({"BEopt Save"}, _messages)
+    End Sub
+
+    <Fact>
     Public Sub ASavedProjectIsAmongTheRecentFilesOfTheNextStart()
         Dim file As String = Path.Combine(_dir, "recent.BEopt")
         Run("SaveProject", file)

@@ -87,9 +87,9 @@ namespace MELTEBEX.BEopt.ObjLibCS
             bool bypassGUIUpdates = _beoptMainForm.InvokeRequired;
             if (bypassGUIUpdates)
             {
-                _beoptMainForm.Invoke(new SimStateChangedDelegate(SimStateChanged), e.FileName, e.SimStatus);
                 if (SimStateChanged != null)
-                    _beoptMainForm.Invoke(new setSimStateDelegate(SetSimState), e.FileName, e.SimStatus);
+                    _beoptMainForm.Invoke(new SimStateChangedDelegate(SimStateChanged), e.FileName, e.SimStatus);
+                _beoptMainForm.Invoke(new setSimStateDelegate(SetSimState), e.FileName, e.SimStatus);
                 if (e.SimStatus == SimulationStatus.Successful)
                 {
                     _beoptMainForm.Invoke(new processOutputPointsDelegate(ProcessIterOutputPoints), e.FileName);

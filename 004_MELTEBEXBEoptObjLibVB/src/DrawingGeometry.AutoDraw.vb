@@ -315,11 +315,12 @@ Partial Public Class DrawingGeometry
                             End If
                         Else
                             ' The search runs from LevelNum - 1 down to level 2. A porch overhang
-                            ' found there is reset; any other roof becomes space 14.
+                            ' found there is reset; any other roof becomes space 14. With no roof
+                            ' found (0), nothing changes.
                             Dim LevelFound As Short = AutoDraw_IsRoofSpaceAnyLevelBelow(LevelNum - 1, 2, CellX, CellY)
                             If spaces(GridSpaceNumStored(LevelFound, CellX, CellY)).SpaceType = Space.SpaceTypeEnum.PorchRoofOverhang Then
                                 AutoDraw_ChangeSpaceForStoredGrid(LevelFound, CellX, CellY, 0)
-                            Else
+                            ElseIf LevelFound > 0 Then
                                 AutoDraw_ChangeSpaceForStoredGrid(LevelFound, CellX, CellY, spaces(14).SpaceType)
                             End If
                         End If
@@ -332,15 +333,15 @@ Partial Public Class DrawingGeometry
                 ' The GarageRoof and PorchRoofOverhang branches are tested first, so cells of
                 ' those types never reach this branch. An attic-type cell needs a story under it:
                 ' anything other than living, open-to-below or garage becomes space 6, and the
-                ' roof found further down is capped or reset. At level 3, an empty level 1 gets
-                ' the default foundation.
+                ' roof found further down, if any, is capped or reset. At level 3, an empty
+                ' level 1 gets the default foundation.
                 If spaces(GridSpaceNumStored(LevelNum - 1, CellX, CellY)).SpaceType <> Space.SpaceTypeEnum.Living AndAlso spaces(GridSpaceNumStored(LevelNum - 1, CellX, CellY)).SpaceType <> Space.SpaceTypeEnum.OpentoBelow AndAlso _
                     spaces(GridSpaceNumStored(LevelNum - 1, CellX, CellY)).SpaceType <> Space.SpaceTypeEnum.Garage Then
                     AutoDraw_ChangeSpaceForStoredGrid(LevelNum - 1, CellX, CellY, spaces(6).SpaceType)
                     Dim LevelFound As Short = AutoDraw_IsRoofSpaceAnyLevelBelow(LevelNum - 2, 2, CellX, CellY)
                     If spaces(GridSpaceNumStored(LevelFound, CellX, CellY)).SpaceType = Space.SpaceTypeEnum.PorchRoofOverhang Then
                         AutoDraw_ChangeSpaceForStoredGrid(LevelFound, CellX, CellY, 0)
-                    Else
+                    ElseIf LevelFound > 0 Then
                         AutoDraw_ChangeSpaceForStoredGrid(LevelFound, CellX, CellY, spaces(14).SpaceType)
                     End If
                     If LevelNum = 3 Then

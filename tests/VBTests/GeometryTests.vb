@@ -10,17 +10,22 @@ Public Class GeometryTests
         Return "0|^" & level("S"c) & "^" & level("L"c) & "^" & level("A"c)
     End Function
 
-    <Theory>
-    <InlineData("|")>
-    <InlineData("")>
-    Public Sub SavedDrawing_GivesTheBuildingDescriptionOfItsSurfaces(lastRowEnd As String)
-        ' Loaded as the project loads a case, with stories 0 to 6 and pitch 0.5 roofs.
+    ''' <summary>The house loaded as the project loads a case, with stories 0 to 6 and pitch 0.5 roofs.</summary>
+    Private Shared Function LoadedHouse(lastRowEnd As String) As DrawingGeometry
         Dim geo As New DrawingGeometry(1, 50, 4, 8, 1, 0, 0, 3, LShapedHouse(lastRowEnd), 1, 0, 0, 0, 0, 1, 3, 2, Nothing)
         For lvl As Short = 0 To 6
             geo.stories.Add(New Story(lvl, If(lvl >= 2 AndAlso lvl <= 5, 8.0, CType(Nothing, Double?)), Story.RoofTypeNum.Gable,
                                       Story.RoofStructureType.TrussCantilever, If(lvl >= 3 AndAlso lvl <= 5, 0.5, CType(Nothing, Double?)), CType(lvl, Story.StoryTypeEnum)))
         Next
         geo.UpdateCellPos(2000, 2000, 10, 10)
+        Return geo
+    End Function
+
+    <Theory>
+    <InlineData("|")>
+    <InlineData("")>
+    Public Sub SavedDrawing_GivesTheBuildingDescriptionOfItsSurfaces(lastRowEnd As String)
+        Dim geo As DrawingGeometry = LoadedHouse(lastRowEnd)
         Using form As New Form(), view As New OpenTK.GLControl()
             form.Controls.Add(view)
             form.Show()
@@ -41,6 +46,21 @@ Public Class GeometryTests
                 Assert.Equal(1200 * Math.Sqrt(1.25), roofs.Sum(Function(r) r.area), 1)
             End With
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnAtticDrawnBesideTheHouse_GetsAStoryAndAFoundationUnderIt()
+        Dim geo As DrawingGeometry = LoadedHouse("|")
+        ' As the drawing view edits the attic level: one undo step, then the cell painted with the house's attic space.
+        geo.SetActiveLevel(3)
+        Array.Copy(geo.GridSpaceNumNew, geo.GridSpaceNumDisplayed, geo.GridSpaceNumNew.Length)
+        geo.SaveUndoState(New List(Of UndoRedoCell))
+        geo.GridSpaceNumDisplayed(40, 40) = geo.GridSpaceNumStored(3, 10, 10)
+
+        geo.AutoDraw()
+
+        ' Level 0 holds no space; the house's foundation (1) and unfinished story (6) fill the levels under the attic.
+        Assert.Equal({0, 1, 6, geo.GridSpaceNumStored(3, 10, 10)}, Enumerable.Range(0, 4).Select(Function(l) CInt(geo.GridSpaceNumStored(l, 40, 40))))
     End Sub
 
     <Fact>

@@ -319,8 +319,8 @@ namespace MELTEBEX.BEopt.ObjLibCS
 		public float CalculateLinkingGroupTotalCost(PropertyLinkingGroup linkingGroup, Simulation sim, float EfficiencyMaterialCostMultiplier, float EfficiencyLaborCostMultiplier, float PVMaterialCostMultiplier, float PVLaborCostMultiplier)
 		{
 			float Cost = 0;
-			// A null linkingGroup includes every material cost. The labor loop below has no such
-			// fallback and matches only properties whose group is null.
+			// A null linkingGroup includes every material cost, and every labor cost in the loop
+			// below.
 			foreach (EconomicProperty cost in AfterOption.CostEconProperties.Where(p => p.Type.LinkingGroup == linkingGroup || linkingGroup == null).ToList())
 			{
 				var costMaterialMultiplier = EfficiencyMaterialCostMultiplier;
@@ -342,7 +342,7 @@ namespace MELTEBEX.BEopt.ObjLibCS
 					}
 				}
 			}
-			foreach (EconomicProperty p in EconProperties.Where(p => p.Type.LinkingGroup == linkingGroup).ToList())
+			foreach (EconomicProperty p in EconProperties.Where(p => p.Type.LinkingGroup == linkingGroup || linkingGroup == null).ToList())
 			{
 				var costLaborMultiplier = EfficiencyLaborCostMultiplier;
 				if (BEoptProject.PVCategory.ID == p.Measure.CategoryId) costLaborMultiplier = PVLaborCostMultiplier;

@@ -423,7 +423,7 @@ namespace MELTEBEX.BEopt.SimMgrNS
 
                     // Raise Event that we are done with this simulation
                     if (stateEventHandler != null) {
-                        stateEventHandler(this, failedargs);
+                        stateEventHandler(this, new SimStatusEventArgs(Path.GetFileName(bldgdescName), CommonEnums.SimulationStatus.Successful, simType.ToString(), simJobDirectory, null));
                     }
 
                     

@@ -870,11 +870,11 @@ Public Partial Class DrawingGeometry
             xEnd = NumGridCellsX
         Else
             ' This takes a window centered on the grid. For a 200-cell grid and size 200: rows
-            ' 1 to 200 and columns 1 to 199.
+            ' and columns 1 to 200.
             yStart = CInt(NumGridCellsY / 2 - DrawAreaSize / 2) + 1
             yEnd = CInt(NumGridCellsY / 2 + DrawAreaSize / 2)
             xStart = CInt(NumGridCellsX / 2 - DrawAreaSize / 2) + 1
-            xEnd = CInt(NumGridCellsX / 2 + DrawAreaSize / 2) - 1
+            xEnd = CInt(NumGridCellsX / 2 + DrawAreaSize / 2)
         End If
 
         For c.y = yStart To yEnd

@@ -49,6 +49,18 @@ Public Class GeometryTests
     End Sub
 
     <Fact>
+    Public Sub CellsInTheLastColumnAndRow_AreKeptOnSaveAndReload()
+        Dim geo As DrawingGeometry = LoadedHouse("|")
+        Dim living As UShort = geo.GridSpaceNumStored(2, 10, 10)
+        geo.GridSpaceNumStored(2, 200, 10) = living
+        geo.GridSpaceNumStored(2, 10, 200) = living
+
+        geo.SetSpaceStrings(geo.SpacesDrawnRepresentation)
+
+        Assert.Equal({living, living}, {geo.GridSpaceNumStored(2, 200, 10), geo.GridSpaceNumStored(2, 10, 200)})
+    End Sub
+
+    <Fact>
     Public Sub AnAtticDrawnBesideTheHouse_GetsAStoryAndAFoundationUnderIt()
         Dim geo As DrawingGeometry = LoadedHouse("|")
         ' As the drawing view edits the attic level: one undo step, then the cell painted with the house's attic space.
